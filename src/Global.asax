@@ -1,0 +1,1 @@
+<%@ Application Codebehind="Global.asax.vb" Inherits="iKnowledgeBase.Global_asax" Language="vb" %>

@@ -6,6 +6,7 @@ Imports Telerik.Web.UI
 ''' look up a version, or fix arguments; GetActualKBFilename is the only one that queries the
 ''' database directly.
 ''' </summary>
+Namespace Global
 Public Module KBAPI
     ''' <summary>
     ''' The numbers are explicit and not consecutive. Anything that passes or compares 0, 254 or 255
@@ -47,6 +48,16 @@ Public Module KBAPI
         Existing      ' Ignored (existing file)
         NewFile       ' New file added
         FlagForDeletion ' Flagged for deletion
+        Normal = NewFile ' Filter: the files that are not flagged for deletion
+        AllNugget = NewFile Or FlagForDeletion ' Filter: every file of the slot
+    End Enum
+
+    ''' <summary>
+    ''' Bits of tblKBTempNuggetFiles.Flag: a new file flagged for deletion is a spare row that an upload may reuse.
+    ''' </summary>
+    Public Enum NuggetFileFlag
+        IsDeleted = TempFileFlag.FlagForDeletion
+        IsSpare = TempFileFlag.NewFile Or TempFileFlag.FlagForDeletion
     End Enum
     ''' <summary>
     ''' Numbered by declaration order: OnInfoIDChange = 0, Always = 1. Reordering the members
@@ -97,6 +108,7 @@ Public Module KBAPI
         EditApproval = 3
         EditSubscription = 4
         View = 5
+        Upload = 6
     End Enum
 
     ''' <summary>
@@ -1613,3 +1625,4 @@ ErrHndlr:
 #End Region
 
 End Module
+End Namespace

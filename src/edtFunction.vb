@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 ''' Editor helpers: load and save pages as HTML files in TempFileDir and hand them to modKBCore,
 ''' pick keywords, and rewrite image links.
 ''' </summary>
-Module edtFunction
+Partial Module edtFunction
 
     ''' <summary>
     ''' Loads a text or HTML file into the editor. Returns False when access is refused or the type
@@ -286,7 +286,7 @@ FileErr:
     ''' one evicted. Example: "the" seen 6 times scores 6/3 = 2, and "knowledge" seen once scores
     ''' 1/9 ≈ 0.11, so "the" is dropped first.
     ''' </summary>
-    Friend Function GenerateKeyWords(ByVal edt As Telerik.WebControls.RadEditor, Optional ByVal NumOfKeyWordsToReturn As Integer = 10, Optional ByRef strError As String = "") As ArrayList
+    Friend Function GenerateKeyWords(ByVal edt As RadEditor, Optional ByVal NumOfKeyWordsToReturn As Integer = 10, Optional ByRef strError As String = "") As ArrayList
         Dim strContent As String
         Dim strCurrWord As String
         Dim intCnt As Integer

@@ -234,7 +234,7 @@ L0:
         ' Conditions actually depend on if user can create random topics or if sees only assigned topics
         strPendingSQL = "SELECT COUNT(tkbtn.InfoID) FROM tblKBNuggets tkbtn INNER JOIN tblKBNuggetVersions tkbnv ON tkbtn.InfoID = tkbnv.InfoID AND ISNULL(tkbnv.Status,'') <> " & modData.SQLQuotes(LiveStatus, modData.DBType.DBStringN) & " AND tkbnv.CreatedBy = " & GetCurrentLoginID() & _
             " LEFT OUTER JOIN tblKBTempNuggets tkbttn ON tkbttn.InfoID = tkbtn.InfoID AND tkbttn.Version = tkbnv.Version" & _
-            IIf(IsNuggetAdmin(), "", " INNER JOIN (SELECT DISTINCT InfoID FROM tblKBNuggetSecurity WHERE Permission IN (" & AccessLevel.Publish & "," & AccessLevel.Write & ") AND " & HttpContext.Current.Session("RecipientString") & ") tkbns ON tkbtn.InfoID = tkbns.InfoID") & _
+            IIf(IsNuggetAdmin(), "", " INNER JOIN (SELECT DISTINCT InfoID FROM tblKBNuggetSecurity WHERE Permission IN (" & SecPermission.SecurityAll & "," & SecPermission.Edit & ") AND " & HttpContext.Current.Session("RecipientString") & ") tkbns ON tkbtn.InfoID = tkbns.InfoID") & _
             " INNER JOIN (SELECT tn.InfoID FROM tblKBNuggets tn LEFT OUTER JOIN tblKBNuggetCategory tnc INNER JOIN tblKBCategories tc ON tc.CategoryID = tnc.CategoryID AND (tc.Flag & " & CatFlag.Hidden & ") > 0 ON tn.InfoID = tnc.InfoID WHERE tc.CategoryID IS NULL) isNonHidden ON isNonHidden.InfoID = tkbtn.InfoID WHERE tkbttn.InfoID IS NULL"
 
         rstr = NZInt(modData.ExecSQLScalar(strPendingSQL, 240, False, ""), 0)
@@ -259,7 +259,7 @@ L0:
         Else
             strReviewSQL = "SELECT COUNT(tkbtn.InfoID) FROM tblKBNuggets tkbtn INNER JOIN tblKBNuggetVersions tkbnv ON tkbtn.InfoID = tkbnv.InfoID INNER JOIN tblKBNuggetApproval tkbna ON tkbna.InfoID = tkbnv.InfoID AND tkbna.Version = tkbnv.Version AND tkbna.DecisionOn IS NULL" & _
                 " LEFT OUTER JOIN tblKBTempNuggets tkbttn ON tkbttn.InfoID = tkbtn.InfoID AND tkbttn.Version = tkbnv.Version" & _
-                " INNER JOIN (SELECT DISTINCT InfoID FROM tblKBNuggetSecurity WHERE Permission IN (" & AccessLevel.Publish & "," & AccessLevel.Write & ") AND " & HttpContext.Current.Session("RecipientString") & ") tkbns ON tkbtn.InfoID = tkbns.InfoID" & _
+                " INNER JOIN (SELECT DISTINCT InfoID FROM tblKBNuggetSecurity WHERE Permission IN (" & SecPermission.SecurityAll & "," & SecPermission.Edit & ") AND " & HttpContext.Current.Session("RecipientString") & ") tkbns ON tkbtn.InfoID = tkbns.InfoID" & _
                 " INNER JOIN (SELECT tn.InfoID FROM tblKBNuggets tn LEFT OUTER JOIN tblKBNuggetCategory tnc INNER JOIN tblKBCategories tc ON tc.CategoryID = tnc.CategoryID AND (tc.Flag & " & CatFlag.Hidden & ") > 0 ON tn.InfoID = tnc.InfoID WHERE tc.CategoryID IS NULL) isNonHidden ON isNonHidden.InfoID = tkbtn.InfoID" & _
                 " WHERE tkbttn.InfoID IS NULL AND tkbna.ApprovalBy = " & GetCurrentLoginID
 
@@ -295,40 +295,10 @@ L0:
 
 #Region " Enumerations "
 
-    Public Enum FileNfoType
-        FileSize
-        ImgWidth
-        ImgHeight
-    End Enum
-
-    Public Enum FileTypeGroups
-        Unknown = -1
-        WebSafeImages
-    End Enum
-
     Public Enum CompleteImgSrcDescriptorMode
         None ' leave as "../../getImage.asp?img=xxxsrcLargexxx"
         ExternalAccess ' make an absolute "src=" url to the image
         Embedded ' substitute with a real-url to the image's file
-    End Enum
-
-    ''' <summary>
-    ''' Selects the existence checks written by JSDropDownListToggle.
-    ''' </summary>
-    Public Enum ElementCheck
-        ExecOnlyIfAllExist
-        EnsureIndividual
-        NoCheck
-    End Enum
-
-    Public Enum DropDownListToggleBy
-        Value
-        Index
-    End Enum
-
-    Public Enum DropDownListToggleProp
-        Display
-        Visibility
     End Enum
 
 #End Region

@@ -198,7 +198,7 @@ Partial Module modKBCore
 			' The row is built from tblKBCategories, so an unknown CategoryID inserts nothing and
 			' lands in the failure branch. The new row's Flag is 1 when the category has the
 			' Locked bit set, and 0 otherwise.
-			If ExecSQLNonQuery("INSERT INTO tblKBTempNuggetCategory (TempID, CategoryID, Flag) SELECT " & TempID & ", CategoryID, CASE WHEN ISNULL(Flag,0) & " & KBAPI.SecCategoryFlag.Locked & " = " & KBAPI.SecCategoryFlag.Locked & " THEN 1 ELSE 0 END FROM tblKBCategories WHERE CategoryID = " & CategoryID) > 0 Then
+			If ExecSQLNonQuery("INSERT INTO tblKBTempNuggetCategory (TempID, CategoryID, Flag) SELECT " & TempID & ", CategoryID, CASE WHEN ISNULL(Flag,0) & " & KBAPI.CatFlag.NonTransferable & " = " & KBAPI.CatFlag.NonTransferable & " THEN 1 ELSE 0 END FROM tblKBCategories WHERE CategoryID = " & CategoryID) > 0 Then
 				Main.LogChanges("tblKBTempNuggetCategory", TempID & "|" & CategoryID, "Insert")
 				' Runs only after a successful insert, so the Un-Categorised placeholder is
 				' dropped as soon as a real category is added.

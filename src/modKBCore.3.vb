@@ -27,7 +27,7 @@ Partial Module modKBCore
   ''' <summary>
   ''' Flag becomes 0 when no row exists. A row whose Flag is 0 is reported the same as no row.
   ''' </summary>
-  Friend Function HasTempSubscriptionEntry(ByVal TempID As Integer, ByVal ScopeID As String, ByVal ScopeType As String, ByRef Flag As SubscriptionFlag) As Boolean
+  Friend Function HasTempSubscriptionEntry(ByVal TempID As Integer, ByVal ScopeID As String, ByVal ScopeType As String, Optional ByRef Flag As SubscriptionFlag = SubscriptionFlag.None) As Boolean
     Flag = NZInt(ExecSQLScalar("SELECT TOP 1 Flag FROM tblKBTempSubscriptions WHERE TempID = " & TempID _
                                                                  & " AND ScopeID = " & SQLQuotes(ScopeID, DBType.DBStringN) _
                                                                  & " AND ScopeType = " & SQLQuotes(ScopeType, DBType.DBStringN)), 0)

@@ -13,10 +13,10 @@ Partial Module modKBCore
   ''' no row is found the outputs are left unchanged and a message is appended to ErrMsg.
   ''' </summary>
   Private Function _GetNuggetVersion(ByVal InfoID As Integer, ByVal Version As String, _
-                                        ByRef Status As String, ByRef CreatedBy As Integer, _
-                                        ByRef CreatedOn As Date, ByRef PostedBy As Integer, _
-                                        ByRef PostedOn As Date, _
-                                        ByRef EffectiveDateFrom As Date, ByRef EffectiveDateTo As Date, _
+                                        Optional ByRef Status As String = "", Optional ByRef CreatedBy As Integer = 0, _
+                                        Optional ByRef CreatedOn As Date = Nothing, Optional ByRef PostedBy As Integer = 0, _
+                                        Optional ByRef PostedOn As Date = Nothing, _
+                                        Optional ByRef EffectiveDateFrom As Date = Nothing, Optional ByRef EffectiveDateTo As Date = Nothing, _
                                         Optional ByRef ErrMsg As String = "") As Boolean
     Dim strSQL As String
     Dim dt As DataTable = Nothing

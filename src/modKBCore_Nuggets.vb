@@ -444,7 +444,7 @@ Stage_Design:
     ''' Any slot row for this InfoID and Version with a positive CheckedOutBy counts as a checkout.
     ''' A NULL value reads as 0, which means not checked out.
     ''' </summary>
-    Private Function IsCheckedOut(ByVal InfoID As Integer, ByVal Version As String, ByRef CheckedOutBy As Integer) As Boolean
+    Private Function IsCheckedOut(ByVal InfoID As Integer, ByVal Version As String, Optional ByRef CheckedOutBy As Integer = 0) As Boolean
         Dim SQLStr As String
         SQLStr = "SELECT TOP 1 CheckedOutBy FROM tblKBTempNuggets WHERE InfoID = " & InfoID & " AND Version = " & SQLQuotes(Version, DBType.DBStringN)
         CheckedOutBy = NZInt(ExecSQLScalar(SQLStr))

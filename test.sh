@@ -4,8 +4,7 @@
 cd "$(dirname "$0")" || exit 1
 trap 'scripts/services.sh stop >/dev/null 2>&1' EXIT
 if ! scripts/services.sh start fresh; then echo "0 passed, 0 failed"; exit 1; fi
-target=tests
-ls ./*.sln ./*.slnx >/dev/null 2>&1 && target=.
+target=tests/iKnowledgeBase.Tests/iKnowledgeBase.Tests.vbproj
 out=$(mktemp)
 dotnet test "$target" 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}

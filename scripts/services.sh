@@ -9,9 +9,10 @@ ROOT=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 SRC=$ROOT/src
 RUN=$SRC/App_Data/run
 PGBIN=/usr/lib/postgresql/15/bin
-PGPORT=55432
-FCGI=127.0.0.1:9000
-URL=http://127.0.0.1:8080/kb/iKB/KBHome.aspx
+PGPORT=${KB_PG_PORT:-55432}
+FCGI=127.0.0.1:${KB_FCGI_PORT:-9000}
+HTTP=${KB_HTTP_PORT:-8080}
+URL=http://127.0.0.1:$HTTP/kb/iKB/KBHome.aspx
 PSQL="env PGOPTIONS=-cclient_min_messages=warning $PGBIN/psql -X -q -h 127.0.0.1 -p $PGPORT -U postgres"
 
 services_build() {
@@ -27,6 +28,8 @@ services_dirs() {
     chmod 755 "$RUN"
     chown postgres:postgres "$RUN/db" && chmod 700 "$RUN/db"
     ln -sfn "$SRC" "$RUN/nginx/root/kb"   # nginx root: $document_root/kb/... is the file under src
+    # web.config's appSettings take this file's ConnStr, so the ports can be moved (KB_PG_PORT, KB_FCGI_PORT, KB_HTTP_PORT)
+    echo "<appSettings><add key=\"ConnStr\" value=\"Host=127.0.0.1;Port=$PGPORT;Database=ikb;Username=postgres\" /></appSettings>" >"$RUN/local.config"
 }
 
 services_db() {
@@ -84,7 +87,7 @@ http {
     uwsgi_temp_path $n/tmp/uwsgi;
     client_max_body_size 200m;
     server {
-        listen 127.0.0.1:8080;
+        listen 127.0.0.1:$HTTP;
         root $n/root;
         location /kb/ {
             include /etc/nginx/fastcgi_params;
@@ -99,7 +102,7 @@ EOF
     if [ -f "$n/nginx.pid" ] && kill -0 "$(cat "$n/nginx.pid")" 2>/dev/null; then
         nginx -e "$n/error.log" -c "$n/nginx.conf" -s reload
     else
-        echo "== nginx on 127.0.0.1:8080"
+        echo "== nginx on 127.0.0.1:$HTTP"
         nginx -e "$n/error.log" -c "$n/nginx.conf" || return 1
     fi
 }

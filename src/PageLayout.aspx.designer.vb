@@ -55,7 +55,7 @@ Partial Public Class PageLayout
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents tbcThumbnails As Global.ThumbnailCtrl
+    Protected WithEvents tbcThumbnails As Global.iKnowledgeBase.ThumbnailCtrl
 
     '''<summary>
     '''lblErrMsgs control.

@@ -12,7 +12,7 @@ Public Class ThumbnailCtrl
     Protected hfldCurView As New HtmlControls.HtmlInputHidden
     Protected hfldLinkInfoID As New HtmlControls.HtmlInputHidden
     Protected hfldLinkCatID As New HtmlControls.HtmlInputHidden
-    Protected litThumbnailHTML As New Web.UI.WebControls.Literal
+    Protected litThumbnailHTML As New System.Web.UI.WebControls.Literal
 
     <Category("View"), Bindable(True)> _
     Public Property LinkInfoID() As Integer

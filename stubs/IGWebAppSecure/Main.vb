@@ -77,12 +77,12 @@ Namespace IGWebAppSecure
             Return False
         End Function
 
-        Public Function JSPopupWindowCall(ByVal URL As String, ByVal WindowName As String, ByVal Width As Integer, ByVal Height As Integer, ByVal Resizable As Boolean, ByVal Scrollbars As Boolean, ByVal Status As Boolean, ByVal Center As Boolean) As String
+        Public Function JSPopupWindowCall(ByVal URL As String, ByVal WindowName As String, ByVal Width As Integer, ByVal Height As Integer, Optional ByVal Resizable As Boolean = True, Optional ByVal Scrollbars As Boolean = True, Optional ByVal Status As Boolean = True, Optional ByVal Center As Boolean = True) As String
             Dim strFeatures As String = "width=" & Width & ",height=" & Height & ",resizable=" & IIf(Resizable, "yes", "no") & ",scrollbars=" & IIf(Scrollbars, "yes", "no") & ",status=" & IIf(Status, "yes", "no")
             Return "window.open('" & Replace(URL, "'", "\'") & "','" & WindowName & "','" & strFeatures & "');"
         End Function
 
-        Public Function JSPopupWindowHTML(ByVal URL As String, ByVal WindowName As String, ByVal LinkText As String, ByVal Width As Integer, ByVal Height As Integer, ByVal Resizable As Boolean, ByVal Scrollbars As Boolean, ByVal Status As Boolean, ByVal Center As Boolean, ByVal CssClass As String) As String
+        Public Function JSPopupWindowHTML(ByVal URL As String, ByVal WindowName As String, ByVal LinkText As String, ByVal Width As Integer, ByVal Height As Integer, Optional ByVal Resizable As Boolean = True, Optional ByVal Scrollbars As Boolean = True, Optional ByVal Status As Boolean = True, Optional ByVal Center As Boolean = True, Optional ByVal CssClass As String = "") As String
             Return "<a href=""#"" class=""" & CssClass & """ onclick=""" & HttpUtility.HtmlAttributeEncode(JSPopupWindowCall(URL, WindowName, Width, Height, Resizable, Scrollbars, Status, Center)) & "return false;"">" & LinkText & "</a>"
         End Function
 

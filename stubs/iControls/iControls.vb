@@ -1,3 +1,52 @@
-' Stand-in for the iControls web controls: plain WebControls that render working HTML and post back.
+' Stand-ins for the iControls web controls: plain WebControls that render working HTML and post back.
+Imports CMSDLL.DatabaseLayer
+
 Namespace iControls
+
+    ''' <summary>A drop-down list that fills itself with the rows of SQLString (value, text) through ConnectionString on Populate.</summary>
+    Public Class iDropDownList
+        Inherits DropDownList
+
+        Public Property SQLString As String
+        Public Property ConnectionString As String
+
+        Public Sub Populate()
+            Dim dt As DataTable = Nothing
+            Items.Clear()
+            If SQLFillTable(ConnectionString, SQLString, dt, 120) <= 0 Then Exit Sub
+            For Each rw As DataRow In dt.Rows
+                Items.Add(New ListItem(CStr(rw(If(dt.Columns.Count > 1, 1, 0))), CStr(rw(0))))
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>A link button that asks for confirmation on the client before it posts back.</summary>
+    Public Class ConfirmationLinkButton
+        Inherits LinkButton
+
+        Public Property ConfirmationMessage As String
+
+        Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+            MyBase.OnPreRender(e)
+            If Not String.IsNullOrEmpty(ConfirmationMessage) Then OnClientClick = "if (!confirm('" & HttpUtility.JavaScriptStringEncode(ConfirmationMessage) & "')) return false;"
+        End Sub
+    End Class
+
+    ''' <summary>A button that asks for confirmation (when ShowMessage is set) and can be clicked only once.</summary>
+    Public Class SingleClickConfirmationButton
+        Inherits Button
+
+        Public Property ShowMessage As String
+
+        Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+            MyBase.OnPreRender(e)
+            If Not String.IsNullOrEmpty(ShowMessage) Then OnClientClick = "if (!confirm('" & HttpUtility.JavaScriptStringEncode(ShowMessage) & "')) return false;"
+        End Sub
+    End Class
+
+    ''' <summary>Keeps the page's scroll position across postbacks (skeleton: owner fills in).</summary>
+    Public Class ScrollMem
+        Inherits WebControl
+    End Class
+
 End Namespace

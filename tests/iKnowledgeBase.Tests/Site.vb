@@ -7,7 +7,7 @@ Imports Npgsql
 ''' The running application as test.sh starts it (ports from KB_HTTP_PORT and KB_PG_PORT): pages over HTTP
 ''' as a browser posts them, with the login in the KBLoginID cookie, and the database for set-up and checks.
 ''' </summary>
-Public Class Site
+Partial Public Class Site
     Public Shared ReadOnly BaseUrl As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("KB_HTTP_PORT"), "8080") & "/kb/"
     Public Shared ReadOnly ConnStr As String = "Host=127.0.0.1;Port=" & If(Environment.GetEnvironmentVariable("KB_PG_PORT"), "55432") & ";Database=ikb;Username=postgres"
 

@@ -1,0 +1,125 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+
+''' <summary>The setup pages (issue 10): category settings, dependencies, templates for other modules, file paths.</summary>
+Public Class SetupTests
+
+    Private Shared Function Unique(ByVal Prefix As String) As String
+        Return Prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
+    End Function
+
+    Private Shared Function Fields(ParamArray KeyValues() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i As Integer = 0 To KeyValues.Length - 1 Step 2
+            d(KeyValues(i)) = KeyValues(i + 1)
+        Next
+        Return d
+    End Function
+
+    ''' <summary>The name of the text box in the grid row whose first cell is Key.</summary>
+    Private Shared Function RowBox(ByVal Html As String, ByVal Key As String) As String
+        Return Regex.Match(Html, "<td>" & Key & "</td>.*?<input type=""text"" name=""([^""]+)""", RegexOptions.Singleline).Groups(1).Value
+    End Function
+
+    Private Shared Function NewCategory(ByVal Name As String) As Integer
+        Return CInt(Site.Db("INSERT INTO tblKBCategories (Name, Target) VALUES (@p0, '{Everyone}') RETURNING CategoryID", Name))
+    End Function
+
+    Private Shared Function Setting(ByVal Cat As String, ByVal Key As String) As Object
+        Return Site.Db("SELECT Description FROM tblKBLookup WHERE LookupCat = @p0 AND LookupKey = @p1", Cat, Key)
+    End Function
+
+    <Fact>
+    Public Sub CategorySettingIsAddedUpdatedAndItsCategoryListed()
+        Dim name As String = Unique("h10cat")
+        Dim catA As Integer = NewCategory(name & "A"), catB As Integer = NewCategory(name & "B")
+        Dim web As New Site(1)
+        web.Get("iKB/KBSetupCategories.aspx")
+        web.PostBack(Fields("txtNewDefCatName", name, "txtNewCatID", CStr(catA), "btnAdd", "Add"))
+        Assert.Contains("<td>" & name & "</td><td>" & catA & "</td><td>" & name & "A</td>", web.LastHtml)
+        web.PostBack(Fields(RowBox(web.LastHtml, name), CStr(catB), "btnUpdate", "Update"))
+        Assert.Contains("<td>" & name & "</td><td>" & catB & "</td><td>" & name & "B</td>", web.LastHtml)
+        Assert.Equal(CStr(catB), Setting("NuggetCatSetting", name))
+        ' The category list shows the first 10 until 200 are asked for.
+        web.PostBack(Fields("ddlShowAmt", "200"), "ddlShowAmt")
+        Assert.Contains("<td>" & catB & "</td><td>" & name & "B</td>", web.LastHtml.Substring(web.LastHtml.IndexOf("id=""dgCats""")))
+    End Sub
+
+    <Fact>
+    Public Sub BlankSettingNameIsStoredAsAnEmptyKeyOnceAndANonNumericIDIsIgnored()
+        Try
+            Dim web As New Site(1)
+            web.Get("iKB/KBSetupCategories.aspx")
+            web.PostBack(Fields("txtNewDefCatName", "", "txtNewCatID", "3", "btnAdd", "Add"))
+            Assert.Contains("<td>&nbsp;</td><td>3</td><td>Uncategorised</td>", web.LastHtml)
+            ' A second blank name is refused by the key; the page stays up.
+            web.PostBack(Fields("txtNewDefCatName", "", "txtNewCatID", "6", "btnAdd", "Add"))
+            Assert.Contains("id=""dgDefCats""", web.LastHtml)
+            Assert.Equal("3", Setting("NuggetCatSetting", ""))
+            web.PostBack(Fields(RowBox(web.LastHtml, "&nbsp;"), "six", "btnUpdate", "Update"))
+            Assert.Equal("3", Setting("NuggetCatSetting", ""))
+        Finally
+            Site.Db("DELETE FROM tblKBLookup WHERE LookupCat = 'NuggetCatSetting' AND LookupKey = ''")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TemplateIsAddedUpdatedAndFolioFilesListed()
+        Dim name As String = Unique("h10tpl")
+        Dim infoID As Integer = CInt(Site.Db("INSERT INTO tblKBNuggets (Title) VALUES (@p0) RETURNING InfoID", name))
+        Dim fileID As Integer = CInt(Site.Db("INSERT INTO tblKBUploadFiles (FileName, FilePath, FileStatus, FileInfo) VALUES ('a.txt', @p0, 1, '3 B') RETURNING FileID", "/x/" & name & "/a.txt"))
+        Site.Db("INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID) VALUES (@p0, 'v1.00.00', @p1)", infoID, fileID)
+        Dim web As New Site(1)
+        web.Get("iKB/KBSetupExtModTemplates.aspx")
+        web.PostBack(Fields("txtNewTemplateName", name, "txtNewInfoID", "1", "btnAdd", "Add"))
+        Assert.Contains("<td>" & name & "</td><td>1</td>", web.LastHtml)
+        web.PostBack(Fields(RowBox(web.LastHtml, name), CStr(infoID), "btnUpdate", "Update"))
+        Assert.Contains("<td>" & name & "</td><td>" & infoID & "</td>", web.LastHtml)
+        Assert.Equal(CStr(infoID), Setting("NuggetTemplate", name))
+        web.PostBack(Fields("ddlShowAmt", "200"), "ddlShowAmt")
+        Assert.Contains("<td>" & infoID & "</td><td>" & name & "</td><td>&nbsp;<LI>a.txt -> /x/" & name & "/a.txt -> 1 -> 3 B</td>", web.LastHtml)
+    End Sub
+
+    <Fact>
+    Public Sub ResyncPicksUpAChangedFolderAndAMissingTempFolderShowsTheDefault()
+        Dim root As String = CStr(Setting("Directories", "KB_FileRootDir")), temp As String = CStr(Setting("Directories", "KB_FileTempDir"))
+        Dim moved As String = root & "./"   ' the same folder under another name, so other tests' files stay put
+        Dim web As New Site(1)
+        web.Get("iKB/KBSetupDependencies.aspx")
+        Try
+            Site.Db("UPDATE tblKBLookup SET Description = @p0 WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileRootDir'", moved)
+            Site.Db("UPDATE tblKBLookup SET Description = @p0 WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileTempDir'", temp & Unique("missing") & "/")
+            web.Get("iKB/KBSetupDependencies.aspx")
+            Assert.Contains("<td id=""tdRoot"">" & moved & " <SPAN class='warning'>(Currently " & root & ") ReSync!</SPAN></td>", web.LastHtml)
+            Assert.Contains("<td id=""tdTemp"">C:\Log<SPAN class='warning'> MISSING (DEFAULT)</SPAN> <SPAN class='warning'>(Currently " & temp & ") ReSync!</SPAN></td>", web.LastHtml)
+            Site.Db("UPDATE tblKBLookup SET Description = @p0 WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileTempDir'", temp)
+            web.PostBack(Fields("btnResync", "ReSync"))
+            Assert.Contains("<td id=""tdRoot"">" & moved & "</td>", web.LastHtml)
+            Assert.Contains("<td id=""tdTemp"">" & temp & "</td>", web.LastHtml)
+        Finally
+            Site.Db("UPDATE tblKBLookup SET Description = @p0 WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileRootDir'", root)
+            Site.Db("UPDATE tblKBLookup SET Description = @p0 WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileTempDir'", temp)
+            web.PostBack(Fields("btnResync", "ReSync"))
+        End Try
+        Assert.Contains("<td id=""tdRoot"">" & root & "</td>", web.LastHtml)
+    End Sub
+
+    <Fact>
+    Public Sub PathSwapPointsStoredPathsAtTheMovedFiles()
+        Dim name As String = Unique("h10swap")
+        Dim root As String = CStr(Setting("Directories", "KB_FileRootDir"))
+        Dim newPath As String = Path.Combine(root, name & "new", "a.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(newPath))
+        File.WriteAllText(newPath, "moved " & name)
+        Dim fileID As Integer = CInt(Site.Db("INSERT INTO tblKBUploadFiles (FileName, FilePath) VALUES ('a.txt', @p0) RETURNING FileID", Path.Combine(root, name & "old", "a.txt")))
+        Dim web As New Site(1)
+        web.Get("iKB/KBSetupFilePaths.aspx")
+        Assert.Contains("<span id=""spnStore"">" & root & "</span>", web.LastHtml)
+        web.PostBack(Fields("txtPathPattern", name & "old", "txtReplacePathPattern", name & "new", "btnSwapPattern", "Swap"))
+        Assert.Contains("id=""dgUploadList""", web.LastHtml)
+        Dim stored As String = CStr(Site.Db("SELECT FilePath FROM tblKBUploadFiles WHERE FileID = @p0", fileID))
+        Assert.Equal(newPath, stored)
+        Assert.True(File.Exists(stored))
+    End Sub
+
+End Class

@@ -40,6 +40,7 @@ Partial Class KBHomeList
             'Set view defaults
             ViewState("OrderBy") = 1
             ViewState("OrderDir") = " ASC"
+            ViewState("OrigVerHdrCaption") = dgList.Columns(iColVer).HeaderText
 
             'Set lhs link and title
             If LoadBookmarkQS() Then
@@ -326,8 +327,8 @@ Partial Class KBHomeList
         If Not IsNuggetAdmin() Then
             ViewState("strFrom") &= " INNER JOIN (SELECT DISTINCT InfoID " &
                                        "FROM tblKBNuggetSecurity " &
-                                       "WHERE Permission IN (" & SecLvl.Individual & "," &
-                                                                 PermType.Read &
+                                       "WHERE Permission IN (" & KBAPI.SecPermission.Edit & "," &
+                                                                 KBAPI.SecPermission.View &
                                                             ") AND " & HttpContext.Current.Session("RecipientString") &
                                            ") tkbns ON tkbtn.InfoID = tkbns.InfoID"
         End If
@@ -381,8 +382,8 @@ Partial Class KBHomeList
         If Not IsNuggetAdmin() Then
             ViewState("strFrom") &= " INNER JOIN (SELECT DISTINCT InfoID " &
                                        "FROM tblKBNuggetSecurity " &
-                                       "WHERE Permission IN (" & SecLvl.Individual & "," &
-                                                                 PermType.Read &
+                                       "WHERE Permission IN (" & KBAPI.SecPermission.Edit & "," &
+                                                                 KBAPI.SecPermission.View &
                                                             ") AND " & HttpContext.Current.Session("RecipientString") &
                                                         ") tkbns ON tkbtn.InfoID = tkbns.InfoID"
         End If
@@ -438,8 +439,8 @@ Partial Class KBHomeList
         If Not IsNuggetAdmin() Then
             ViewState("strFrom") &= " INNER JOIN (SELECT DISTINCT InfoID " &
                                        "FROM tblKBNuggetSecurity " &
-                                       "WHERE Permission IN (" & SecLvl.Individual & "," &
-                                                                 PermType.Read &
+                                       "WHERE Permission IN (" & KBAPI.SecPermission.Edit & "," &
+                                                                 KBAPI.SecPermission.View &
                                                             ") AND " & HttpContext.Current.Session("RecipientString") &
                                                         ") tkbns ON tkbtn.InfoID = tkbns.InfoID"
         End If
@@ -484,8 +485,8 @@ Partial Class KBHomeList
             ViewState("strFrom") = "tblKBNuggets tkbtn " &
                                     "INNER JOIN (SELECT DISTINCT InfoID " &
                                                     "FROM tblKBNuggetSecurity " &
-                                                    "WHERE Permission IN (" & SecLvl.Individual & "," &
-                                                                              PermType.Read &
+                                                    "WHERE Permission IN (" & KBAPI.SecPermission.Edit & "," &
+                                                                              KBAPI.SecPermission.View &
                                                                          ") AND " & HttpContext.Current.Session("RecipientString") &
                                                  ") tkbns ON tkbtn.InfoID = tkbns.InfoID " &
                                     "INNER JOIN tblKBNuggetCategory tkbnc " &

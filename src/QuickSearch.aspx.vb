@@ -55,7 +55,7 @@ Public Class QuickSearch
         iUserSearchID = 0
 
         sError = ""
-        iUserSearchID = GlobalSearch.GSSearch.Search(modData.ConnStr, txtSearch.Text, "tblKBUserSearch", "tblKBUserSearchResult", "tblKBLookup", "NuggetSearch2", "InfoID, Version", sError, GlobalSearch.GSSearch.MatchType.EntireName, Nothing)
+        iUserSearchID = GSSearch.Search(txtSearch.Text, "tblKBUserSearch", "tblKBUserSearchResult", "tblKBLookup", "NuggetSearch2", "InfoID, Version", sError)
         If iUserSearchID = 0 Then
             RegisterClientScriptBlock("FailSearch", "<script>alert('" & System.Web.HttpUtility.JavaScriptStringEncode(sError) & "');</script>")
         Else

@@ -96,7 +96,7 @@ Public Class SearchBasic
         Dim cookie As HttpCookie
 
         If Save Then
-            cookie = Request.Cookies("iKnowledgeBase" & GetCurrentLoginID())
+            cookie = Request.Cookies("iContact" & GetCurrentLoginID())
             If cookie Is Nothing Then cookie = New HttpCookie("iContact" & GetCurrentLoginID())
 
             cookie.Values.Item(ViewState("CID") & "dd1") = ddlSearch1.SelectedValue

@@ -81,8 +81,8 @@ Public Class SearchResult
             ' The Target column in the session recipient filter is rewritten case-insensitively
             ' for each alias, NS1 for read and NS2 for write.
             .strExtJoin =
-                " LEFT OUTER JOIN tblKBNuggetSecurity NS1 ON OA.InfoID = NS1.InfoID AND NS1.Permission = " & KBData.eKBNuggetPermType.PtypRead & " AND " & Replace(Session("recipientstring"), "Target", "NS1.Target", , , CompareMethod.Text) &
-                " LEFT OUTER JOIN tblKBNuggetSecurity NS2 ON OA.InfoID = NS2.InfoID AND NS2.Permission = " & KBData.eKBNuggetPermType.PtypWrite & " AND " & Replace(Session("recipientstring"), "Target", "NS2.Target", , , CompareMethod.Text)
+                " LEFT OUTER JOIN tblKBNuggetSecurity NS1 ON OA.InfoID = NS1.InfoID AND NS1.Permission = " & KBAPI.SecPermission.View & " AND " & Replace(Session("recipientstring"), "Target", "NS1.Target", , , CompareMethod.Text) &
+                " LEFT OUTER JOIN tblKBNuggetSecurity NS2 ON OA.InfoID = NS2.InfoID AND NS2.Permission = " & KBAPI.SecPermission.Edit & " AND " & Replace(Session("recipientstring"), "Target", "NS2.Target", , , CompareMethod.Text)
             .strExtOrderBy = Split(ViewState("strOrderBy"), "|")(1) & ViewState("strOrderDir")
 
             .GenGrid(PagingOpt)

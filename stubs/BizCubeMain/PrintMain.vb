@@ -11,6 +11,23 @@ Namespace BizCubeMain
             Return HTML.Replace("{InfoID}", InfoID).Replace("{Version}", Version)
         End Function
 
+        ''' <summary>
+        ''' The report ReportID over the rows of quick search CSID (tblKBUserSearchResult): an HTML table of
+        ''' the folios found, best match first. Empty when ReportID is empty.
+        ''' </summary>
+        Public Shared Function RequestGenReport(ByVal ReportID As String, ByVal ConnStr As String, ByVal CSID As String) As String
+            If String.IsNullOrEmpty(ReportID) Then Return ""
+            Dim dt As DataTable = Nothing
+            CMSDLL.DatabaseLayer.SQLFillTable(ConnStr, "SELECT r.InfoID, r.Version, n.Title, r.PercentMatch FROM tblKBUserSearchResult r INNER JOIN tblKBNuggets n ON n.InfoID = r.InfoID WHERE r.SearchID = " & CInt(Val(CSID)) & " ORDER BY r.PercentMatch DESC, r.InfoID", dt, 240)
+            Dim sb As New Text.StringBuilder("<html><body><h2>" & HttpUtility.HtmlEncode(ReportID) & "</h2><table border=""1""><tr><th>InfoID</th><th>Version</th><th>Title</th><th>Match</th></tr>")
+            If dt IsNot Nothing Then
+                For Each rw As DataRow In dt.Rows
+                    sb.Append("<tr><td>" & rw("InfoID") & "</td><td>" & HttpUtility.HtmlEncode(rw("Version").ToString()) & "</td><td>" & HttpUtility.HtmlEncode(rw("Title").ToString()) & "</td><td>" & rw("PercentMatch") & "</td></tr>")
+                Next
+            End If
+            Return sb.Append("</table></body></html>").ToString()
+        End Function
+
     End Class
 
 End Namespace

@@ -90,6 +90,25 @@ Namespace IGWebAppSecure
             If HttpContext.Current.Request.UrlReferrer IsNot Nothing Then ViewState("Referrer") = HttpContext.Current.Request.UrlReferrer.ToString()
         End Sub
 
+        Public Enum SearchBy
+            SearchByName = 0
+        End Enum
+
+        Public Enum WildCardLoc
+            wcBoth = 0
+        End Enum
+
+        ''' <summary>
+        ''' The IDs of the logins whose display name contains Text (wcBoth), joined by Separator;
+        ''' NULL when none match, so the list can stand in an SQL IN ( ).
+        ''' </summary>
+        Public Function GetLoginIDs(ByVal Text As String, ByVal By As SearchBy, ByVal Separator As String, ByVal WildCard As WildCardLoc) As String
+            Dim dt As New DataTable
+            SQLFillTable(ConnStr, "SELECT LoginID FROM vwKBSecLogins WHERE DispName LIKE '%" & Replace(Trim(Text), "'", "''") & "%' ORDER BY LoginID", dt, 60)
+            If dt.Rows.Count = 0 Then Return "NULL"
+            Return String.Join(Separator, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("LoginID"))))
+        End Function
+
     End Module
 
     ''' <summary>

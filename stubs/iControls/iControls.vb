@@ -44,9 +44,16 @@ Namespace iControls
         End Sub
     End Class
 
-    ''' <summary>Keeps the page's scroll position across postbacks (skeleton: owner fills in).</summary>
+    ''' <summary>Keeps the page's scroll position across postbacks: a hidden field that scrolling writes and the next load reads back.</summary>
     Public Class ScrollMem
         Inherits WebControl
+
+        Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+            writer.Write("<input type=""hidden"" id=""" & ClientID & """ name=""" & UniqueID & """ value=""" & HttpUtility.HtmlAttributeEncode(Page.Request.Form(UniqueID)) & """ />")
+            writer.Write("<script type=""text/javascript"">(function(){var f=document.getElementById('" & ClientID & "');" &
+                         "window.addEventListener('load',function(){var y=parseInt(f.value,10);if(y>0)window.scrollTo(0,y);});" &
+                         "window.addEventListener('scroll',function(){f.value=window.pageYOffset;});})();</script>")
+        End Sub
     End Class
 
 End Namespace

@@ -10,7 +10,7 @@ Partial Public Class Search
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frmTop As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frmTop As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''frmBottom control.
@@ -19,7 +19,7 @@ Partial Public Class Search
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frmBottom As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frmBottom As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''ifrmtop control.

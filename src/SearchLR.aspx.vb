@@ -3,9 +3,9 @@ Public Class SearchLR
 
     Protected WithEvents hSearchResult As System.Web.UI.HtmlControls.HtmlInputHidden
     Protected WithEvents litIndexPagePath As System.Web.UI.WebControls.Literal
-    Protected WithEvents frmTop As System.Web.UI.HtmlControls.HtmlIframe
-    Protected WithEvents frmBottom1 As System.Web.UI.HtmlControls.HtmlIframe
-    Protected WithEvents frmBottom As System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frmTop As System.Web.UI.HtmlControls.HtmlGenericControl
+    Protected WithEvents frmBottom1 As System.Web.UI.HtmlControls.HtmlGenericControl
+    Protected WithEvents frmBottom As System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents ifrmtop As System.Web.UI.HtmlControls.HtmlGenericControl
 
 #Region " Web Form Designer Generated Code "

@@ -17,7 +17,7 @@ Public Class SearchResultCustomReportID
 
         ' An empty result leaves the page's own markup in place. Len of Nothing is 0.
         If Len(strReportHTML) > 0 AndAlso strReportHTML IsNot Nothing Then
-            Response.Clear() : Response.Write(strReportHTML)
+            Response.Clear() : Response.Write(strReportHTML) : Response.End()
         End If
 
     End Sub

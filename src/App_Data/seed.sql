@@ -37,7 +37,7 @@ INSERT INTO tblKBLookup (LookupCat, LookupKey, Description, DispOrder, SortOrder
   ('NuggetSearch2', 'Summary', 'vwKBNuggetsV|Summary', 20, 0),
   ('NuggetSearch2', 'FieldData', 'tblKBNuggetData|FieldData', 15, 0),
   ('KBConfig', 'RedirectCategory1', 'Policies', 0, 0),
-  ('KBConfig', 'IndexPagePath', '/iKB/Search/QuickResult.aspx', 0, 0),
+  ('KBConfig', 'IndexPagePath', '/iKB/Search/QuickResult.aspx?ipp=0', 0, 0),
   ('FieldDataType', '1', 'Date', 0, 1),
   ('FieldDataType', '2', 'Numeric', 0, 2),
   ('FieldDataType', '3', 'Currency', 0, 3),

@@ -12,8 +12,9 @@
   </div></td>
   <td style="vertical-align:top">
     <iframe id="frmBottom1" runat="server" visible="false"></iframe>
-    <iframe id="frmBottom" name="SearchResult" runat="server" onload="writetosearch()" style="width:100%;height:700px;border:0"></iframe>
+    <iframe id="frmBottom" name="SearchResult" runat="server" style="width:100%;height:700px;border:0"></iframe>
   </td>
 </tr></table>
+<script type="text/javascript">document.getElementById("frmBottom").onload = function () { try { writetosearch(); } catch (e) { } };</script>
 </body>
 </html>

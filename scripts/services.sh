@@ -89,6 +89,9 @@ http {
     server {
         listen 127.0.0.1:$HTTP;
         root $n/root;
+        # Permalinks: /kb/KB/<iid>/<version> opens that version, /kb/KB/<iid>/<version>/<file> serves the file
+        rewrite ^/kb/KB/(\d+)/([^/]+)/?\$ /kb/iKB/InfoNugget/NuggetView.aspx?iid=\$1&vn=\$2 redirect;
+        rewrite ^/kb/KB/(\d+)/([^/]+)/(.+)\$ /kb/iKB/InfoNugget/ExtFunc/FileAccess.aspx?iid=\$1&vn=\$2&fn=\$3 last;
         location /kb/ {
             include /etc/nginx/fastcgi_params;
             fastcgi_param PATH_INFO "";

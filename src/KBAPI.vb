@@ -138,6 +138,8 @@ Public Module KBAPI
         NewVersion = 1
         Edit = 2
         Auto = 3
+        CheckOut_with_initial_Ver_no = Edit
+        CheckOutLast_and_specify_a_new_Ver_no = NewVersion
     End Enum
 
     ''' <summary>

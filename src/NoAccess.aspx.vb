@@ -24,13 +24,13 @@ Public Class NoAccess
         If Not IsPostBack Then
             'check the permission passed
             Select Case Request.QueryString("per")
-                Case Is = PermissionRecord.PermissionType.ReadOnly
+                Case Is = SecPermission.View
                     lblPermission.Text = "View"
-                Case Is = PermissionRecord.PermissionType.Edit
+                Case Is = SecPermission.Edit
                     lblPermission.Text = "Edit"
-                Case Is = PermissionRecord.PermissionType.EditApproval
+                Case Is = SecPermission.EditApproval
                     lblPermission.Text = "Edit Approval"
-                Case Is = PermissionRecord.PermissionType.Security
+                Case Is = SecPermission.SecurityAll
                     lblPermission.Text = "Security"
                 ' Any other value leaves lblPermission with its markup text.
                 Case Else
@@ -38,7 +38,7 @@ Public Class NoAccess
             ' Query string values are HTML-encoded before going into Label.Text, which renders its
             ' text as-is, so markup in the address is not emitted into the page.
             lblInfoID.Text = Server.HtmlEncode(Request.QueryString("iid"))
-            lblVersion.Text = Server.HtmlEncode(Request.QueryString("ver"))
+            lblVersion.Text = Server.HtmlEncode(Request.QueryString("vn"))
 
         End If
     End Sub

@@ -558,7 +558,7 @@ Public Class NuggetDetails
 
     Private Sub LoadIndividualSubscriptions()
         Dim Dt As DataTable = Nothing
-        If GetSubscriptions(NZInt(Request.QueryString("iid"), 0), KBAPI.SubscriptionType.IndiID, Dt, "") <> -1 Then
+        If GetSubscriptions(NZInt(Request.QueryString("iid"), 0), KBAPI.SubscriptionType.Individual, Dt, "") <> -1 Then
             dgIndivSubscriptions.DataSource = Dt
             dgIndivSubscriptions.DataKeyField = "ScopeID"
             dgIndivSubscriptions.DataBind()

@@ -40,7 +40,7 @@ Public Class NuggetView
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim dtfi As New Globalization.DateTimeFormatInfo
+        Dim dtfi As New System.Globalization.DateTimeFormatInfo
         dtfi.DateSeparator = " "
         dtfi.ShortDatePattern = "d MM yyyy"
 
@@ -316,10 +316,10 @@ Public Class NuggetView
                 Dim SendCC As String = ""
                 Dim iRetCode As Short
 
-                SendMailInit2("", "", "", 0, SendCC, "", False, "", 1)
+                iContact.iContact.SendMailInit2("", "", "", 0, SendCC, "", False, "", 1)
 
                 For i = 0 To dt.Rows.Count - 1
-                    iRetCode = iRetCode + CreateReminderToLoginID(NZStr(dt.Rows(i)("ApprovalBy"), ""), iContactPickerTextBox.PickerType.Email, "Request for Approval: " & FldTitle, MsgBody, "Email", Nothing, Format(Now(), "dd MMM yyyy HH:mm"), SendCC, Nothing, Nothing, Nothing, Nothing, "Default", "")
+                    iRetCode = iRetCode + iContact.iContact.CreateReminderToLoginID(NZStr(dt.Rows(i)("ApprovalBy"), ""), iContactPickerTextBox.PickerType.Email, "Request for Approval: " & FldTitle, MsgBody, "Email", Nothing, Format(Now(), "dd MMM yyyy HH:mm"), SendCC, Nothing, Nothing, Nothing, Nothing, "Default", "")
                 Next
 
                 If iRetCode > 0 Then

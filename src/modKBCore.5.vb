@@ -272,7 +272,7 @@ Partial Module modKBCore
     End Function
 
     Friend Function NotifyOfApproval(InfoID As Integer, VerNo As String, ApprovalBy As Integer, Approved As Boolean,
-                                     Comments As String, ByRef ErrMsg As String) As Boolean
+                                     Comments As String, Optional ByRef ErrMsg As String = "") As Boolean
         NotifyOfApproval = False
         Dim sNuggetName As String = String.Empty
         Dim iRcp As Integer, dtApp As DataTable

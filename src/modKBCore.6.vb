@@ -27,7 +27,7 @@ Partial Module modKBCore
     ''' the approval-list reminders decide the result: True needs at least one of them to be
     ''' created.
     ''' </summary>
-    Friend Function NotifyOfLive(ByVal InfoID As Integer, ByVal VerNo As String, ByVal ApprovalBy As Integer, ByRef ErrMsg As String) As Boolean
+    Friend Function NotifyOfLive(ByVal InfoID As Integer, ByVal VerNo As String, ByVal ApprovalBy As Integer, Optional ByRef ErrMsg As String = "") As Boolean
         NotifyOfLive = False
         Dim dt As DataTable
         Dim Subject As String, FolioLink As String

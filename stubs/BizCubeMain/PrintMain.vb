@@ -3,6 +3,21 @@ Namespace BizCubeMain
 
     Public Class PrintMain
 
+        Private Shared ReadOnly PrintJobs As New List(Of String)
+
+        ''' <summary>Queues a print job for the page at URLPath (under the application); returns its id.</summary>
+        Public Shared Function RequestPrintHTML(ByVal URLPath As String, ByVal Opt1 As Integer, ByVal Opt2 As Boolean, ByVal Opt3 As Integer, ByVal Opt4 As Boolean, ByRef ErrMsg As String) As Integer
+            SyncLock PrintJobs
+                PrintJobs.Add(URLPath)
+                Return PrintJobs.Count
+            End SyncLock
+        End Function
+
+        ''' <summary>Opens the job's page, the printable HTML, in the current response.</summary>
+        Public Shared Sub FetchPrintJob(ByVal ReqID As Integer, ByVal Opt1 As Boolean, ByVal Width As Integer, ByVal Height As Integer, ByVal Opt2 As String, ByVal Opt3 As String)
+            HttpContext.Current.Response.Redirect(HttpContext.Current.Request.ApplicationPath & PrintJobs(ReqID - 1))
+        End Sub
+
         ''' <summary>
         ''' Keyword parsing of a folio's HTML: {InfoID} and {Version} become the folio's values.
         ''' </summary>

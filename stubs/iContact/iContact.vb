@@ -46,6 +46,10 @@ Namespace iContact
             msg.Body = Body
             msg.IsBodyHtml = True
             Dim client As New SmtpClient()
+            ' Mono's SmtpClient takes only the host and sender from mailSettings: the delivery method and folder are set here.
+            Dim cfg As System.Net.Configuration.SmtpSection = ConfigurationManager.GetSection("system.net/mailSettings/smtp")
+            client.DeliveryMethod = cfg.DeliveryMethod
+            client.PickupDirectoryLocation = cfg.SpecifiedPickupDirectory.PickupDirectoryLocation
             If client.PickupDirectoryLocation IsNot Nothing AndAlso client.PickupDirectoryLocation.StartsWith("~") Then
                 client.PickupDirectoryLocation = Web.Hosting.HostingEnvironment.MapPath(client.PickupDirectoryLocation)
                 IO.Directory.CreateDirectory(client.PickupDirectoryLocation)

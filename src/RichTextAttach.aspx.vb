@@ -211,11 +211,11 @@ Public Class RichTextAttach
 
         'Save the file
         If FileID > 0 Then
-            FileID = edtFunction.SaveOverNuggetEditorHTML(rtTmpEncode, InfoID, Version, FileID, Nothing, Nothing, 2, Nothing, 0, lblErrMsgs.Text)
+            FileID = edtFunction.SaveOverNuggetEditorHTML(rtTmpEncode, InfoID, Version, FileID, Nothing, Nothing, 0, Nothing, 2, lblErrMsgs.Text)
             If FileID <= 0 Then modKBCore.ModuleLog("Err in SaveOverNuggetEditorHTML: " & lblErrMsgs.Text, modLogging.SeverityLvl.ErrorNotify)
         Else
             'this only affects info_nuggets
-            FileID = edtFunction.SaveNuggetEditorHTML(rtTmpEncode, InfoID, Version, Nothing, Nothing, 2, Nothing, 0, lblErrMsgs.Text)
+            FileID = edtFunction.SaveNuggetEditorHTML(rtTmpEncode, InfoID, Version, Nothing, Nothing, 0, Nothing, 2, lblErrMsgs.Text)
             If FileID <= 0 Then modKBCore.ModuleLog("Err in SaveNuggetEditorHTML: " & lblErrMsgs.Text, modLogging.SeverityLvl.ErrorNotify)
         End If
         SaveFileID(FileID)

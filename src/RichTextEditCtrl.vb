@@ -209,7 +209,7 @@ Imports System.Web.UI.WebControls
 
         ' File type 2 is the not-fulltext-indexed type. Sort order is 0 and there is no long
         ' description.
-        iFileID = SaveNuggetEditorHTML(rte.Content, InfoID, CStr(ViewState("Version")), "", Filename, 2, Nothing, 0, ErrMsg)
+        iFileID = SaveNuggetEditorHTML(rte.Content, InfoID, CStr(ViewState("Version")), "", Filename, 0, Nothing, 2, ErrMsg)
         If iFileID > 0 Then ' Then set the KBFile record info
             ViewState("Filename") = Filename
             ViewState("FileID") = iFileID
@@ -228,7 +228,7 @@ Imports System.Web.UI.WebControls
         ' Requires an earlier LoadFile or SaveFileAsNew. Otherwise it returns False and leaves
         ' ErrMsg untouched.
         If iFileID > 0 Then
-            iFileID = SaveOverNuggetEditorHTML(rte.Content, InfoID, CStr(ViewState("Version")), iFileID, Nothing, Filename, 2, Nothing, 0, ErrMsg)
+            iFileID = SaveOverNuggetEditorHTML(rte.Content, InfoID, CStr(ViewState("Version")), iFileID, Nothing, Filename, 0, Nothing, 2, ErrMsg)
 
             If iFileID > 0 Then ' Then set the KBFile record info
                 ViewState("Filename") = Filename

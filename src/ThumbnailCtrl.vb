@@ -51,7 +51,7 @@ Public Class ThumbnailCtrl
     <Category("View"), Bindable(True)> _
     Property CurView() As KBAPI.ThumbnailCtrlView
         Get
-            If [Enum].Parse(GetType(KBAPI.ThumbnailCtrlView), NZInt(hfldCurView.Value, 0)) Is Nothing Then hfldCurView.Value = KBAPI.ThumbnailCtrlView.ThumbnailSearch
+            If [Enum].Parse(GetType(KBAPI.ThumbnailCtrlView), NZInt(hfldCurView.Value, 0)) Is Nothing Then hfldCurView.Value = KBAPI.ThumbnailCtrlView.MainSelection
             CurView = NZInt(hfldCurView.Value, 0)
         End Get
         Set(ByVal Value As KBAPI.ThumbnailCtrlView)
@@ -66,7 +66,7 @@ Public Class ThumbnailCtrl
             Return Attributes("EditorClientID")
         End Get
         Set(ByVal Value As String)
-            If Len(Attributes("EditorClientID")) < 1 Then Value = "edtRT"
+            If Len(Value) < 1 Then Value = "edtRT"
             Attributes("EditorClientID") = Value
         End Set
     End Property

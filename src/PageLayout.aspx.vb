@@ -109,7 +109,7 @@ Public Class PageLayout
         Dim sTemp As String = HttpUtility.HtmlDecode(edtRT.Html)
         Dim sHTML As String = HttpUtility.UrlDecode(sTemp)
 
-        iFileID = edtFunction.SaveTempNuggetEditorHTML(sHTML, iTempID, iFileID, Nothing, Nothing, 1, , , lblErrMsgs.Text)
+        iFileID = edtFunction.SaveTempNuggetEditorHTML(sHTML, iTempID, iFileID, Nothing, Nothing, 1, , 0, lblErrMsgs.Text)
 
         SetTempNuggetDefaultPage(iTempID, iFileID)
 

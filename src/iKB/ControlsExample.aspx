@@ -6,6 +6,20 @@
 <body>
 <form id="Form1" runat="server">
 <%-- issue 6: RichTextAttachFile, RichTextEditCtrl, ThumbnailViewer --%>
+<%@ Register Assembly="iKnowledgeBase" Namespace="iKnowledgeBase" TagPrefix="kb6" %>
+<%@ Register TagPrefix="kb6" TagName="ThumbnailViewer" Src="~/iKB/ThumbnailViewer.ascx" %>
+<script runat="server">
+    Sub Issue6_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        If Not IsPostBack Then rtaf.InfoID = Val(Request.QueryString("iid")) : rtec.LoadNugget(Val(Request.QueryString("iid")))
+    End Sub
+    Sub btnRtecSave_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If Not rtec.SaveFileOverwrite() Then rtec.SaveFileAsNew(txtRtecFile.Text)
+    End Sub
+</script>
+<p>RichTextAttachFile: <kb6:RichTextAttachFile ID="rtaf" runat="server" TemplateCategory="Templates" /></p>
+<p>RichTextEditCtrl: <kb6:RichTextEditCtrl ID="rtec" runat="server" ToolsFile="~/iKB/InfoNugget/KBEditorTools.xml" />
+File name <asp:TextBox ID="txtRtecFile" runat="server" /> <asp:Button ID="btnRtecSave" runat="server" Text="Save" OnClick="btnRtecSave_Click" /></p>
+<p>ThumbnailViewer: <kb6:ThumbnailViewer ID="tv" runat="server" /></p>
 
 <%-- issue 8: QuickAttachFile --%>
 

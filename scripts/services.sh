@@ -2,7 +2,7 @@
 # Starts and stops what the app runs on: PostgreSQL (127.0.0.1:55432), fastcgi-mono-server4
 # (tcp:127.0.0.1:9000) and nginx (127.0.0.1:8080). All run data lives in src/App_Data/run.
 # Usage: scripts/services.sh start [fresh] | stop   (or source it and call services_start / services_stop)
-#   fresh      drops and reloads the ikb database
+#   fresh      drops and reloads the ikb database and empties the stored files
 #   SKIP_BUILD=1 leaves out the dotnet build
 
 ROOT=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
@@ -45,6 +45,7 @@ services_db() {
             -o "-p $PGPORT -h 127.0.0.1 -k /tmp" start >/dev/null || return 1
     fi
     [ "$fresh" = fresh ] && $PSQL -d postgres -c "DROP DATABASE IF EXISTS ikb WITH (FORCE)"
+    [ "$fresh" = fresh ] && rm -rf "${RUN:?}"/files/* "${RUN:?}"/temp/*   # stored files are numbered by the database's FileIDs
     [ "$($PSQL -d postgres -tAc "SELECT 1 FROM pg_database WHERE datname = 'ikb'")" = 1 ] && return 0
     for sql in compat schema seed; do
         [ -f "$SRC/App_Data/$sql.sql" ] || { echo "warning: src/App_Data/$sql.sql missing; database ikb not created" >&2; return 0; }

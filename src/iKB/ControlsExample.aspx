@@ -16,7 +16,7 @@
         If Not rtec.SaveFileOverwrite() Then rtec.SaveFileAsNew(txtRtecFile.Text)
     End Sub
 </script>
-<p>RichTextAttachFile: <kb6:RichTextAttachFile ID="rtaf" runat="server" TemplateCategory="Templates" /></p>
+<p>RichTextAttachFile: <kb6:RichTextAttachFile ID="rtaf" runat="server" TemplateCategory="TemplateNugget" /></p>
 <p>RichTextEditCtrl: <kb6:RichTextEditCtrl ID="rtec" runat="server" ToolsFile="~/iKB/InfoNugget/KBEditorTools.xml" />
 File name <asp:TextBox ID="txtRtecFile" runat="server" /> <asp:Button ID="btnRtecSave" runat="server" Text="Save" OnClick="btnRtecSave_Click" /></p>
 <p>ThumbnailViewer: <kb6:ThumbnailViewer ID="tv" runat="server" /></p>

@@ -1,0 +1,84 @@
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+
+''' <summary>Issue 6: page layout of a draft, the file and image pickers, and editing one HTML file of a folio.</summary>
+Public Class EditorTests
+
+    Private Shared Function Editor(ByVal Html As String) As String
+        Return Net.WebUtility.HtmlDecode(Regex.Match(Html, "<textarea name=""edtRT""[^>]*>([^<]*)</textarea>").Groups(1).Value)
+    End Function
+
+    ''' <summary>A folio (version v1) made by SQL, with no security rows.</summary>
+    Private Shared Function NewFolio(ByVal Title As String) As Integer
+        Dim iid As Integer = CInt(Site.Db("INSERT INTO tblKBNuggets (Title, LatestVer) VALUES (@p0, 'v1') RETURNING InfoID", Title))
+        Site.Db("INSERT INTO tblKBNuggetVersions (InfoID, Version, Status, CreatedBy) VALUES (@p0, 'v1', 'Draft', 1)", iid)
+        Return iid
+    End Function
+
+    <Fact>
+    Public Sub SavedLayoutBecomesTheDraftsDefaultPage()
+        Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (Title, CreatedBy, CheckedOutBy) VALUES ('h6 layout draft', 1, 1) RETURNING TempID"))
+        Dim web As New Site(1)
+        web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)
+        Assert.Contains("SaveOK()", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "<h1>Layout " & tid & "</h1>"}}, "edtRT", "save"))
+        Assert.NotNull(Site.Db("SELECT FileID FROM tblKBTempNuggetFiles WHERE TempID = @p0 AND FileType = 0 AND PageOrder = 1", tid))
+        ' Opening the layout again loads the default page into the editor.
+        Assert.Equal("<h1>Layout " & tid & "</h1>", Editor(web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)))
+    End Sub
+
+    <Fact>
+    Public Sub FileUploadedInTheSelectorIsListedAndCanBeRemoved()
+        Dim iid As Integer = NewFolio("h6 selector folio")
+        Dim web As New Site(1)
+        web.Get("iKB/InfoNugget/ExtFunc/FileSelector.aspx?cid=tbc&iid=" & iid & "&cv=1&lid=-1&lcid=-1")
+        Dim html As String = web.PostFile("lbtnAddFile", "RadUploadKB", "h6notes.txt", "some notes")
+        Dim fid As Object = Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0 AND Version = 'v1'", iid)
+        Assert.Contains("insertFile(""/kb/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & CInt(fid) & """, ""h6notes.txt"")", html)
+        Dim del As String = Regex.Match(html, "__doPostBack\(&#39;([^&]*lbtnDelFile)&#39;").Groups(1).Value
+        Assert.DoesNotContain("h6notes.txt", web.PostBack(Nothing, del))
+        Assert.Null(Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0", iid))
+    End Sub
+
+    <Fact>
+    Public Sub HtmlFileSavedInRichTextAttachHoldsTheNewText()
+        ' iid=-1 makes a new folio from the QuickAdd template and reopens the page on it.
+        Dim web As New Site(1)
+        web.Get("iKB/InfoNugget/ExtFunc/RichTextAttach.aspx?iid=-1&tid=QuickAdd&cid=x&PB=0")
+        Dim iid As Integer = CInt(Regex.Match(web.LastUrl, "iid=(\d+)").Groups(1).Value)
+        Assert.True(iid > 1)
+        Assert.Contains("Saved", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "<p>First " & iid & "</p>"}}, "lbtnSave"))
+        Dim fid As Integer = CInt(Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0 AND PageOrder = 0 AND FileType = 2", iid))
+        ' Saving over the file (fid given) replaces its text; Revert reloads what is saved.
+        web.Get("iKB/InfoNugget/ExtFunc/RichTextAttach.aspx?iid=" & iid & "&fid=" & fid & "&cid=x&PB=0")
+        Assert.Equal("<p>First " & iid & "</p>", Editor(web.LastHtml))
+        web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "<p>Second " & iid & "</p>"}}, "lbtnSave")
+        Assert.Equal("<p>Second " & iid & "</p>", Editor(web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "unsaved"}}, "lbtnRevert")))
+    End Sub
+
+    <Fact>
+    Public Sub RichTextAttachRefusesALoginWithoutEditRights()
+        Dim iid As Integer = NewFolio("h6 locked folio")
+        Dim html As String = New Site(3).Get("iKB/InfoNugget/ExtFunc/RichTextAttach.aspx?iid=" & iid & "&cid=x&PB=0")
+        Assert.Contains("do not have permissions", html)
+        Assert.DoesNotContain("<textarea", html)
+    End Sub
+
+End Class
+
+Partial Public Class Site
+    ''' <summary>Posts the last page's form as multipart, with its hidden fields, the event target and one file.</summary>
+    Public Function PostFile(ByVal EventTarget As String, ByVal FileField As String, ByVal FileName As String, ByVal Content As String) As String
+        Dim form As New MultipartFormDataContent()
+        For Each m As Match In Regex.Matches(LastHtml, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
+            If Attr(m.Value, "name") <> "" AndAlso Attr(m.Value, "name") <> "__EVENTTARGET" Then form.Add(New StringContent(Net.WebUtility.HtmlDecode(Attr(m.Value, "value"))), """" & Attr(m.Value, "name") & """")
+        Next
+                ' Mono reads only quoted names in a multipart body.
+        form.Add(New StringContent(EventTarget), """__EVENTTARGET""")
+        form.Add(New ByteArrayContent(Text.Encoding.UTF8.GetBytes(Content)), """" & FileField & """", """" & FileName & """")
+        Dim action As String = Net.WebUtility.HtmlDecode(Attr(Regex.Match(LastHtml, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
+        Dim resp As HttpResponseMessage = mClient.PostAsync(New Uri(New Uri(LastUrl), action), form).Result
+        LastUrl = resp.RequestMessage.RequestUri.ToString()
+        LastHtml = resp.Content.ReadAsStringAsync().Result
+        Return LastHtml
+    End Function
+End Class

@@ -18,6 +18,12 @@ Namespace iControls
                 Items.Add(New ListItem(CStr(rw(If(dt.Columns.Count > 1, 1, 0))), CStr(rw(0))))
             Next
         End Sub
+
+        ''' <summary>Populate, with a first item (BlankText, BlankValue) when AddBlank.</summary>
+        Public Sub Populate(ByVal AddBlank As Boolean, ByVal BlankText As String, ByVal BlankValue As String)
+            Populate()
+            If AddBlank Then Items.Insert(0, New ListItem(BlankText, BlankValue))
+        End Sub
     End Class
 
     ''' <summary>A link button that asks for confirmation on the client before it posts back.</summary>
@@ -44,9 +50,16 @@ Namespace iControls
         End Sub
     End Class
 
-    ''' <summary>Keeps the page's scroll position across postbacks (skeleton: owner fills in).</summary>
+    ''' <summary>Keeps the page's scroll position across postbacks: a hidden field that scrolling writes and the next load reads back.</summary>
     Public Class ScrollMem
         Inherits WebControl
+
+        Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+            writer.Write("<input type=""hidden"" id=""" & ClientID & """ name=""" & UniqueID & """ value=""" & HttpUtility.HtmlAttributeEncode(Page.Request.Form(UniqueID)) & """ />")
+            writer.Write("<script type=""text/javascript"">(function(){var f=document.getElementById('" & ClientID & "');" &
+                         "window.addEventListener('load',function(){var y=parseInt(f.value,10);if(y>0)window.scrollTo(0,y);});" &
+                         "window.addEventListener('scroll',function(){f.value=window.pageYOffset;});})();</script>")
+        End Sub
     End Class
 
 End Namespace

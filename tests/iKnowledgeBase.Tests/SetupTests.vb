@@ -39,7 +39,13 @@ Public Class SetupTests
         Assert.Contains("<td>" & name & "</td><td>" & catA & "</td><td>" & name & "A</td>", web.LastHtml)
         web.PostBack(Fields(RowBox(web.LastHtml, name), CStr(catB), "btnUpdate", "Update"))
         Assert.Contains("<td>" & name & "</td><td>" & catB & "</td><td>" & name & "B</td>", web.LastHtml)
-        Assert.Equal(CStr(catB), Setting("NuggetCatSetting", name))
+        ' The template selector reads the setting by name: it lists the folios of the category it now names.
+        Site.Db("INSERT INTO tblKBNuggets (Title, LatestVer) VALUES (@p0 || '1', 'v1.00.00'), (@p0 || '2', 'v1.00.00')", name)
+        Site.Db("INSERT INTO tblKBNuggetCategory (InfoID, CategoryID) SELECT InfoID, @p1 FROM tblKBNuggets WHERE Title LIKE @p0 || '_'", name, catB)
+        Dim picker As String = web.Get("iKB/InfoNugget/ExtFunc/RichTextTemplateSelector.aspx?tid=" & name)
+        Assert.Contains(name & "1</a>", picker)
+        Assert.Contains(name & "2</a>", picker)
+        web.Get("iKB/KBSetupCategories.aspx")
         ' The category list shows the first 10 until 200 are asked for.
         web.PostBack(Fields("ddlShowAmt", "200"), "ddlShowAmt")
         Assert.Contains("<td>" & catB & "</td><td>" & name & "B</td>", web.LastHtml.Substring(web.LastHtml.IndexOf("id=""dgCats""")))

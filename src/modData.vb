@@ -56,7 +56,7 @@ Module modData
     Public Function SQLQuotes(ByVal psString As String, Optional ByVal DBType As DBType = DBType.DBStringN) As String
         Dim lHasMultipleBytes As Boolean = False
         If DBType = DBType.DBStringN Then
-            For lIterator As Integer = 0 To psString.Length - 1
+            For lIterator As Integer = 0 To Len(psString) - 1
                 If AscW(psString(lIterator)) > 128 Or AscW(psString(lIterator)) < 0 Then
                     lHasMultipleBytes = True
                 End If

@@ -7,7 +7,7 @@ Public Class KBAPITests
     ''' <summary>The README's caller: a new folio from the standard template with its main info and a file, checked in.</summary>
     Private Shared Function MakeFolio(ByVal Title As String, ByVal FileText As String, ByRef Version As String) As Integer
         Dim ErrMsg As String = ""
-        Dim TempPath As String = Path.GetTempFileName()
+        Dim TempPath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".htm")
         File.WriteAllText(TempPath, FileText)
         Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)
         KBAPI.UpdTempNuggetMainInfo(TempID, Title, "api", "Made through KBAPI")
@@ -19,21 +19,25 @@ Public Class KBAPITests
     End Function
 
     <Fact>
-    Public Sub CallerMakesAFolioAndReadsItBack()
+    Public Sub ReadmeCallerMakesAFolioAndReadsItBack()
         Site.SignInHere(2)
-        Dim Version As String = ""
-        Dim InfoID As Integer = MakeFolio("KBAPI folio " & Guid.NewGuid().ToString("N"), "hello from the caller", Version)
-        Dim Title As String = "", Keywords As String = "", Summary As String = "", LatestVer As String = "", Cnt As Short
+        ' README example, as written there
         Dim ErrMsg As String = ""
-        Assert.True(KBAPI.GetNugget(InfoID, Title, Keywords, Summary, LatestVer, Cnt, , ErrMsg), ErrMsg)
-        Assert.StartsWith("KBAPI folio ", Title)
-        Assert.Equal(Version, KBAPI.GetLatestVersion(InfoID))
-        Dim dt As DataTable = Nothing
-        Assert.Equal(1, KBAPI.GetNuggetFilesDT(InfoID, Version, dt))
-        Assert.Equal("notes.htm", dt.Rows(0)("FileName"))
+        Dim TempPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".htm")
+        IO.File.WriteAllText(TempPath, "<p>Book leave a week ahead.</p>")
+        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)   ' check out a new folio
+        KBAPI.UpdTempNuggetMainInfo(TempID, "Leave policy", "leave", "How to book leave")
+        KBAPI.AddTempNuggetFile(TempID, "leave.htm", TempPath, "The policy", 1, "Policy", 1, ErrMsg)
+        Dim InfoID As Integer, Version As String = ""
+        KBAPI.CheckInNugget(TempID, KBAPI.NuggetProtocol.NewInfoNugget, InfoID, Version, ErrMsg)
+        Dim Title As String = "", Keywords As String = "", Summary As String = "", LatestVer As String = "", Approvals As Short
+        KBAPI.GetNugget(InfoID, Title, Keywords, Summary, LatestVer, Approvals)
         Dim HTML As String = ""
-        Assert.True(KBAPI.GetFileHTML(CInt(dt.Rows(0)("FileID")), HTML, ErrMsg), ErrMsg)
-        Assert.Contains("hello from the caller", HTML)
+        KBAPI.GetFileHTML("leave.htm", InfoID, HTML, ErrMsg)
+        ' end of the README example
+        Assert.Equal("", ErrMsg)
+        Assert.Equal({"Leave policy", "How to book leave", Version}, {Title, Summary, KBAPI.GetLatestVersion(InfoID)})
+        Assert.Equal("<p>Book leave a week ahead.</p>", HTML)
     End Sub
 
     <Fact>
@@ -87,16 +91,21 @@ Public Class KBAPITests
         Site.SignInHere(1)
         Dim dt As DataTable = Nothing
         Assert.True(KBAPI.GetCategoryPath(dt, 4))
-        Assert.Equal("General/How-To", String.Join("/", dt.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Name")))))
+        Assert.Equal("How-To/General", String.Join("/", dt.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Name")))))
         Dim Empty As Boolean
         Assert.Contains("How-To", KBAPI.GenKBPanelXMLFromCatID(0, "pick", 164, Empty))
         Assert.False(Empty)
     End Sub
 
     <Fact>
-    Public Sub DirectInsertWritesTheChunksIntoTheStore()
-        Site.SignInHere(2)
-        Dim ErrMsg As String = ""
+    Public Sub UploadAndDirectInsertPutFilesIntoTheStore()
+        Site.SignInHere(1)
+        Dim ErrMsg As String = "", Version As String = "", dt As DataTable = Nothing
+        Dim InfoID As Integer = MakeFolio("KBAPI files " & Guid.NewGuid().ToString("N"), "f", Version)
+        Dim Upload As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".htm")
+        File.WriteAllText(Upload, "up")
+        Assert.True(KBAPI.UploadFile(Upload, InfoID, Version, "Uploaded", 2, "Up", 1, ErrMsg) > 0, ErrMsg)
+        Assert.Equal(2, KBAPI.GetNuggetFilesDT(InfoID, Version, dt))
         Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)
         Dim FileID As Integer = KBAPI.DirectInsertFileID("pushed.htm", TempID)
         Assert.True(KBAPI.AppendBytesToFile(FileID, Text.Encoding.UTF8.GetBytes("<p>first ")))

@@ -133,11 +133,11 @@ Public Class KBAPITests
 
     <Fact>
     Public Sub DashboardCountsTheCallersDrafts()
-        Site.SignInHere(3)
-        Dim Before As String = KBAPI.GenDraftsStats()
+        Site.SignInHere(CInt(Site.Db("INSERT INTO tblSecLogins (LoginName, DispName, Email) VALUES ('kbapitest', 'KBAPI Test', 'kbapitest@example.com') RETURNING LoginID")))
+        Assert.Equal("no", KBAPI.GenDraftsStats())
         Dim ErrMsg As String = ""
         Assert.True(KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg) > 0, ErrMsg)
-        Assert.Equal(If(Before = "no", 0, CInt(Before)) + 1, CInt(KBAPI.GenDraftsStats()))
+        Assert.Equal("1", KBAPI.GenDraftsStats())
     End Sub
 
 End Class

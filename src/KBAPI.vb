@@ -138,6 +138,7 @@ Public Module KBAPI
         NewVersion = 1
         Edit = 2
         Auto = 3
+        SaveModifications = Auto
     End Enum
 
     ''' <summary>

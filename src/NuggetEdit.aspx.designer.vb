@@ -646,7 +646,7 @@ Partial Public Class NuggetEdit
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ifrPageLayout As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents ifrPageLayout As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''divApprvlSttg control.

@@ -6,14 +6,14 @@ Namespace IGWebAppSecure
         Inherits TextBox
     End Class
 
-    ''' <summary>A person picked by login ID, typed as a number.</summary>
+    ''' <summary>A person picked by login ID, typed as a number (-1 when none).</summary>
     Public Class PersonPickerTextBox
         Inherits TextBox
 
         Public Property LoginID As Integer
             Get
                 Dim id As Integer
-                Integer.TryParse(Text, id)
+                If Not Integer.TryParse(Text, id) Then id = -1
                 Return id
             End Get
             Set(ByVal value As Integer)

@@ -62,8 +62,20 @@ Namespace iContact
         End Function
     End Class
 
+    ''' <summary>A contact picked by role ID, typed as a number (0 when none).</summary>
     Public Class iContactPickerTextBox
         Inherits TextBox
+
+        Public Property RoleID As Integer
+            Get
+                Dim id As Integer
+                Integer.TryParse(Text, id)
+                Return id
+            End Get
+            Set(ByVal value As Integer)
+                Text = If(value > 0, CStr(value), "")
+            End Set
+        End Property
 
         Public Enum PickerType
             Email = 1

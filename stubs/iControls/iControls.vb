@@ -3,19 +3,23 @@ Imports CMSDLL.DatabaseLayer
 
 Namespace iControls
 
-    ''' <summary>A drop-down list that fills itself with the rows of SQLString (value, text) through ConnectionString on Populate.</summary>
+    ''' <summary>A drop-down list that fills itself with the rows of SQLString through ConnectionString on Populate:
+    ''' text and value from DataTextField and DataValueField (else the second and first columns), after an optional blank item.</summary>
     Public Class iDropDownList
         Inherits DropDownList
 
         Public Property SQLString As String
         Public Property ConnectionString As String
 
-        Public Sub Populate()
+        Public Sub Populate(Optional ByVal AddBlank As Boolean = False, Optional ByVal BlankText As String = "", Optional ByVal BlankValue As String = "")
             Dim dt As DataTable = Nothing
             Items.Clear()
+            If AddBlank Then Items.Add(New ListItem(BlankText, BlankValue))
             If SQLFillTable(ConnectionString, SQLString, dt, 120) <= 0 Then Exit Sub
+            Dim txtCol As String = If(String.IsNullOrEmpty(DataTextField), dt.Columns(If(dt.Columns.Count > 1, 1, 0)).ColumnName, DataTextField)
+            Dim valCol As String = If(String.IsNullOrEmpty(DataValueField), dt.Columns(0).ColumnName, DataValueField)
             For Each rw As DataRow In dt.Rows
-                Items.Add(New ListItem(CStr(rw(If(dt.Columns.Count > 1, 1, 0))), CStr(rw(0))))
+                Items.Add(New ListItem(CStr(rw(txtCol)), CStr(rw(valCol))))
             Next
         End Sub
     End Class

@@ -1,0 +1,57 @@
+Imports System.Text.RegularExpressions
+
+''' <summary>NuggetEdit.aspx: editing a checked-out draft and finishing, cancelling or deleting it.</summary>
+Public Class NuggetEditTests
+
+    ''' <summary>A draft of a new folio checked out to LoginID as CreateNew leaves it: every permission for the creator, Uncategorised.</summary>
+    Friend Shared Function NewDraft(ByVal LoginID As Integer, ByVal Title As String) As Integer
+        Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (InfoID, Version, Title, CreatedBy, CheckedOutBy) VALUES (-1, 'v1.00.00', @p0, @p1, @p1) RETURNING TempID", Title, LoginID))
+        Site.Db("INSERT INTO tblKBTempNuggetSecurity (TempID, Permission, Target) SELECT @p0, p, 'c{' || LoginName || '}' FROM generate_series(1, 5) p, tblSecLogins WHERE LoginID = @p1", tid, LoginID)
+        Site.Db("INSERT INTO tblKBTempNuggetCategory (TempID, CategoryID) VALUES (@p0, 3)", tid)
+        Return tid
+    End Function
+
+    ''' <summary>A folio of Title whose version v1 is checked out for editing by alice; returns its TempID.</summary>
+    Friend Shared Function EditDraft(ByVal Title As String, ByRef InfoID As Integer) As Integer
+        InfoID = CInt(Site.Db("INSERT INTO tblKBNuggets (Title, LatestVer) VALUES (@p0, 'v1') RETURNING InfoID", Title))
+        Site.Db("INSERT INTO tblKBNuggetVersions (InfoID, Version, Status, CreatedBy) VALUES (@p0, 'v1', 'Draft', 2)", InfoID)
+        Site.Db("INSERT INTO tblKBNuggetSecurity (InfoID, Permission, Target) SELECT @p0, p, '{alice}' FROM generate_series(1, 5) p", InfoID)
+        Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (InfoID, Version, Title, CreatedBy, CheckedOutBy) VALUES (@p0, 'v1', @p1, 2, 2) RETURNING TempID", InfoID, Title))
+        Site.Db("INSERT INTO tblKBTempNuggetSecurity (TempID, Permission, Target) SELECT @p0, p, '{alice}' FROM generate_series(1, 5) p", tid)
+        Return tid
+    End Function
+
+    Friend Shared Function Fields(ParamArray kv() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i As Integer = 0 To kv.Length - 1 Step 2
+            d(kv(i)) = kv(i + 1)
+        Next
+        Return d
+    End Function
+
+    ''' <summary>The UniqueID of the link with Text in the last page (a grid row's command).</summary>
+    Friend Shared Function LinkTarget(ByVal s As Site, ByVal Text As String, Optional ByVal Nth As Integer = 0) As String
+        Return Regex.Matches(s.LastHtml, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)""[^>]*>" & Text & "<")(Nth).Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub MainDetailsFieldsAndCategoryReachTheFolioOnFinish()
+        Dim title As String = "NE main " & Guid.NewGuid().ToString("N")
+        Dim tid As Integer = NewDraft(2, "draft")
+        Dim s As New Site(2)
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        s.PostBack(Nothing, "lbtnAddDetails")
+        s.PostBack(Fields("ddlFieldNames", "Author|4", "txtTextData", "Ann Author", "btnAddFld", "Add"))
+        Assert.Contains("Ann Author", s.LastHtml)
+        s.PostBack(Fields("cpNuggetCat", "4"), "cpNuggetCat")
+        Assert.Contains(">How-To<", s.LastHtml)
+        s.PostBack(Fields("txtTitle", title, "txtKeywords", "kw1", "txtEffFrom", "2026-01-02"), "lbtnFinish")
+        Dim iid As Integer = CInt(Site.Db("SELECT InfoID FROM tblKBNuggets WHERE Title = @p0", title))
+        Assert.Contains("NuggetView.aspx?iid=" & iid & "&vn=v1.00.00", s.LastHtml)
+        Assert.Equal("Ann Author", Site.Db("SELECT FieldData FROM tblKBNuggetData WHERE InfoID = @p0 AND FieldName = 'Author'", iid))
+        Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBNuggetCategory WHERE InfoID = @p0 AND CategoryID = 4", iid))
+        Assert.Equal(New Date(2026, 1, 2), Site.Db("SELECT EffectDateFrom FROM tblKBNuggetVersions WHERE InfoID = @p0", iid))
+        Assert.Null(Site.Db("SELECT TempID FROM tblKBTempNuggets WHERE TempID = @p0", tid))
+    End Sub
+
+End Class

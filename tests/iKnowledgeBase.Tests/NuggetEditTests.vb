@@ -54,4 +54,36 @@ Public Class NuggetEditTests
         Assert.Null(Site.Db("SELECT TempID FROM tblKBTempNuggets WHERE TempID = @p0", tid))
     End Sub
 
+    ''' <summary>Opens the draft's Files phase and uploads Name; returns the page.</summary>
+    Private Shared Function Upload(ByVal s As Site, ByVal Name As String) As String
+        s.PostBack(Nothing, "lbtnFiles")
+        s.PostBack(Nothing, "lbtnUpl")
+        Return s.PostFile(Fields("txtFileDetails", "the details", "txtFilePageOrder", "1", "chkFileSupporting", "on", "btnAddFile", "Upload"), "RadUploadKB", Name, Text.Encoding.ASCII.GetBytes("file body"))
+    End Function
+
+    <Fact>
+    Public Sub UploadedFileIsListedAndCheckedIn()
+        Dim name As String = "ne" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".txt"
+        Dim tid As Integer = NewDraft(2, "NE files")
+        Dim s As New Site(2)
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        Upload(s, name)
+        Dim fid As Integer = CInt(Site.Db("SELECT FileID FROM tblKBUploadFiles WHERE FileName = @p0", name))
+        Assert.Contains(">" & name & "<", s.LastHtml)
+        Assert.Contains("ExtFunc/FileAccess.aspx?fileid=" & fid & "&amp;tid=" & tid, s.LastHtml)
+        s.PostBack(Nothing, "lbtnFinish")
+        Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBNuggetFiles WHERE FileID = @p0 AND Details = 'the details'", fid))
+    End Sub
+
+    <Fact>
+    Public Sub AFileNameAlreadyInTheDraftIsRefused()
+        Dim tid As Integer = NewDraft(2, "NE same file")
+        Dim s As New Site(2)
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        Upload(s, "same.txt")
+        Upload(s, "same.txt")
+        Assert.Contains("is already being used in this folio", s.LastHtml)
+        Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBTempNuggetFiles WHERE TempID = @p0", tid))
+    End Sub
+
 End Class

@@ -86,4 +86,63 @@ Public Class NuggetEditTests
         Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBTempNuggetFiles WHERE TempID = @p0", tid))
     End Sub
 
+    <Fact>
+    Public Sub CancelDiscardsTheDraftAndLeavesTheFolioAsItWas()
+        Dim iid As Integer
+        Dim tid As Integer = EditDraft("NE cancel", iid)
+        Dim s As New Site(2)
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        s.PostBack(Fields("txtTitle", "NE cancel changed"), "lbtnSave")
+        s.PostBack(Nothing, "lbtnCancelEdit")
+        Assert.Contains("self.close()", s.LastHtml)
+        Assert.Null(Site.Db("SELECT TempID FROM tblKBTempNuggets WHERE TempID = @p0", tid))
+        Assert.Equal("NE cancel", Site.Db("SELECT Title FROM tblKBNuggets WHERE InfoID = @p0", iid))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRemovesTheVersionAndTheFolioWithItsLastVersion()
+        Dim iid As Integer
+        Dim tid As Integer = EditDraft("NE delete", iid)
+        Site.Db("INSERT INTO tblKBNuggetVersions (InfoID, Version, Status, CreatedBy) VALUES (@p0, 'v0', 'Draft', 2)", iid)
+        Dim s As New Site(2)
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        s.PostBack(Fields("btnDel", "Delete"))
+        Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBNuggetVersions WHERE InfoID = @p0", iid))
+        Assert.NotNull(Site.Db("SELECT InfoID FROM tblKBNuggets WHERE InfoID = @p0", iid))
+        tid = CInt(Site.Db("INSERT INTO tblKBTempNuggets (InfoID, Version, CreatedBy, CheckedOutBy) VALUES (@p0, 'v0', 2, 2) RETURNING TempID", iid))
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        s.PostBack(Fields("btnDel", "Delete"))
+        Assert.Null(Site.Db("SELECT InfoID FROM tblKBNuggets WHERE InfoID = @p0", iid))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteIsOfferedOnlyToTheVersionsCreator()
+        Dim iid As Integer
+        Dim tid As Integer = EditDraft("NE delete other", iid)
+        Site.Db("UPDATE tblKBTempNuggets SET CreatedBy = 3 WHERE TempID = @p0", tid)
+        Assert.DoesNotContain("btnDel", New Site(2).Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid))
+    End Sub
+
+    <Fact>
+    Public Sub AMissingDraftGoesToDraftNotFound()
+        Dim s As New Site(2)
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=999999")
+        Assert.EndsWith("/iKB/InfoNugget/DraftNotFound.htm", s.LastUrl)
+    End Sub
+
+    <Fact>
+    Public Sub ADetailNeedsAFieldNameAndDataOfItsType()
+        Site.Db("INSERT INTO tblKBFieldNames (FieldName, FieldType) VALUES ('NE Count', 2) ON CONFLICT DO NOTHING")
+        Dim tid As Integer = NewDraft(2, "NE rules")
+        Dim s As New Site(2)
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        s.PostBack(Nothing, "lbtnAddDetails")
+        s.PostBack(Fields("txtTextData", "x", "btnAddFld", "Add"))
+        Assert.Contains("Please indicate a fieldname", s.LastHtml)
+        s.PostBack(Fields("ddlFieldNames", "NE Count|2", "txtTextData", "many", "btnAddFld", "Add"))
+        Assert.Contains("Field data type does not match field type", s.LastHtml)
+        s.PostBack(Fields("ddlFieldNames", "NE Count|2", "txtTextData", "12", "btnAddFld", "Add"))
+        Assert.Equal("12", Site.Db("SELECT FieldData FROM tblKBTempNuggetData WHERE TempID = @p0", tid))
+    End Sub
+
 End Class

@@ -66,3 +66,6 @@ SELECT setval(pg_get_serial_sequence('tblSecLogins', 'loginid'), 3),
        setval(pg_get_serial_sequence('tblCtcRoles', 'roleid'), 3),
        setval(pg_get_serial_sequence('tblKBCategories', 'categoryid'), 7),
        setval(pg_get_serial_sequence('tblKBNuggets', 'infoid'), 1);
+
+-- issue 5: document management plus, so drafts show their Approval and Subscription phases.
+UPDATE tblKBLookup SET Description = '2' WHERE LookupCat = 'MainSetting' AND LookupKey = 'DMMode';

@@ -139,6 +139,8 @@ Public Module KBAPI
         Edit = 2
         Auto = 3
         SaveModifications = Auto
+        CheckOut_with_initial_Ver_no = Edit
+        CheckOutLast_and_specify_a_new_Ver_no = NewVersion
     End Enum
 
     ''' <summary>

@@ -22,12 +22,6 @@ Namespace iControls
                 Items.Add(New ListItem(CStr(rw(txtCol)), CStr(rw(valCol))))
             Next
         End Sub
-
-        ''' <summary>Populate, with a first item (BlankText, BlankValue) when AddBlank.</summary>
-        Public Sub Populate(ByVal AddBlank As Boolean, ByVal BlankText As String, ByVal BlankValue As String)
-            Populate()
-            If AddBlank Then Items.Insert(0, New ListItem(BlankText, BlankValue))
-        End Sub
     End Class
 
     ''' <summary>A link button that asks for confirmation on the client before it posts back.</summary>

@@ -108,6 +108,11 @@ Module modData
         Return CDate(Value)
     End Function
 
+    ''' <summary>The text with all but its letters and digits left out.</summary>
+    Public Function OnlyAlphaNum(ByVal Value As String) As String
+        Return System.Text.RegularExpressions.Regex.Replace(NZStr(Value), "[^A-Za-z0-9]", "")
+    End Function
+
     ''' <summary>The value as a SQL literal of its type; NULL when it is empty.</summary>
     Private Function SQLValue(ByVal Value As Object, ByVal DBType As DBType) As String
         If Value Is Nothing OrElse IsDBNull(Value) Then Return "NULL"

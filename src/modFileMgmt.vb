@@ -262,7 +262,7 @@ Module modFileMgmt
       Dim sExt As String = System.IO.Path.GetExtension(FilePath)
       Select Case GetFileGroup(sExt)
         Case FileTypeGroups.WebSafeImages
-          Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(FilePath)
+          Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(Replace(FilePath, "\", IO.Path.DirectorySeparatorChar))
           strResult = strResult & ";" & img.Width & ";" & img.Height
           ' GDI+ keeps the source file open until the image is disposed. Releasing it here lets
           ' the file be moved or deleted later.
@@ -563,7 +563,7 @@ Module modFileMgmt
                                ByVal DestinationPath As String, _
                                Optional ByVal ResizeWidth As Int32 = 0, Optional ByVal ResizeHeight As Int32 = 0) As Boolean
     Dim safeResult As Boolean = False
-    Dim Image As System.Drawing.Image = System.Drawing.Image.FromFile(SourcePath)
+    Dim Image As System.Drawing.Image = System.Drawing.Image.FromFile(Replace(SourcePath, "\", IO.Path.DirectorySeparatorChar))
     Dim new_thumbnail As System.Drawing.Image = Nothing
 
     Try
@@ -605,7 +605,7 @@ Module modFileMgmt
         new_thumbnail = Image.GetThumbnailImage(CInt(thumb_width), CInt(thumb_height), imgcallback, System.IntPtr.Zero)
         ' The thumbnail is saved in the source image's own format, so the "t"-suffixed path keeps
         ' the original extension.
-        new_thumbnail.Save(DestinationPath, Image.RawFormat)
+        new_thumbnail.Save(Replace(DestinationPath, "\", IO.Path.DirectorySeparatorChar), Image.RawFormat)
         safeResult = True
 
       End If

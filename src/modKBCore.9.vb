@@ -686,7 +686,7 @@ ErrorHandler:
         Dim SQL As String = "SELECT TOP 1 tkbuf.FileName, tkbuf.FilePath, tkbuf.FileInfo, tkbns.Target, tkbuf.FileStatus, tvt.Security AS ViewTarget FROM tblKBUploadFiles tkbuf" & _
                             " LEFT OUTER JOIN tblKBNuggetFiles tkbnf ON tkbuf.FileID = tkbnf.FileID " & _
                             IIf(InfoID > 0, " AND tkbnf.InfoID=" & InfoID, "") & _
-                            IIf(Version = Nothing, "", " AND tkbnf.Version=" & SQLQuotes(Version, DBType.DBStringN)) & _
+                            If(Version = Nothing, "", " AND tkbnf.Version=" & SQLQuotes(Version, DBType.DBStringN)) & _
                             " LEFT OUTER JOIN tblKBNuggetSecurity tkbns ON tkbns.InfoID = tkbnf.InfoID" & _
                             " AND (tkbns.Permission IN (" & KBAPI.SecPermission.View & "," & KBAPI.SecPermission.Edit & "," & KBAPI.SecPermission.SecurityAll & "))" & _
                             " AND " & TargetStr & _

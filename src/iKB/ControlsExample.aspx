@@ -8,6 +8,8 @@
 <%-- issue 6: RichTextAttachFile, RichTextEditCtrl, ThumbnailViewer --%>
 
 <%-- issue 8: QuickAttachFile --%>
+<%@ Register TagPrefix="kb8" Namespace="iKnowledgeBase" Assembly="iKnowledgeBase" %>
+<kb8:QuickAttachFile ID="QuickAttachFile1" runat="server" Text="Attach a file" ShowFileListInPopup="true" />
 
 </form>
 </body>

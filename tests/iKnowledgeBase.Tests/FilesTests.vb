@@ -1,0 +1,106 @@
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+
+Partial Public Class Site
+    ''' <summary>Posts the last page's form as multipart/form-data with its hidden fields, the given fields and one file.</summary>
+    Public Function PostFile(ByVal Fields As Dictionary(Of String, String), ByVal FileField As String, ByVal FileName As String, ByVal Bytes As Byte()) As String
+        Dim content As New MultipartFormDataContent()
+        For Each m As Match In Regex.Matches(LastHtml, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
+            Dim name As String = Attr(m.Value, "name")
+            If name <> "" AndAlso Not Fields.ContainsKey(name) Then content.Add(New StringContent(WebUtility.HtmlDecode(Attr(m.Value, "value"))), name)
+        Next
+        For Each kv In Fields
+            content.Add(New StringContent(kv.Value), kv.Key)
+        Next
+        content.Add(New ByteArrayContent(Bytes), FileField, FileName)
+        Dim action As String = WebUtility.HtmlDecode(Attr(Regex.Match(LastHtml, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
+        Dim resp As HttpResponseMessage = mClient.PostAsync(New Uri(New Uri(LastUrl), action), content).Result
+        LastUrl = resp.RequestMessage.RequestUri.ToString()
+        LastHtml = resp.Content.ReadAsStringAsync().Result
+        Return LastHtml
+    End Function
+
+    Public Function GetBytes(ByVal Path As String) As Byte()
+        Return mClient.GetByteArrayAsync(New Uri(New Uri(BaseUrl), Path)).Result
+    End Function
+End Class
+
+Public Class FilesTests
+    Private Const ExtFunc As String = "iKB/InfoNugget/ExtFunc/"
+
+    ''' <summary>Attaches a file through QuickAttach (iid below 1 makes a new folio from QuickAdd); returns the new folio's InfoID and the file's FileID.</summary>
+    Private Shared Function QuickAttach(ByVal web As Site, ByVal FileName As String, ByVal Bytes As Byte(), ByRef FileID As Integer) As Integer
+        web.Get(ExtFunc & "QuickAttach.aspx?tid=QuickAdd&iid=-1&fid=qa1&PB=0&FL=1&PUA=0")
+        Dim html As String = web.PostFile(New Dictionary(Of String, String) From {{"btnAttach", "Attach File"}, {"txtFileDetails", "d " & FileName}}, "RadUploadKB", FileName, Bytes)
+        FileID = CInt(Regex.Match(html, "\['qa1_hfilefld'\]\.value='(\d+)'").Groups(1).Value)
+        Return CInt(Regex.Match(html, "\['qa1_hfld'\]\.value='(\d+)'").Groups(1).Value)
+    End Function
+
+    ''' <summary>A 40x30 red PNG.</summary>
+    Private Shared ReadOnly Png As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAACgAAAAeCAIAAADRv8uKAAAAK0lEQVR4nO3NMQ0AAAgDsN3zLwpZyICjSf9m2hMRi8VisVgsFovFYvHfeAGcOgd9/Wl9SQAAAABJRU5ErkJggg==")
+
+    <Fact>
+    Public Sub QuickAttachedFileIsListedAndServedByteForByte()
+        Dim web As New Site(2)
+        Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes("h8 attach " & Guid.NewGuid().ToString())
+        Dim fid As Integer
+        Dim iid As Integer = QuickAttach(web, "h8list.txt", bytes, fid)
+        Assert.Contains("h8list.txt", web.Get(ExtFunc & "FileList.aspx?iid=" & iid))
+        Assert.Equal(bytes, web.GetBytes(ExtFunc & "FileAccess.aspx?fileid=" & fid))
+        Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBUsageLogs WHERE FileID=@p0 AND LoginID=2", fid))
+    End Sub
+
+    <Fact>
+    Public Sub UploadedImageHasAThumbnail()
+        Dim web As New Site(2)
+        Dim fid As Integer
+        Dim iid As Integer = QuickAttach(web, "h8thumb.png", Png, fid)
+        Dim thumb As Byte() = web.GetBytes(ExtFunc & "ThumbnailAccess.aspx?fileid=" & fid)
+        Assert.Equal("PNG", Text.Encoding.ASCII.GetString(thumb, 1, 3))
+        Assert.NotEqual(Png, thumb)
+        ' by folio and name prefix, and the default image when the folio has no such image
+        Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccessViaIID.aspx?iid=" & iid & "&fn=h8thu"))
+        Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccessViaIID.aspx?iid=" & iid & "&fn=none&diid=" & iid & "&dfn=h8thu"))
+    End Sub
+
+    <Fact>
+    Public Sub LoginWithoutRightsIsRefused()
+        Dim fid As Integer
+        Dim iid As Integer = QuickAttach(New Site(2), "h8secret.txt", Text.Encoding.UTF8.GetBytes("secret"), fid)
+        ' the QuickAdd folio lets everyone view: another login reads it
+        Assert.Equal("secret", New Site(3).Get(ExtFunc & "FileAccess.aspx?iid=" & iid & "&fn=h8secret.txt"))
+        Site.Db("UPDATE tblKBNuggetSecurity SET Target='c{alice}' WHERE InfoID=@p0", iid)
+        Dim html As String = New Site(3).Get(ExtFunc & "FileAccess.aspx?fileid=" & fid)
+        Assert.Contains("NoAccess.aspx?per=5&iid=" & iid, html)
+        Assert.DoesNotContain("secret", html.Replace("h8secret", ""))
+        Assert.Contains("Security/login.aspx", New Site(0).Get(ExtFunc & "FileAccess.aspx?fileid=" & fid))
+    End Sub
+
+    <Fact>
+    Public Sub MissingFileAndTempFileRules()
+        Dim web As New Site(2)
+        Dim fid As Integer
+        Dim iid As Integer = QuickAttach(web, "h8temp.txt", Text.Encoding.UTF8.GetBytes("temp copy"), fid)
+        Assert.Contains("No such file available", web.Get(ExtFunc & "FileAccess.aspx?iid=" & iid & "&fn=h8none.txt"))
+        Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (InfoID, Version, Title, CreatedBy, CheckedOutBy) VALUES (@p0, 'v1.00.00', 'h8 temp', 2, 2) RETURNING TempID", iid))
+        Site.Db("INSERT INTO tblKBTempNuggetFiles (TempID, FileID) VALUES (@p0, @p1); INSERT INTO tblKBTempNuggetSecurity (TempID, Permission, Target) VALUES (@p0, 2, 'c{alice}')", tid, fid)
+        Assert.Equal("temp copy", web.Get(ExtFunc & "FileAccess.aspx?fileid=" & fid & "&tid=" & tid))
+        ' bob may view the folio but not the draft
+        Assert.Contains("you do not have access to the file", New Site(3).Get(ExtFunc & "FileAccess.aspx?fileid=" & fid & "&tid=" & tid))
+    End Sub
+
+    <Fact>
+    Public Sub QuickAttachReplacesAndDeletes()
+        Dim web As New Site(2)
+        Dim fid As Integer
+        Dim iid As Integer = QuickAttach(web, "h8old.txt", Text.Encoding.UTF8.GetBytes("old"), fid)
+        web.Get(ExtFunc & "QuickAttach.aspx?iid=" & iid & "&rplc=" & fid & "&FL=1")
+        web.PostFile(New Dictionary(Of String, String) From {{"btnAttach", "Replace File"}}, "RadUploadKB", "h8new.txt", Text.Encoding.UTF8.GetBytes("new"))
+        Assert.Contains("File replaced successfully", web.LastHtml)
+        Assert.Equal("new", web.Get(ExtFunc & "FileAccess.aspx?iid=" & iid & "&fn=h8new.txt"))
+        Dim html As String = web.Get(ExtFunc & "QuickAttach.aspx?iid=" & iid & "&FL=1")
+        web.PostBack(Nothing, Regex.Match(html, "__doPostBack\(&#39;(dgFiles\$ctl\d+\$ctl00)&#39;").Groups(1).Value)
+        Assert.Contains("There are no files attached.", web.Get(ExtFunc & "FileList.aspx?iid=" & iid))
+    End Sub
+End Class

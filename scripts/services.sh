@@ -45,6 +45,7 @@ services_db() {
             -o "-p $PGPORT -h 127.0.0.1 -k /tmp" start >/dev/null || return 1
     fi
     [ "$fresh" = fresh ] && $PSQL -d postgres -c "DROP DATABASE IF EXISTS ikb WITH (FORCE)"
+    [ "$fresh" = fresh ] && rm -rf "$RUN"/files/* "$RUN"/temp/*   # the dropped database's uploaded files
     [ "$($PSQL -d postgres -tAc "SELECT 1 FROM pg_database WHERE datname = 'ikb'")" = 1 ] && return 0
     for sql in compat schema seed; do
         [ -f "$SRC/App_Data/$sql.sql" ] || { echo "warning: src/App_Data/$sql.sql missing; database ikb not created" >&2; return 0; }

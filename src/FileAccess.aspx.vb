@@ -70,7 +70,7 @@ Public Class FileAccess
             GetFileDescriptors(RequestedFileContext, ErrMsg)
             If Not CanAccess(InfoID, KBAPI.SecPermission.View, KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll) Then
                 If GetCurrentLoginID() > 0 Then
-                    RegisterClientScriptBlock("omg", "<script>alert('You do not have access to this file');" & JSPopupWindowCall("NoAccess.aspx?per=" & 5 & "&iid=" & InfoID & "&vn=" & Request.QueryString("vn"), "_self", 1024, 768, True, True, True, True) & "</script>")
+                    RegisterClientScriptBlock("omg", "<script>alert('You do not have access to this file');" & JSPopupWindowCall("../NoAccess.aspx?per=" & 5 & "&iid=" & InfoID & "&vn=" & Request.QueryString("vn"), "_self", 1024, 768, True, True, True, True) & "</script>")
                 Else
                     RegisterClientScriptBlock("omg", "<script>alert('Please login to see this file');" & JSPopupWindowCall(GetAbsPath(True, False) & "/Security/login.aspx?Redirect=" & Server.UrlEncode(Request.RawUrl()), "_self", 1024, 768, True, True, True, True) & "</script>")
                 End If

@@ -72,7 +72,7 @@ Public Class FilesTests
         Assert.Equal("secret", New Site(3).Get(ExtFunc & "FileAccess.aspx?iid=" & iid & "&fn=h8secret.txt"))
         Site.Db("UPDATE tblKBNuggetSecurity SET Target='c{alice}' WHERE InfoID=@p0", iid)
         Dim html As String = New Site(3).Get(ExtFunc & "FileAccess.aspx?fileid=" & fid)
-        Assert.Contains("NoAccess.aspx?per=5&iid=" & iid, html)
+        Assert.Contains("../NoAccess.aspx?per=5&iid=" & iid, html)
         Assert.DoesNotContain("secret", html.Replace("h8secret", ""))
         Assert.Contains("Security/login.aspx", New Site(0).Get(ExtFunc & "FileAccess.aspx?fileid=" & fid))
     End Sub

@@ -22,6 +22,8 @@ File name <asp:TextBox ID="txtRtecFile" runat="server" /> <asp:Button ID="btnRte
 <p>ThumbnailViewer: <kb6:ThumbnailViewer ID="tv" runat="server" /></p>
 
 <%-- issue 8: QuickAttachFile --%>
+<%@ Register TagPrefix="kb8" Namespace="iKnowledgeBase" Assembly="iKnowledgeBase" %>
+<kb8:QuickAttachFile ID="QuickAttachFile1" runat="server" Text="Attach a file" ShowFileListInPopup="true" />
 
 </form>
 </body>

@@ -41,7 +41,7 @@ Partial Public Class Site
         Dim ctx As New HttpContext(New Request(LoginID))
         HttpContext.Current = ctx
         SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("kb" & LoginID, New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
-        Dim id As Integer = IGWebAppSecure.Main.GetCurrentLoginID()
+        Dim id As Integer = IGWebAppSecure.Main.GetCurrentLoginID()   ' reading the cookie starts System.Web's configuration: then put this process's back
         ConfigSystem.SetValue(Nothing, OwnConfig)
         If Not Started Then Call New iKnowledgeBase.Global_asax().Application_Start(Nothing, EventArgs.Empty)
         Started = True

@@ -3,6 +3,7 @@
 # Last line: "N passed, N failed"; exits non-zero if any failed or none ran.
 cd "$(dirname "$0")" || exit 1
 trap 'scripts/services.sh stop >/dev/null 2>&1' EXIT
+scripts/services.sh stop >/dev/null 2>&1   # a running app would keep the old database's type cache
 if ! scripts/services.sh start fresh; then echo "0 passed, 0 failed"; exit 1; fi
 target=tests/iKnowledgeBase.Tests/iKnowledgeBase.Tests.vbproj
 out=$(mktemp)

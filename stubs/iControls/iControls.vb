@@ -36,15 +36,16 @@ Namespace iControls
         End Sub
     End Class
 
-    ''' <summary>A button that asks for confirmation (when ShowMessage is set) and can be clicked only once.</summary>
+    ''' <summary>A button that asks ConfirmationMessage on the client first when ShowMessage is set.</summary>
     Public Class SingleClickConfirmationButton
         Inherits Button
 
-        Public Property ShowMessage As String
+        Public Property ShowMessage As Boolean
+        Public Property ConfirmationMessage As String = "Are you sure?"
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
-            If Not String.IsNullOrEmpty(ShowMessage) Then OnClientClick = "if (!confirm('" & HttpUtility.JavaScriptStringEncode(ShowMessage) & "')) return false;"
+            If ShowMessage Then OnClientClick = "if (!confirm('" & HttpUtility.JavaScriptStringEncode(ConfirmationMessage) & "')) return false;"
         End Sub
     End Class
 

@@ -31,7 +31,7 @@ Public Class EditorTests
         Dim iid As Integer = NewFolio("h6 selector folio")
         Dim web As New Site(1)
         web.Get("iKB/InfoNugget/ExtFunc/FileSelector.aspx?cid=tbc&iid=" & iid & "&cv=1&lid=-1&lcid=-1")
-        Dim html As String = web.PostFile("lbtnAddFile", "RadUploadKB", "h6notes.txt", "some notes")
+        Dim html As String = web.PostFile(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lbtnAddFile"}}, "RadUploadKB", "h6notes.txt", Text.Encoding.UTF8.GetBytes("some notes"))
         Dim fid As Object = Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0 AND Version = 'v1'", iid)
         Assert.Contains("insertFile(""/kb/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & CInt(fid) & """, ""h6notes.txt"")", html)
         Dim del As String = Regex.Match(html, "__doPostBack\(&#39;([^&]*lbtnDelFile)&#39;").Groups(1).Value
@@ -63,22 +63,4 @@ Public Class EditorTests
         Assert.DoesNotContain("<textarea", html)
     End Sub
 
-End Class
-
-Partial Public Class Site
-    ''' <summary>Posts the last page's form as multipart, with its hidden fields, the event target and one file.</summary>
-    Public Function PostFile(ByVal EventTarget As String, ByVal FileField As String, ByVal FileName As String, ByVal Content As String) As String
-        Dim form As New MultipartFormDataContent()
-        For Each m As Match In Regex.Matches(LastHtml, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
-            If Attr(m.Value, "name") <> "" AndAlso Attr(m.Value, "name") <> "__EVENTTARGET" Then form.Add(New StringContent(Net.WebUtility.HtmlDecode(Attr(m.Value, "value"))), """" & Attr(m.Value, "name") & """")
-        Next
-                ' Mono reads only quoted names in a multipart body.
-        form.Add(New StringContent(EventTarget), """__EVENTTARGET""")
-        form.Add(New ByteArrayContent(Text.Encoding.UTF8.GetBytes(Content)), """" & FileField & """", """" & FileName & """")
-        Dim action As String = Net.WebUtility.HtmlDecode(Attr(Regex.Match(LastHtml, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
-        Dim resp As HttpResponseMessage = mClient.PostAsync(New Uri(New Uri(LastUrl), action), form).Result
-        LastUrl = resp.RequestMessage.RequestUri.ToString()
-        LastHtml = resp.Content.ReadAsStringAsync().Result
-        Return LastHtml
-    End Function
 End Class

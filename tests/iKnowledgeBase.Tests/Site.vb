@@ -67,4 +67,26 @@ Partial Public Class Site
             End Using
         End Using
     End Function
+
+    ''' <summary>Posts the last page's form as multipart/form-data with its hidden fields, the given fields and one file.</summary>
+    Public Function PostFile(ByVal Fields As Dictionary(Of String, String), ByVal FileField As String, ByVal FileName As String, ByVal Bytes As Byte()) As String
+        Dim content As New MultipartFormDataContent()
+        For Each m As Match In Regex.Matches(LastHtml, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
+            Dim name As String = Attr(m.Value, "name")
+            If name <> "" AndAlso Not Fields.ContainsKey(name) Then content.Add(New StringContent(WebUtility.HtmlDecode(Attr(m.Value, "value"))), name)
+        Next
+        For Each kv In Fields
+            content.Add(New StringContent(kv.Value), kv.Key)
+        Next
+        content.Add(New ByteArrayContent(Bytes), FileField, FileName)
+        Dim action As String = WebUtility.HtmlDecode(Attr(Regex.Match(LastHtml, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
+        Dim resp As HttpResponseMessage = mClient.PostAsync(New Uri(New Uri(LastUrl), action), content).Result
+        LastUrl = resp.RequestMessage.RequestUri.ToString()
+        LastHtml = resp.Content.ReadAsStringAsync().Result
+        Return LastHtml
+    End Function
+
+    Public Function GetBytes(ByVal Path As String) As Byte()
+        Return mClient.GetByteArrayAsync(New Uri(New Uri(BaseUrl), Path)).Result
+    End Function
 End Class

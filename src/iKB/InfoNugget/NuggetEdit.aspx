@@ -29,7 +29,7 @@ function ddlFieldNames_OC() { ToggleFldType(0); }
 <telerik:RadProgressManager ID="RadProgressManager1" runat="server" />
 <div>
   <asp:Label ID="lblNuggetDescrip" runat="server" />
-  <ic:SingleClickConfirmationButton ID="btnDel" runat="server" Text="Delete" ShowMessage="Delete this version of the folio?" />
+  <ic:SingleClickConfirmationButton ID="btnDel" runat="server" Text="Delete" ShowMessage="True" ConfirmationMessage="Delete this version of the folio?" />
 </div>
 <div>
   <asp:LinkButton ID="lbtnMain" runat="server" CommandArgument="1">Main Details</asp:LinkButton> |

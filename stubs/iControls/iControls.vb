@@ -3,26 +3,24 @@ Imports CMSDLL.DatabaseLayer
 
 Namespace iControls
 
-    ''' <summary>A drop-down list that fills itself with the rows of SQLString (value, text) through ConnectionString on Populate.</summary>
+    ''' <summary>A drop-down list that fills itself with the rows of SQLString through ConnectionString on Populate:
+    ''' text and value from DataTextField and DataValueField (else the second and first columns), after an optional blank item.</summary>
     Public Class iDropDownList
         Inherits DropDownList
 
         Public Property SQLString As String
         Public Property ConnectionString As String
 
-        Public Sub Populate()
+        Public Sub Populate(Optional ByVal AddBlank As Boolean = False, Optional ByVal BlankText As String = "", Optional ByVal BlankValue As String = "")
             Dim dt As DataTable = Nothing
             Items.Clear()
+            If AddBlank Then Items.Add(New ListItem(BlankText, BlankValue))
             If SQLFillTable(ConnectionString, SQLString, dt, 120) <= 0 Then Exit Sub
+            Dim txtCol As String = If(String.IsNullOrEmpty(DataTextField), dt.Columns(If(dt.Columns.Count > 1, 1, 0)).ColumnName, DataTextField)
+            Dim valCol As String = If(String.IsNullOrEmpty(DataValueField), dt.Columns(0).ColumnName, DataValueField)
             For Each rw As DataRow In dt.Rows
-                Items.Add(New ListItem(CStr(rw(If(dt.Columns.Count > 1, 1, 0))), CStr(rw(0))))
+                Items.Add(New ListItem(CStr(rw(txtCol)), CStr(rw(valCol))))
             Next
-        End Sub
-
-        ''' <summary>Populate, with a first item (BlankText, BlankValue) when AddBlank.</summary>
-        Public Sub Populate(ByVal AddBlank As Boolean, ByVal BlankText As String, ByVal BlankValue As String)
-            Populate()
-            If AddBlank Then Items.Insert(0, New ListItem(BlankText, BlankValue))
         End Sub
     End Class
 
@@ -38,15 +36,16 @@ Namespace iControls
         End Sub
     End Class
 
-    ''' <summary>A button that asks for confirmation (when ShowMessage is set) and can be clicked only once.</summary>
+    ''' <summary>A button that asks ConfirmationMessage on the client first when ShowMessage is set.</summary>
     Public Class SingleClickConfirmationButton
         Inherits Button
 
-        Public Property ShowMessage As String
+        Public Property ShowMessage As Boolean
+        Public Property ConfirmationMessage As String = "Are you sure?"
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
-            If Not String.IsNullOrEmpty(ShowMessage) Then OnClientClick = "if (!confirm('" & HttpUtility.JavaScriptStringEncode(ShowMessage) & "')) return false;"
+            If ShowMessage Then OnClientClick = "if (!confirm('" & HttpUtility.JavaScriptStringEncode(ConfirmationMessage) & "')) return false;"
         End Sub
     End Class
 

@@ -8,7 +8,7 @@
   <h2>File paths</h2>
   <p>File store: <span id="spnStore"><asp:Literal ID="litCurFileStorePath" runat="server" /></span></p>
   <p>Replace <asp:TextBox ID="txtPathPattern" runat="server" /> with <asp:TextBox ID="txtReplacePathPattern" runat="server" />
-  <ic:SingleClickConfirmationButton ID="btnSwapPattern" runat="server" Text="Swap" ShowMessage="Replace this pattern in every stored file path?" /></p>
+  <ic:SingleClickConfirmationButton ID="btnSwapPattern" runat="server" Text="Swap" ShowMessage="True" ConfirmationMessage="Replace this pattern in every stored file path?" /></p>
   <asp:DataGrid ID="dgUploadList" runat="server" />
 </form>
 </body>

@@ -69,21 +69,31 @@ Public Class SetupTests
         End Try
     End Sub
 
+    ''' <summary>Attaches a file through QuickAttach as a new folio made from template Tid; returns the folio's InfoID and the FileID.</summary>
+    Private Shared Function QuickAttach(ByVal web As Site, ByVal Tid As String, ByVal Content As String, ByRef FileID As Integer) As Integer
+        web.Get("iKB/InfoNugget/ExtFunc/QuickAttach.aspx?tid=" & Tid & "&iid=-1&fid=qa1&PB=0&FL=1&PUA=0")
+        Dim html As String = web.PostFile(Fields("btnAttach", "Attach File", "txtFileDetails", "h10"), "RadUploadKB", "h10.txt", Text.Encoding.UTF8.GetBytes(Content))
+        FileID = CInt(Regex.Match(html, "\['qa1_hfilefld'\]\.value='(\d+)'").Groups(1).Value)
+        Return CInt(Regex.Match(html, "\['qa1_hfld'\]\.value='(\d+)'").Groups(1).Value)
+    End Function
+
     <Fact>
-    Public Sub TemplateIsAddedUpdatedAndFolioFilesListed()
+    Public Sub TemplateIsAddedUpdatedAndReadByQuickAttach()
         Dim name As String = Unique("h10tpl")
         Dim infoID As Integer = CInt(Site.Db("INSERT INTO tblKBNuggets (Title) VALUES (@p0) RETURNING InfoID", name))
         Dim fileID As Integer = CInt(Site.Db("INSERT INTO tblKBUploadFiles (FileName, FilePath, FileStatus, FileInfo) VALUES ('a.txt', @p0, 1, '3 B') RETURNING FileID", "/x/" & name & "/a.txt"))
         Site.Db("INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID) VALUES (@p0, 'v1.00.00', @p1)", infoID, fileID)
         Dim web As New Site(1)
         web.Get("iKB/KBSetupExtModTemplates.aspx")
-        web.PostBack(Fields("txtNewTemplateName", name, "txtNewInfoID", "1", "btnAdd", "Add"))
-        Assert.Contains("<td>" & name & "</td><td>1</td>", web.LastHtml)
-        web.PostBack(Fields(RowBox(web.LastHtml, name), CStr(infoID), "btnUpdate", "Update"))
+        web.PostBack(Fields("txtNewTemplateName", name, "txtNewInfoID", CStr(infoID), "btnAdd", "Add"))
         Assert.Contains("<td>" & name & "</td><td>" & infoID & "</td>", web.LastHtml)
-        Assert.Equal(CStr(infoID), Setting("NuggetTemplate", name))
+        web.PostBack(Fields(RowBox(web.LastHtml, name), "1", "btnUpdate", "Update"))
+        Assert.Contains("<td>" & name & "</td><td>1</td>", web.LastHtml)
         web.PostBack(Fields("ddlShowAmt", "200"), "ddlShowAmt")
         Assert.Contains("<td>" & infoID & "</td><td>" & name & "</td><td>&nbsp;<LI>a.txt -> /x/" & name & "/a.txt -> 1 -> 3 B</td>", web.LastHtml)
+        ' QuickAttach makes its new folio from the template the name now points at.
+        Dim made As Integer = QuickAttach(web, name, "h10", fileID)
+        Assert.Equal("Standard Folio", Site.Db("SELECT Title FROM tblKBNuggets WHERE InfoID = @p0", made))
     End Sub
 
     <Fact>
@@ -111,21 +121,23 @@ Public Class SetupTests
     End Sub
 
     <Fact>
-    Public Sub PathSwapPointsStoredPathsAtTheMovedFiles()
+    Public Sub PathSwapPointsStoredPathsAtTheMovedFilesWhichAreServed()
         Dim name As String = Unique("h10swap")
         Dim root As String = CStr(Setting("Directories", "KB_FileRootDir"))
-        Dim newPath As String = Path.Combine(root, name & "new", "a.txt")
+        Dim web As New Site(1)
+        Dim fileID As Integer
+        QuickAttach(web, "QuickAdd", "as uploaded", fileID)
+        Dim oldPath As String = CStr(Site.Db("SELECT FilePath FROM tblKBUploadFiles WHERE FileID = @p0", fileID))
+        ' The file moved to another folder (with other content, to tell the two apart).
+        Dim newPath As String = Path.Combine(root, name, "a.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(newPath))
         File.WriteAllText(newPath, "moved " & name)
-        Dim fileID As Integer = CInt(Site.Db("INSERT INTO tblKBUploadFiles (FileName, FilePath) VALUES ('a.txt', @p0) RETURNING FileID", Path.Combine(root, name & "old", "a.txt")))
-        Dim web As New Site(1)
         web.Get("iKB/KBSetupFilePaths.aspx")
         Assert.Contains("<span id=""spnStore"">" & root & "</span>", web.LastHtml)
-        web.PostBack(Fields("txtPathPattern", name & "old", "txtReplacePathPattern", name & "new", "btnSwapPattern", "Swap"))
+        web.PostBack(Fields("txtPathPattern", oldPath, "txtReplacePathPattern", newPath, "btnSwapPattern", "Swap"))
         Assert.Contains("id=""dgUploadList""", web.LastHtml)
-        Dim stored As String = CStr(Site.Db("SELECT FilePath FROM tblKBUploadFiles WHERE FileID = @p0", fileID))
-        Assert.Equal(newPath, stored)
-        Assert.True(File.Exists(stored))
+        Assert.Equal(newPath, Site.Db("SELECT FilePath FROM tblKBUploadFiles WHERE FileID = @p0", fileID))
+        Assert.Equal("moved " & name, web.Get("iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & fileID))
     End Sub
 
 End Class

@@ -360,7 +360,7 @@ Partial Module modKBCore
 	End Function
 
 	Friend Function TempApprovalCount(ByVal TempID As Integer) As Short
-		Return NZInt(ExecSQLScalar("SELECT COUNT(ApprovalBy) AS Cnt FROM tblKBNuggetApproval WHERE TempID = " & TempID), 0)
+		Return NZInt(ExecSQLScalar("SELECT COUNT(ApprovalBy) AS Cnt FROM tblKBTempNuggetApproval WHERE TempID = " & TempID), 0)
 	End Function
 
 	'***************************************************************

@@ -118,6 +118,15 @@ Public Class KBAPITests
     End Sub
 
     <Fact>
+    Public Sub DraftApproversAreCounted()
+        Site.SignInHere(2)
+        Dim ErrMsg As String = ""
+        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)
+        Assert.True(KBAPI.AddTempNuggetApprovalBy(TempID, 3, 1, ErrMsg), ErrMsg)
+        Assert.Equal(1S, KBAPI.TempApprovalCount(TempID))
+    End Sub
+
+    <Fact>
     Public Sub DraftRefusesADuplicateFileNameAndCanBeDiscarded()
         Site.SignInHere(2)
         Dim ErrMsg As String = ""

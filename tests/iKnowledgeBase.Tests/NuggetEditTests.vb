@@ -21,14 +21,6 @@ Public Class NuggetEditTests
         Return tid
     End Function
 
-    Friend Shared Function Fields(ParamArray kv() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i As Integer = 0 To kv.Length - 1 Step 2
-            d(kv(i)) = kv(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>The UniqueID of the link with Text in the last page (a grid row's command).</summary>
     Friend Shared Function LinkTarget(ByVal s As Site, ByVal Text As String, Optional ByVal Nth As Integer = 0) As String
         Return Regex.Matches(s.LastHtml, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)""[^>]*>" & Text & "<")(Nth).Groups(1).Value
@@ -41,11 +33,11 @@ Public Class NuggetEditTests
         Dim s As New Site(2)
         s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
         s.PostBack(Nothing, "lbtnAddDetails")
-        s.PostBack(Fields("ddlFieldNames", "Author|4", "txtTextData", "Ann Author", "btnAddFld", "Add"))
+        s.PostBack(Site.Fields("ddlFieldNames", "Author|4", "txtTextData", "Ann Author", "btnAddFld", "Add"))
         Assert.Contains("Ann Author", s.LastHtml)
-        s.PostBack(Fields("cpNuggetCat", "4"), "cpNuggetCat")
+        s.PostBack(Site.Fields("cpNuggetCat", "4"), "cpNuggetCat")
         Assert.Contains(">How-To<", s.LastHtml)
-        s.PostBack(Fields("txtTitle", title, "txtKeywords", "kw1", "txtEffFrom", "2026-01-02"), "lbtnFinish")
+        s.PostBack(Site.Fields("txtTitle", title, "txtKeywords", "kw1", "txtEffFrom", "2026-01-02"), "lbtnFinish")
         Dim iid As Integer = CInt(Site.Db("SELECT InfoID FROM tblKBNuggets WHERE Title = @p0", title))
         Assert.Contains("NuggetView.aspx?iid=" & iid & "&vn=v1.00.00", s.LastHtml)
         Assert.Equal("Ann Author", Site.Db("SELECT FieldData FROM tblKBNuggetData WHERE InfoID = @p0 AND FieldName = 'Author'", iid))
@@ -58,7 +50,7 @@ Public Class NuggetEditTests
     Private Shared Function Upload(ByVal s As Site, ByVal Name As String) As String
         s.PostBack(Nothing, "lbtnFiles")
         s.PostBack(Nothing, "lbtnUpl")
-        Return s.PostFile(Fields("txtFileDetails", "the details", "txtFilePageOrder", "1", "chkFileSupporting", "on", "btnAddFile", "Upload"), "RadUploadKB", Name, Text.Encoding.ASCII.GetBytes("file body"))
+        Return s.PostFile(Site.Fields("txtFileDetails", "the details", "txtFilePageOrder", "1", "chkFileSupporting", "on", "btnAddFile", "Upload"), "RadUploadKB", Name, Text.Encoding.ASCII.GetBytes("file body"))
     End Function
 
     <Fact>
@@ -92,7 +84,7 @@ Public Class NuggetEditTests
         Dim tid As Integer = EditDraft("NE cancel", iid)
         Dim s As New Site(2)
         s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
-        s.PostBack(Fields("txtTitle", "NE cancel changed"), "lbtnSave")
+        s.PostBack(Site.Fields("txtTitle", "NE cancel changed"), "lbtnSave")
         s.PostBack(Nothing, "lbtnCancelEdit")
         Assert.Contains("self.close()", s.LastHtml)
         Assert.Null(Site.Db("SELECT TempID FROM tblKBTempNuggets WHERE TempID = @p0", tid))
@@ -106,12 +98,12 @@ Public Class NuggetEditTests
         Site.Db("INSERT INTO tblKBNuggetVersions (InfoID, Version, Status, CreatedBy) VALUES (@p0, 'v0', 'Draft', 2)", iid)
         Dim s As New Site(2)
         s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
-        s.PostBack(Fields("btnDel", "Delete"))
+        s.PostBack(Site.Fields("btnDel", "Delete"))
         Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBNuggetVersions WHERE InfoID = @p0", iid))
         Assert.NotNull(Site.Db("SELECT InfoID FROM tblKBNuggets WHERE InfoID = @p0", iid))
         tid = CInt(Site.Db("INSERT INTO tblKBTempNuggets (InfoID, Version, CreatedBy, CheckedOutBy) VALUES (@p0, 'v0', 2, 2) RETURNING TempID", iid))
         s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
-        s.PostBack(Fields("btnDel", "Delete"))
+        s.PostBack(Site.Fields("btnDel", "Delete"))
         Assert.Null(Site.Db("SELECT InfoID FROM tblKBNuggets WHERE InfoID = @p0", iid))
     End Sub
 
@@ -137,11 +129,11 @@ Public Class NuggetEditTests
         Dim s As New Site(2)
         s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
         s.PostBack(Nothing, "lbtnAddDetails")
-        s.PostBack(Fields("txtTextData", "x", "btnAddFld", "Add"))
+        s.PostBack(Site.Fields("txtTextData", "x", "btnAddFld", "Add"))
         Assert.Contains("Please indicate a fieldname", s.LastHtml)
-        s.PostBack(Fields("ddlFieldNames", "NE Count|2", "txtTextData", "many", "btnAddFld", "Add"))
+        s.PostBack(Site.Fields("ddlFieldNames", "NE Count|2", "txtTextData", "many", "btnAddFld", "Add"))
         Assert.Contains("Field data type does not match field type", s.LastHtml)
-        s.PostBack(Fields("ddlFieldNames", "NE Count|2", "txtTextData", "12", "btnAddFld", "Add"))
+        s.PostBack(Site.Fields("ddlFieldNames", "NE Count|2", "txtTextData", "12", "btnAddFld", "Add"))
         Assert.Equal("12", Site.Db("SELECT FieldData FROM tblKBTempNuggetData WHERE TempID = @p0", tid))
     End Sub
 

@@ -8,14 +8,6 @@ Public Class SetupTests
         Return Prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
     End Function
 
-    Private Shared Function Fields(ParamArray KeyValues() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i As Integer = 0 To KeyValues.Length - 1 Step 2
-            d(KeyValues(i)) = KeyValues(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>The name of the text box in the grid row whose first cell is Key.</summary>
     Private Shared Function RowBox(ByVal Html As String, ByVal Key As String) As String
         Return Regex.Match(Html, "<td>" & Key & "</td>.*?<input type=""text"" name=""([^""]+)""", RegexOptions.Singleline).Groups(1).Value
@@ -35,9 +27,9 @@ Public Class SetupTests
         Dim catA As Integer = NewCategory(name & "A"), catB As Integer = NewCategory(name & "B")
         Dim web As New Site(1)
         web.Get("iKB/KBSetupCategories.aspx")
-        web.PostBack(Fields("txtNewDefCatName", name, "txtNewCatID", CStr(catA), "btnAdd", "Add"))
+        web.PostBack(Site.Fields("txtNewDefCatName", name, "txtNewCatID", CStr(catA), "btnAdd", "Add"))
         Assert.Contains("<td>" & name & "</td><td>" & catA & "</td><td>" & name & "A</td>", web.LastHtml)
-        web.PostBack(Fields(RowBox(web.LastHtml, name), CStr(catB), "btnUpdate", "Update"))
+        web.PostBack(Site.Fields(RowBox(web.LastHtml, name), CStr(catB), "btnUpdate", "Update"))
         Assert.Contains("<td>" & name & "</td><td>" & catB & "</td><td>" & name & "B</td>", web.LastHtml)
         ' The template selector reads the setting by name: it lists the folios of the category it now names.
         Site.Db("INSERT INTO tblKBNuggets (Title, LatestVer) VALUES (@p0 || '1', 'v1.00.00'), (@p0 || '2', 'v1.00.00')", name)
@@ -47,7 +39,7 @@ Public Class SetupTests
         Assert.Contains(name & "2</a>", picker)
         web.Get("iKB/KBSetupCategories.aspx")
         ' The category list shows the first 10 until 200 are asked for.
-        web.PostBack(Fields("ddlShowAmt", "200"), "ddlShowAmt")
+        web.PostBack(Site.Fields("ddlShowAmt", "200"), "ddlShowAmt")
         Assert.Contains("<td>" & catB & "</td><td>" & name & "B</td>", web.LastHtml.Substring(web.LastHtml.IndexOf("id=""dgCats""")))
     End Sub
 
@@ -56,13 +48,13 @@ Public Class SetupTests
         Try
             Dim web As New Site(1)
             web.Get("iKB/KBSetupCategories.aspx")
-            web.PostBack(Fields("txtNewDefCatName", "", "txtNewCatID", "3", "btnAdd", "Add"))
+            web.PostBack(Site.Fields("txtNewDefCatName", "", "txtNewCatID", "3", "btnAdd", "Add"))
             Assert.Contains("<td>&nbsp;</td><td>3</td><td>Uncategorised</td>", web.LastHtml)
             ' A second blank name is refused by the key; the page stays up.
-            web.PostBack(Fields("txtNewDefCatName", "", "txtNewCatID", "6", "btnAdd", "Add"))
+            web.PostBack(Site.Fields("txtNewDefCatName", "", "txtNewCatID", "6", "btnAdd", "Add"))
             Assert.Contains("id=""dgDefCats""", web.LastHtml)
             Assert.Equal("3", Setting("NuggetCatSetting", ""))
-            web.PostBack(Fields(RowBox(web.LastHtml, "&nbsp;"), "six", "btnUpdate", "Update"))
+            web.PostBack(Site.Fields(RowBox(web.LastHtml, "&nbsp;"), "six", "btnUpdate", "Update"))
             Assert.Equal("3", Setting("NuggetCatSetting", ""))
         Finally
             Site.Db("DELETE FROM tblKBLookup WHERE LookupCat = 'NuggetCatSetting' AND LookupKey = ''")
@@ -72,7 +64,7 @@ Public Class SetupTests
     ''' <summary>Attaches a file through QuickAttach as a new folio made from template Tid; returns the folio's InfoID and the FileID.</summary>
     Private Shared Function QuickAttach(ByVal web As Site, ByVal Tid As String, ByVal Content As String, ByRef FileID As Integer) As Integer
         web.Get("iKB/InfoNugget/ExtFunc/QuickAttach.aspx?tid=" & Tid & "&iid=-1&fid=qa1&PB=0&FL=1&PUA=0")
-        Dim html As String = web.PostFile(Fields("btnAttach", "Attach File", "txtFileDetails", "h10"), "RadUploadKB", "h10.txt", Text.Encoding.UTF8.GetBytes(Content))
+        Dim html As String = web.PostFile(Site.Fields("btnAttach", "Attach File", "txtFileDetails", "h10"), "RadUploadKB", "h10.txt", Text.Encoding.UTF8.GetBytes(Content))
         FileID = CInt(Regex.Match(html, "\['qa1_hfilefld'\]\.value='(\d+)'").Groups(1).Value)
         Return CInt(Regex.Match(html, "\['qa1_hfld'\]\.value='(\d+)'").Groups(1).Value)
     End Function
@@ -85,11 +77,11 @@ Public Class SetupTests
         Site.Db("INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID) VALUES (@p0, 'v1.00.00', @p1)", infoID, fileID)
         Dim web As New Site(1)
         web.Get("iKB/KBSetupExtModTemplates.aspx")
-        web.PostBack(Fields("txtNewTemplateName", name, "txtNewInfoID", CStr(infoID), "btnAdd", "Add"))
+        web.PostBack(Site.Fields("txtNewTemplateName", name, "txtNewInfoID", CStr(infoID), "btnAdd", "Add"))
         Assert.Contains("<td>" & name & "</td><td>" & infoID & "</td>", web.LastHtml)
-        web.PostBack(Fields(RowBox(web.LastHtml, name), "1", "btnUpdate", "Update"))
+        web.PostBack(Site.Fields(RowBox(web.LastHtml, name), "1", "btnUpdate", "Update"))
         Assert.Contains("<td>" & name & "</td><td>1</td>", web.LastHtml)
-        web.PostBack(Fields("ddlShowAmt", "200"), "ddlShowAmt")
+        web.PostBack(Site.Fields("ddlShowAmt", "200"), "ddlShowAmt")
         Assert.Contains("<td>" & infoID & "</td><td>" & name & "</td><td>&nbsp;<LI>a.txt -> /x/" & name & "/a.txt -> 1 -> 3 B</td>", web.LastHtml)
         ' QuickAttach makes its new folio from the template the name now points at.
         Dim made As Integer = QuickAttach(web, name, "h10", fileID)
@@ -109,13 +101,13 @@ Public Class SetupTests
             Assert.Contains("<td id=""tdRoot"">" & moved & " <SPAN class='warning'>(Currently " & root & ") ReSync!</SPAN></td>", web.LastHtml)
             Assert.Contains("<td id=""tdTemp"">C:\Log<SPAN class='warning'> MISSING (DEFAULT)</SPAN> <SPAN class='warning'>(Currently " & temp & ") ReSync!</SPAN></td>", web.LastHtml)
             Site.Db("UPDATE tblKBLookup SET Description = @p0 WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileTempDir'", temp)
-            web.PostBack(Fields("btnResync", "ReSync"))
+            web.PostBack(Site.Fields("btnResync", "ReSync"))
             Assert.Contains("<td id=""tdRoot"">" & moved & "</td>", web.LastHtml)
             Assert.Contains("<td id=""tdTemp"">" & temp & "</td>", web.LastHtml)
         Finally
             Site.Db("UPDATE tblKBLookup SET Description = @p0 WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileRootDir'", root)
             Site.Db("UPDATE tblKBLookup SET Description = @p0 WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileTempDir'", temp)
-            web.PostBack(Fields("btnResync", "ReSync"))
+            web.PostBack(Site.Fields("btnResync", "ReSync"))
         End Try
         Assert.Contains("<td id=""tdRoot"">" & root & "</td>", web.LastHtml)
     End Sub
@@ -134,7 +126,7 @@ Public Class SetupTests
         File.WriteAllText(newPath, "moved " & name)
         web.Get("iKB/KBSetupFilePaths.aspx")
         Assert.Contains("<span id=""spnStore"">" & root & "</span>", web.LastHtml)
-        web.PostBack(Fields("txtPathPattern", oldPath, "txtReplacePathPattern", newPath, "btnSwapPattern", "Swap"))
+        web.PostBack(Site.Fields("txtPathPattern", oldPath, "txtReplacePathPattern", newPath, "btnSwapPattern", "Swap"))
         Assert.Contains("id=""dgUploadList""", web.LastHtml)
         Assert.Equal(newPath, Site.Db("SELECT FilePath FROM tblKBUploadFiles WHERE FileID = @p0", fileID))
         Assert.Equal("moved " & name, web.Get("iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & fileID))

@@ -89,4 +89,12 @@ Partial Public Class Site
     Public Function GetBytes(ByVal Path As String) As Byte()
         Return mClient.GetByteArrayAsync(New Uri(New Uri(BaseUrl), Path)).Result
     End Function
+    ''' <summary>Form fields from name, value pairs.</summary>
+    Public Shared Function Fields(ParamArray KeyValues() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i As Integer = 0 To KeyValues.Length - 1 Step 2
+            d(KeyValues(i)) = KeyValues(i + 1)
+        Next
+        Return d
+    End Function
 End Class

@@ -14,32 +14,6 @@ Namespace Telerik.Web.UI
             End Get
         End Property
 
-        Public ReadOnly Property ContentLength As Integer
-            Get
-                Return mFile.ContentLength
-            End Get
-        End Property
-
-        Public ReadOnly Property ContentType As String
-            Get
-                Return mFile.ContentType
-            End Get
-        End Property
-
-        Public ReadOnly Property InputStream As IO.Stream
-            Get
-                Return mFile.InputStream
-            End Get
-        End Property
-
-        Public Function GetName() As String
-            Return IO.Path.GetFileName(mFile.FileName)
-        End Function
-
-        Public Function GetExtension() As String
-            Return IO.Path.GetExtension(mFile.FileName)
-        End Function
-
         Public Sub SaveAs(ByVal fileName As String)
             mFile.SaveAs(fileName)
         End Sub
@@ -48,13 +22,7 @@ Namespace Telerik.Web.UI
     Public Class RadUpload
         Inherits WebControl
 
-        Public Property InitialFileInputsCount As Integer = 1
-        Public Property MaxFileInputsCount As Integer
-        Public Property ControlObjectsVisibility As Object
-        Public Property AllowedFileExtensions As String()
-        Public Property MaxFileSize As Integer
-
-        ''' <summary>The files posted through this control's inputs, empty ones left out.</summary>
+        ''' <summary>The files posted through this control's input, empty ones left out.</summary>
         Public ReadOnly Property UploadedFiles As List(Of UploadedFile)
             Get
                 Dim result As New List(Of UploadedFile)
@@ -72,9 +40,7 @@ Namespace Telerik.Web.UI
         End Sub
 
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
-            For i As Integer = 1 To Math.Max(InitialFileInputsCount, 1)
-                writer.Write("<input type=""file"" name=""" & UniqueID & """ id=""" & ClientID & "_" & i & """ /><br/>")
-            Next
+            writer.Write("<input type=""file"" name=""" & UniqueID & """ id=""" & ClientID & """ />")
         End Sub
     End Class
 

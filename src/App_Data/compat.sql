@@ -48,9 +48,9 @@ CREATE FUNCTION getdate() RETURNS timestamp LANGUAGE sql STABLE
   AS $$ SELECT statement_timestamp()::timestamp $$;
 CREATE FUNCTION newid() RETURNS uuid LANGUAGE sql VOLATILE
   AS $$ SELECT gen_random_uuid() $$;
--- The identity made by the last INSERT of this connection.
-CREATE FUNCTION scope_identity() RETURNS bigint LANGUAGE sql VOLATILE
-  AS $$ SELECT lastval() $$;
+-- The identity made by the last INSERT of this connection; NULL when it made none, as on SQL Server.
+CREATE FUNCTION scope_identity() RETURNS bigint LANGUAGE plpgsql VOLATILE
+  AS $$ BEGIN RETURN lastval(); EXCEPTION WHEN object_not_in_prerequisite_state THEN RETURN NULL; END $$;
 -- CONVERT(int, x) is rewritten to cvt_int(x): like SQL Server, an empty string gives 0.
 CREATE FUNCTION cvt_int(text) RETURNS integer LANGUAGE sql IMMUTABLE
   AS $$ SELECT CASE WHEN btrim($1) = '' THEN 0 ELSE btrim($1)::integer END $$;

@@ -96,13 +96,11 @@ Namespace CMSDLL
                         n += RunOne(cn, st, Timeout, ds)
                     Next
                     If Regex.IsMatch(SQL, "\bINSERT\b", RegexOptions.IgnoreCase) Then
-                        Try
-                            Using cmd As New NpgsqlCommand("SELECT lastval()", cn)
-                                Identity = CStr(cmd.ExecuteScalar())
-                            End Using
-                        Catch ex As PostgresException
-                            ' no identity was made on this connection
-                        End Try
+                        ' Empty when no identity was made on this connection. No exception is caught here: under Mono,
+                        ' the end of a Catch can raise again the abort of an earlier Response.End on the same thread.
+                        Using cmd As New NpgsqlCommand("SELECT scope_identity()", cn)
+                            Identity = Convert.ToString(cmd.ExecuteScalar())
+                        End Using
                     End If
                     Return n
                 End Using

@@ -68,9 +68,9 @@ Public Class FileAccess
             Dim ErrMsg As String = ""
             RequestedFileContext = AnalyseFileContext()
             GetFileDescriptors(RequestedFileContext, ErrMsg)
-            If Not CanAccess(InfoID, KBAPI.SecPermission.View, KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll) Then
+            If (RequestedFileContext And FileContext.TempNugget) = 0 AndAlso Not CanAccess(InfoID, KBAPI.SecPermission.View, KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll) Then
                 If GetCurrentLoginID() > 0 Then
-                    RegisterClientScriptBlock("omg", "<script>alert('You do not have access to this file');" & JSPopupWindowCall("../NoAccess.aspx?per=" & 5 & "&iid=" & InfoID & "&vn=" & Request.QueryString("vn"), "_self", 1024, 768, True, True, True, True) & "</script>")
+                    RegisterClientScriptBlock("omg", "<script>alert('You do not have access to this file');" & JSPopupWindowCall(GetAbsPath(True, False) & "/iKB/InfoNugget/NoAccess.aspx?per=" & 5 & "&iid=" & InfoID & "&vn=" & Request.QueryString("vn"), "_self", 1024, 768, True, True, True, True) & "</script>")
                 Else
                     RegisterClientScriptBlock("omg", "<script>alert('Please login to see this file');" & JSPopupWindowCall(GetAbsPath(True, False) & "/Security/login.aspx?Redirect=" & Server.UrlEncode(Request.RawUrl()), "_self", 1024, 768, True, True, True, True) & "</script>")
                 End If

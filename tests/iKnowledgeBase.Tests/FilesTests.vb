@@ -47,8 +47,9 @@ Public Class FilesTests
         ' the QuickAdd folio lets everyone view: another login reads it
         Assert.Equal("secret", New Site(3).Get(ExtFunc & "FileAccess.aspx?iid=" & iid & "&fn=h8secret.txt"))
         Site.Db("UPDATE tblKBNuggetSecurity SET Target='c{alice}' WHERE InfoID=@p0", iid)
-        Dim html As String = New Site(3).Get(ExtFunc & "FileAccess.aspx?fileid=" & fid)
-        Assert.Contains("../NoAccess.aspx?per=5&iid=" & iid, html)
+        ' from the file's permalink too, the refusal opens NoAccess.aspx
+        Dim html As String = New Site(3).Get("KB/" & iid & "/" & CStr(Site.Db("SELECT Version FROM tblKBNuggetFiles WHERE FileID=@p0", fid)) & "/h8secret.txt")
+        Assert.Contains("/kb/iKB/InfoNugget/NoAccess.aspx?per=5&iid=" & iid, html)
         Assert.DoesNotContain("secret", html.Replace("h8secret", ""))
         Assert.Contains("Security/login.aspx", New Site(0).Get(ExtFunc & "FileAccess.aspx?fileid=" & fid))
     End Sub

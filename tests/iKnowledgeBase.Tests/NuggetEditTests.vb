@@ -63,6 +63,9 @@ Public Class NuggetEditTests
         Dim fid As Integer = CInt(Site.Db("SELECT FileID FROM tblKBUploadFiles WHERE FileName = @p0", name))
         Assert.Contains(">" & name & "<", s.LastHtml)
         Assert.Contains("ExtFunc/FileAccess.aspx?fileid=" & fid & "&amp;tid=" & tid, s.LastHtml)
+        ' the draft's author gets its file, by id and by name
+        Assert.Equal("file body", New Site(2).Get("iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & fid & "&tid=" & tid))
+        Assert.Equal("file body", New Site(2).Get("iKB/InfoNugget/ExtFunc/FileAccess.aspx?fn=" & name & "&tid=" & tid))
         s.PostBack(Nothing, "lbtnFinish")
         Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBNuggetFiles WHERE FileID = @p0 AND Details = 'the details'", fid))
     End Sub

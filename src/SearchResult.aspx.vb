@@ -103,12 +103,12 @@ Public Class SearchResult
             Dim cbEdit As Boolean = (e.Item.DataItem("CanEdit") > 0)
 
             If ViewState("IsPopup") Then
-                ' CKey "42|1.3" with InfoID 42 gives ver=1.3. In a popup, window.open becomes
+                ' CKey "42|1.3" with InfoID 42 gives vn=1.3. In a popup, window.open becomes
                 ' top.opener.open, so the view opens from the opener window.
-                CType(e.Item.FindControl("litEdit"), Literal).Text = Replace(IIf(cbView, IGWebAppSecure.Main.JSPopupWindowHTML("../InfoNugget/NuggetView.aspx?iid=" & e.Item.DataItem("InfoID") & "&ver=" & Replace(e.Item.DataItem("CKey"), e.Item.DataItem("InfoID") & "|", "", 1, 1), "_self", "View", 1024, 728, True, True, True, True, ""), "<span class='DisableStyle'>View</span>"), "window.open", "top.opener.open")
+                CType(e.Item.FindControl("litEdit"), Literal).Text = Replace(IIf(cbView, IGWebAppSecure.Main.JSPopupWindowHTML("../InfoNugget/NuggetView.aspx?iid=" & e.Item.DataItem("InfoID") & "&vn=" & Replace(e.Item.DataItem("CKey"), e.Item.DataItem("InfoID") & "|", "", 1, 1), "_self", "View", 1024, 728, True, True, True, True, ""), "<span class='DisableStyle'>View</span>"), "window.open", "top.opener.open")
             Else
                 ' The window name includes CKey, so each version opens in its own window.
-                CType(e.Item.FindControl("litEdit"), Literal).Text = IIf(cbView, IGWebAppSecure.Main.JSPopupWindowHTML("../InfoNugget/NuggetView.aspx?iid=" & e.Item.DataItem("InfoID") & "&ver=" & Replace(e.Item.DataItem("CKey"), e.Item.DataItem("InfoID") & "|", "", 1, 1), "View" & e.Item.DataItem("CKey"), "View", 1024, 728, True, True, True, True, ""), "<span class='DisableStyle'>View</span>")
+                CType(e.Item.FindControl("litEdit"), Literal).Text = IIf(cbView, IGWebAppSecure.Main.JSPopupWindowHTML("../InfoNugget/NuggetView.aspx?iid=" & e.Item.DataItem("InfoID") & "&vn=" & Replace(e.Item.DataItem("CKey"), e.Item.DataItem("InfoID") & "|", "", 1, 1), "View" & e.Item.DataItem("CKey"), "View", 1024, 728, True, True, True, True, ""), "<span class='DisableStyle'>View</span>")
             End If
 
             ' Rows with the same InfoID in a row form a group. Only the first row shows the ID,

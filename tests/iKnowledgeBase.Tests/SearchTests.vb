@@ -30,7 +30,7 @@ Public Class SearchTests
     Private Shared Function QuickSearch(ByVal web As Site, ByVal Text As String) As List(Of Integer)
         web.Get("iKB/Search/QuickSearch.aspx?bp=QuickResult.aspx")
         Dim cs As String = Csid(web.PostBack(New Dictionary(Of String, String) From {{"txtSearch", Text}, {"chkLiveOnly", "on"}, {"btnSearch", "Search"}}))
-        Return Regex.Matches(web.Get("iKB/Search/QuickResult.aspx?csid=" & cs), "NuggetView.aspx\?iid=(\d+)").Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).ToList()
+        Return Regex.Matches(web.Get("iKB/Search/QuickResult.aspx?csid=" & cs), "NuggetView.aspx\?iid=(\d+)&amp;vn=v").Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).ToList()
     End Function
 
     ''' <summary>Posts an advanced search on titles (Narrow: within the last step) and returns the result page of its step.</summary>
@@ -92,7 +92,7 @@ Public Class SearchTests
         Assert.Contains("<span id=""lblResultCount"">3</span>", html)
         html = AdvancedSearch(web, login, "alpha", True)
         Assert.Contains("<span id=""lblResultCount"">2</span>", html)
-        Assert.Contains("iid=" & one & "&", html)
+        Assert.Contains("iid=" & one & "&amp;vn=v1.00.00", html)
         Assert.Contains("iid=" & two & "&", html)
         Assert.DoesNotContain("iid=" & beta & "&", html)
     End Sub

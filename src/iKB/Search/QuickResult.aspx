@@ -20,7 +20,7 @@
 <asp:DataGrid ID="dgResult" runat="server" AutoGenerateColumns="false" AllowSorting="true" DataKeyField="CKey">
   <Columns>
     <asp:TemplateColumn HeaderText="Title" SortExpression="vwKBNuggetsV.Title"><ItemTemplate>
-      <a href='../InfoNugget/NuggetView.aspx?iid=<%# Eval("InfoID") %>&amp;ver=<%# Server.UrlEncode(Eval("Version").ToString()) %>' target="_blank"><%# Eval("Title") %></a>
+      <a href='../InfoNugget/NuggetView.aspx?iid=<%# Eval("InfoID") %>&amp;vn=<%# Server.UrlEncode(Eval("Version").ToString()) %>' target="_blank"><%# Eval("Title") %></a>
       <div><%# Eval("Summary") %></div>
       <asp:Literal ID="litThumbnails" runat="server" />
     </ItemTemplate></asp:TemplateColumn>

@@ -12,7 +12,7 @@ INSERT INTO tblCtcRoleTags (RoleID, TagName) VALUES (1, 'Managers'), (1, 'Staff'
 -- Category 2 holds templates (hidden, Flag 2), 3 is Uncategorised.
 INSERT INTO tblKBCategories (CategoryID, Name, Target, OrderNo, ParentCategoryID, CategoryDepth, Flag) VALUES
   (1, 'General', '{Everyone}', 1, 0, 0, 0),
-  (2, 'Templates', '{admin}', 9, 0, 0, 2),
+  (2, 'Templates', '{Everyone}', 9, 0, 0, 2),
   (3, 'Uncategorised', '{Everyone}', 8, 0, 0, 0),
   (4, 'How-To', '{Everyone}', 1, 1, 1, 0),
   (5, 'Reference', '{Everyone}', 2, 1, 1, 0),
@@ -25,7 +25,7 @@ INSERT INTO tblKBLookup (LookupCat, LookupKey, Description, DispOrder, SortOrder
   ('NuggetSecSetting', 'Admin', '{admin}', 0, 0),
   ('Directories', 'KB_FileRootDir', :'rundir' || '/files/', 0, 0),
   ('Directories', 'KB_FileTempDir', :'rundir' || '/temp/', 0, 0),
-  ('MainSetting', 'DMMode', '1', 0, 0),
+  ('MainSetting', 'DMMode', '2', 0, 0),   -- document management plus: drafts show their Approval and Subscription phases
   ('AppSettings', 'DebugLvl', '0', 0, 0),
   ('ThumbnailSettings', 'ThumbnailsOnUpload', '1', 0, 0),
   ('ThumbnailSettings', 'ThumbnailsWidth', '120', 0, 0),
@@ -67,5 +67,11 @@ SELECT setval(pg_get_serial_sequence('tblSecLogins', 'loginid'), 3),
        setval(pg_get_serial_sequence('tblKBCategories', 'categoryid'), 7),
        setval(pg_get_serial_sequence('tblKBNuggets', 'infoid'), 1);
 
--- issue 5: document management plus, so drafts show their Approval and Subscription phases.
-UPDATE tblKBLookup SET Description = '2' WHERE LookupCat = 'MainSetting' AND LookupKey = 'DMMode';
+-- Files kept beside this script (a fresh start empties files/): the default folio's NoPreview image
+-- (and its thumbnail NoPreviewt.png), shown for a template without a TemplatePreview, and one layout template.
+INSERT INTO tblKBUploadFiles (FileName, FilePath, UploadedBy) VALUES
+  ('NoPreview.png', :'rundir' || '/../NoPreview.png', 1),
+  ('Plain.htm', :'rundir' || '/../Plain.htm', 1);
+INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID, PageOrder, FileType)
+  SELECT 1, 'v1.00.00', FileID, 255, 2 FROM tblKBUploadFiles WHERE FileName = 'NoPreview.png';
+INSERT INTO tblKBViewTemplates (ViewTemplateID, FileID) SELECT 'Plain', FileID FROM tblKBUploadFiles WHERE FileName = 'Plain.htm';

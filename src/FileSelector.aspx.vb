@@ -303,6 +303,13 @@ ErrHandler:
         lbtnPickInfoNugget.Visible = Not Enable
     End Sub
 
+    Private Sub cpNuggetCat_OnCategoryIDChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles cpNuggetCat.OnCategoryIDChange
+        UpdThumbnailCtrlLinkCatID(cpNuggetCat.CategoryID)
+        UpdThumbnailCtrlLinkInfoID(-1)
+        ToggleSelectNuggetMode(True)
+        LoadInfoNuggetList()
+    End Sub
+
     Private Sub LockAttach(ByVal Lock As Boolean)
         lbtnBack.Visible = Not Lock
     End Sub

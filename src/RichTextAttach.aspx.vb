@@ -218,11 +218,11 @@ Public Class RichTextAttach
             FileID = edtFunction.SaveNuggetEditorHTML(rtTmpEncode, InfoID, Version, Nothing, Nothing, 0, Nothing, 2, lblErrMsgs.Text)
             If FileID <= 0 Then modKBCore.ModuleLog("Err in SaveNuggetEditorHTML: " & lblErrMsgs.Text, modLogging.SeverityLvl.ErrorNotify)
         End If
-        SaveFileID(FileID)
 
         'raise the redirect and change the dialog close UI and folio ID to the new FileID if it's not passed
         If Len(lblErrMsgs.Text) > 0 Then Exit Sub
         FileAttachCtrlPostBack(InfoID, FileID)
+        SaveFileID(FileID)
         lblStatus.Text = "Saved"
         lblStatus.Visible = True
     End Sub

@@ -1,7 +1,7 @@
 Imports System.Net.Http
 Imports System.Text.RegularExpressions
 
-''' <summary>Issue 6: page layout of a draft, the file and image pickers, and editing one HTML file of a folio.</summary>
+''' <summary>Page layout of a draft, the file and image pickers, and editing one HTML file of a folio.</summary>
 Public Class EditorTests
 
     Private Shared Function Editor(ByVal Html As String) As String
@@ -27,6 +27,49 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub LayoutTemplateLoadsForAnAdminAndTheDraftsOwnPageForItsAuthor()
+        Dim plain As String = CStr(Site.Db("SELECT FileID FROM tblKBViewTemplates WHERE ViewTemplateID = 'Plain'"))
+        Dim admin As New Site(1)
+        admin.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & CInt(Site.Db("INSERT INTO tblKBTempNuggets (Title, CreatedBy, CheckedOutBy) VALUES ('layout admin', 1, 1) RETURNING TempID")))
+        Assert.Contains("<h1>Heading</h1>", Editor(admin.PostBack(Site.Fields("ddlViewTemplates", plain, "btnLoad", "Load"))))
+        Dim tid As Integer = NuggetEditTests.NewDraft(2, "layout own")
+        Dim web As New Site(2)
+        web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)
+        web.PostBack(Site.Fields("edtRT", "<p>Own page</p>"), "edtRT", "save")
+        web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)
+        Dim own As String = CStr(Site.Db("SELECT FileID FROM tblKBTempNuggetFiles WHERE TempID = @p0", tid))
+        Assert.Contains("do not have access", web.PostBack(Site.Fields("ddlViewTemplates", plain, "btnLoad", "Load")))
+        Assert.Equal("<p>Own page</p>", Editor(web.PostBack(Site.Fields("ddlViewTemplates", own, "btnLoad", "Load"))))
+    End Sub
+
+    <Fact>
+    Public Sub TemplatesAreOfferedToEveryLoginWithTheDefaultPreview()
+        Assert.Matches("cfid=1\D", New Site(2).Get("iKB/InfoNugget/ExtFunc/RichTextTemplateSelector.aspx?tid=TemplateNugget"))
+        Dim img As Byte() = New Site(2).GetBytes("iKB/InfoNugget/ExtFunc/ThumbnailAccessViaIID.aspx?iid=1&fn=TemplatePreview&diid=1&dfn=NoPreview")
+        Assert.Equal("PNG", Text.Encoding.ASCII.GetString(img, 1, 3))
+    End Sub
+
+    <Fact>
+    Public Sub FileSelectorListsAnotherFoliosFilesThroughItsCategory()
+        Dim cat As Integer = CInt(Site.Db("INSERT INTO tblKBCategories (Name, Target, ParentCategoryID, CategoryDepth, Flag) VALUES ('selector cat', '{Everyone}', 1, 1, 0) RETURNING CategoryID"))
+        Dim iid As Integer = NewFolio("selector other " & cat)
+        Site.Db("INSERT INTO tblKBNuggetCategory (InfoID, CategoryID) VALUES (@p0, @p1); INSERT INTO tblKBNuggetSecurity (InfoID, Permission, Target) VALUES (@p0, 5, '{Everyone}')", iid, cat)
+        Site.Db("WITH f AS (INSERT INTO tblKBUploadFiles (FileName) VALUES ('linked.txt') RETURNING FileID) INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID) SELECT @p0, 'v1', FileID FROM f", iid)
+        Dim web As New Site(2)
+        web.Get("iKB/InfoNugget/ExtFunc/FileSelector.aspx?cid=tbc&iid=-1&cv=2&lid=-1&lcid=-1")
+        web.PostBack(Site.Fields("cpNuggetCat", CStr(cat)), "cpNuggetCat")
+        Dim pick As String = Regex.Match(web.LastHtml, "__doPostBack\(&#39;([^&]*lbtnSelectInfoNugget)&#39;,&#39;&#39;\)"">selector other").Groups(1).Value
+        Assert.Contains("FileAccess.aspx?iid=" & iid & "&fn=linked.txt", web.PostBack(Nothing, pick))
+    End Sub
+
+    <Fact>
+    Public Sub ThumbnailViewersHostPastesTheClickedImageIntoItsEditor()
+        Dim html As String = New Site(2).Get("iKB/ControlsExample.aspx?iid=1")
+        Assert.Contains("<textarea name=""rtec$rte"" id=""rtec_rte""", html)
+        Assert.Contains("function InsertImg(html) { getRadEditorObject('rtec_rte').pasteHtml(html); }", html)
+    End Sub
+
+    <Fact>
     Public Sub FileUploadedInTheSelectorIsListedAndCanBeRemoved()
         Dim iid As Integer = NewFolio("h6 selector folio")
         Dim web As New Site(1)
@@ -47,11 +90,12 @@ Public Class EditorTests
         Dim iid As Integer = CInt(Regex.Match(web.LastUrl, "iid=(\d+)").Groups(1).Value)
         Assert.True(iid > 1)
         Assert.Contains("Saved", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "<p>First " & iid & "</p>"}}, "lbtnSave"))
+        Assert.Contains("window.opener.__doPostBack('x'", web.LastHtml)   ' a new file posts its opener back
         Dim fid As Integer = CInt(Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0 AND PageOrder = 0 AND FileType = 2", iid))
         ' Saving over the file (fid given) replaces its text; Revert reloads what is saved.
         web.Get("iKB/InfoNugget/ExtFunc/RichTextAttach.aspx?iid=" & iid & "&fid=" & fid & "&cid=x&PB=0")
         Assert.Equal("<p>First " & iid & "</p>", Editor(web.LastHtml))
-        web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "<p>Second " & iid & "</p>"}}, "lbtnSave")
+        Assert.DoesNotContain("__doPostBack('x'", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "<p>Second " & iid & "</p>"}}, "lbtnSave"))
         Assert.Equal("<p>Second " & iid & "</p>", Editor(web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "unsaved"}}, "lbtnRevert")))
     End Sub
 

@@ -1149,7 +1149,7 @@ ErrHndlr:
     End Function ' CreateInfoNugget
 
     ' Create a brand new version of an existing info nugget given InfoID with a new version number (even though it may already exists) and no new data.
-    Function CreateInfoNuggetVersion(ByVal InfoID As Integer, ByVal NewVersion As String, ByVal [ErrMsg] As String) As Boolean
+    Function CreateInfoNuggetVersion(ByVal InfoID As Integer, ByVal NewVersion As String, ByRef [ErrMsg] As String) As Boolean
         Return modKBCore.CreateInfoNuggetVersion(InfoID, NewVersion, [ErrMsg])
     End Function
 

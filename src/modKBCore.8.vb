@@ -364,7 +364,7 @@ Do_Exit:
         GetViewTemplate = ExecSQLDR("SELECT TOP 1 ViewTemplateID, FileID, Security FROM tblKBViewTemplates WHERE ViewTemplateID = " & modData.SQLQuotes(ViewTemplateID, DBType.DBStringN), dt, 240, False, "") = 1
     End Function
 
-    Friend Function GetViewTemplates(ByRef dt As DataTable, ByVal ErrMsg As String) As Boolean
+    Friend Function GetViewTemplates(ByRef dt As DataTable, ByRef ErrMsg As String) As Boolean
         ' No templates gives False, the same as a failed query.
         GetViewTemplates = ExecSQLDR("SELECT ViewTemplateID, FileID FROM tblKBViewTemplates ORDER BY ViewTemplateID", dt, 240, False, "") > 0
     End Function

@@ -144,7 +144,7 @@ Partial Module modKBCore
 
         'tblKBNuggetVersions
         SQLstr = "SELECT TOP 1 InfoID FROM tblKBNuggetVersions WHERE InfoID=" & InfoID
-        If NZInt(ExecSQLNonQuery(SQLstr)) > 0I Then
+        If NZInt(ExecSQLScalar(SQLstr)) > 0I Then
             ErrMsg &= "<LI>Please delete all versions first."
             Return False
         End If
@@ -238,7 +238,7 @@ Partial Module modKBCore
         Return RetVal
     End Function
 
-    Friend Function CreateInfoNuggetVersion(ByVal InfoID As Integer, ByVal NewVersion As String, ByVal ErrMsg As String) As Boolean
+    Friend Function CreateInfoNuggetVersion(ByVal InfoID As Integer, ByVal NewVersion As String, ByRef ErrMsg As String) As Boolean
         Dim SQLstr As String
         Dim RetVal As Boolean = False
         SQLstr = "INSERT INTO tblKBNuggetVersions (InfoID, Version, CreatedBy) " & _

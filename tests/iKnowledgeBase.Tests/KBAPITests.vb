@@ -49,8 +49,13 @@ Public Class KBAPITests
         Dim Status As String = "", By As Integer, On1, On2, From, Upto As Date
         Assert.True(KBAPI.GetNuggetVersion(InfoID, Version, Status, By, On1, By, On2, From, Upto))
         Assert.Equal("Review", Status)
-        Assert.True(KBAPI.DeleteNugget(InfoID))
         Dim ErrMsg As String = "", T As String = "", K As String = "", S As String = "", L As String = "", C As Short
+        Assert.False(KBAPI.CreateInfoNuggetVersion(InfoID, Version, ErrMsg))   ' the version exists
+        Assert.Contains("Could not create version " & Version, ErrMsg)
+        Assert.False(KBAPI.DeleteNugget(InfoID, ErrMsg))   ' while a version remains
+        Assert.Contains("Please delete all versions first", ErrMsg)
+        Assert.True(KBAPI.DelNuggetVersion(InfoID, Version))
+        Assert.True(KBAPI.DeleteNugget(InfoID))
         Assert.False(KBAPI.GetNugget(InfoID, T, K, S, L, C, , ErrMsg))
     End Sub
 

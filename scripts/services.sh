@@ -116,7 +116,7 @@ services_wait() {
     local url=${1:-$URL} code i
     for i in $(seq 1 120); do
         code=$(curl -s -o /dev/null -w '%{http_code}' --max-time 300 "$url")
-        case $code in 000|502|504) sleep 2 ;; *) echo "$url answered $code"; return 0 ;; esac
+        case $code in 000|502|504) sleep 2 ;; *) echo "== the app answers ($code)"; return 0 ;; esac
     done
     echo "no answer from $url; see $RUN/fcgi.log" >&2
     return 1
@@ -124,7 +124,6 @@ services_wait() {
 
 services_start() {
     services_build && services_dirs && services_db "$1" && services_fcgi && services_nginx && services_wait || return 1
-    echo "$URL"
 }
 
 services_stop() {

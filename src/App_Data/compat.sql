@@ -56,7 +56,7 @@ CREATE FUNCTION cvt_int(text) RETURNS integer LANGUAGE sql IMMUTABLE
   AS $$ SELECT CASE WHEN btrim($1) = '' THEN 0 ELSE btrim($1)::integer END $$;
 CREATE FUNCTION cvt_int(numeric) RETURNS integer LANGUAGE sql IMMUTABLE
   AS $$ SELECT trunc($1)::integer $$;
--- issue 9: REPLACE(x, '', y) gives x back, as on SQL Server (citext's own replace would put y
+-- REPLACE(x, '', y) gives x back, as on SQL Server (citext's own replace would put y
 -- between every character); otherwise citext's replace: every match, without case.
 CREATE OR REPLACE FUNCTION replace(citext, citext, citext) RETURNS text LANGUAGE sql IMMUTABLE
   AS $$ SELECT CASE WHEN $2 = '' THEN $1::text ELSE regexp_replace($1::text, regexp_replace($2::text, '([^a-zA-Z_0-9])', E'\\\\\\1', 'g'), $3::text, 'gi') END $$;

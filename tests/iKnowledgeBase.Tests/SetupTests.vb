@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
 
-''' <summary>The setup pages (issue 10): category settings, dependencies, templates for other modules, file paths.</summary>
+''' <summary>The setup pages: category settings, dependencies, templates for other modules, file paths.</summary>
 Public Class SetupTests
 
     Private Shared Function Unique(ByVal Prefix As String) As String

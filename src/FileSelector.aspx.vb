@@ -310,6 +310,12 @@ ErrHandler:
         LoadInfoNuggetList()
     End Sub
 
+    Private Sub lbtnPickInfoNugget_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lbtnPickInfoNugget.Click
+        UpdThumbnailCtrlLinkInfoID(-1)
+        ToggleSelectNuggetMode(True)
+        LoadInfoNuggetList()
+    End Sub
+
     Private Sub LockAttach(ByVal Lock As Boolean)
         lbtnBack.Visible = Not Lock
     End Sub

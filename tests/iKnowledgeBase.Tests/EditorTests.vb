@@ -45,7 +45,7 @@ Public Class EditorTests
     <Fact>
     Public Sub TemplatesAreOfferedToEveryLoginWithTheDefaultPreview()
         Assert.Matches("cfid=1\D", New Site(2).Get("iKB/InfoNugget/ExtFunc/RichTextTemplateSelector.aspx?tid=TemplateNugget"))
-        Dim img As Byte() = New Site(2).GetBytes("iKB/InfoNugget/ExtFunc/ThumbnailAccessViaIID.aspx?iid=1&fn=TemplatePreview&diid=1&dfn=NoPreview")
+        Dim img As Byte() = New Site(2).GetBytes("iKB/InfoNugget/ExtFunc/ThumbnailAccessViaIID.aspx?iid=1&fn=TemplatePreview&diid=2&dfn=NoPreview")
         Assert.Equal("PNG", Text.Encoding.ASCII.GetString(img, 1, 3))
     End Sub
 
@@ -60,6 +60,7 @@ Public Class EditorTests
         web.PostBack(Site.Fields("cpNuggetCat", CStr(cat)), "cpNuggetCat")
         Dim pick As String = Regex.Match(web.LastHtml, "__doPostBack\(&#39;([^&]*lbtnSelectInfoNugget)&#39;,&#39;&#39;\)"">selector other").Groups(1).Value
         Assert.Contains("FileAccess.aspx?iid=" & iid & "&fn=linked.txt", web.PostBack(Nothing, pick))
+        Assert.Matches("lbtnSelectInfoNugget&#39;,&#39;&#39;\)"">selector other", web.PostBack(Nothing, "lbtnPickInfoNugget"))   ' the title lists the category's folios again
     End Sub
 
     <Fact>

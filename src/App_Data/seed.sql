@@ -1,4 +1,4 @@
--- Seed rows: settings, categories, one template folio, logins and contacts.
+-- Seed rows: settings, categories, one template folio, the default folio, logins and contacts.
 -- Run with psql -v rundir=/abs/path/src/App_Data/run. The code appends "\name" to both folders;
 -- the trailing / keeps that inside files/ and temp/ even where \ is not turned into /.
 
@@ -46,6 +46,7 @@ INSERT INTO tblKBLookup (LookupCat, LookupKey, Description, DispOrder, SortOrder
   ('FieldDataValueList', 'Priority', 'Low|Medium|High', 0, 0),
   ('KeywordParseSQL', 'KeywordParseSQL', '', 0, 0),
   ('NuggetTemplate', 'QuickAdd', '1', 0, 0),
+  ('DefaultNugget', 'DefaultNugget', '2', 0, 0),
   ('FileQuickAddFlds', 'QuickAdd', 'Title|Summary', 0, 0);
 
 INSERT INTO tblKBFieldNames (FieldName, FieldType) VALUES ('Author', 4), ('Review Date', 1), ('Priority', 5);
@@ -61,11 +62,18 @@ INSERT INTO tblKBNuggetSecurity (InfoID, Permission, Target) VALUES
   (1, 1, 'c{Creator}'), (1, 2, 'c{Creator};{Everyone}'), (1, 3, 'c{Creator}'),
   (1, 4, 'c{Creator}'), (1, 5, '{Everyone}');
 
+-- Default folio 2 (KBAPI.DefaultInfoID): live, in no category, read by everyone; it holds the NoPreview image below.
+INSERT INTO tblKBNuggets (InfoID, Title, LatestVer, ReqdApprovalCnt, PostedOn) VALUES (2, 'Default', 'v1.00.00', 0, now());
+INSERT INTO tblKBNuggetVersions (InfoID, Version, Status, CreatedBy, PostedBy, PostedOn)
+  VALUES (2, 'v1.00.00', 'Live', 1, 1, now());
+INSERT INTO tblKBNuggetSecurity (InfoID, Permission, Target) VALUES
+  (2, 1, '{admin}'), (2, 2, '{admin}'), (2, 3, '{admin}'), (2, 4, '{admin}'), (2, 5, '{Everyone}');
+
 -- Explicit ids above do not move the identity sequences.
 SELECT setval(pg_get_serial_sequence('tblSecLogins', 'loginid'), 3),
        setval(pg_get_serial_sequence('tblCtcRoles', 'roleid'), 3),
        setval(pg_get_serial_sequence('tblKBCategories', 'categoryid'), 7),
-       setval(pg_get_serial_sequence('tblKBNuggets', 'infoid'), 1);
+       setval(pg_get_serial_sequence('tblKBNuggets', 'infoid'), 2);
 
 -- Files kept beside this script (a fresh start empties files/): the default folio's NoPreview image
 -- (and its thumbnail NoPreviewt.png), shown for a template without a TemplatePreview, and one layout template.
@@ -73,5 +81,5 @@ INSERT INTO tblKBUploadFiles (FileName, FilePath, UploadedBy) VALUES
   ('NoPreview.png', :'rundir' || '/../NoPreview.png', 1),
   ('Plain.htm', :'rundir' || '/../Plain.htm', 1);
 INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID, PageOrder, FileType)
-  SELECT 1, 'v1.00.00', FileID, 255, 2 FROM tblKBUploadFiles WHERE FileName = 'NoPreview.png';
+  SELECT 2, 'v1.00.00', FileID, 255, 2 FROM tblKBUploadFiles WHERE FileName = 'NoPreview.png';
 INSERT INTO tblKBViewTemplates (ViewTemplateID, FileID) SELECT 'Plain', FileID FROM tblKBUploadFiles WHERE FileName = 'Plain.htm';

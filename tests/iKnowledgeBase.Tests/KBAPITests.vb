@@ -9,7 +9,7 @@ Public Class KBAPITests
         Dim ErrMsg As String = ""
         Dim TempPath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".htm")
         File.WriteAllText(TempPath, FileText)
-        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)
+        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.GetNuggetTemplateInfoID("QuickAdd"), ErrMsg)
         KBAPI.UpdTempNuggetMainInfo(TempID, Title, "api", "Made through KBAPI")
         KBAPI.AddTempNuggetFile(TempID, "notes.htm", TempPath, "Notes", 1, "Notes", 1, ErrMsg)
         Dim InfoID As Integer
@@ -25,7 +25,7 @@ Public Class KBAPITests
         Dim ErrMsg As String = ""
         Dim TempPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".htm")
         IO.File.WriteAllText(TempPath, "<p>Book leave a week ahead.</p>")
-        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)   ' check out a new folio
+        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.GetNuggetTemplateInfoID("QuickAdd"), ErrMsg)   ' check out a new folio
         KBAPI.UpdTempNuggetMainInfo(TempID, "Leave policy", "leave", "How to book leave")
         KBAPI.AddTempNuggetFile(TempID, "leave.htm", TempPath, "The policy", 1, "Policy", 1, ErrMsg)
         Dim InfoID As Integer, Version As String = ""
@@ -111,7 +111,7 @@ Public Class KBAPITests
         File.WriteAllText(Upload, "up")
         Assert.True(KBAPI.UploadFile(Upload, InfoID, Version, "Uploaded", 2, "Up", 1, ErrMsg) > 0, ErrMsg)
         Assert.Equal(2, KBAPI.GetNuggetFilesDT(InfoID, Version, dt))
-        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)
+        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.GetNuggetTemplateInfoID("QuickAdd"), ErrMsg)
         Dim FileID As Integer = KBAPI.DirectInsertFileID("pushed.htm", TempID)
         Assert.True(KBAPI.AppendBytesToFile(FileID, Text.Encoding.UTF8.GetBytes("<p>first ")))
         Assert.True(KBAPI.AppendBytesToFile(FileID, Text.Encoding.UTF8.GetBytes("second</p>")))
@@ -126,7 +126,7 @@ Public Class KBAPITests
     Public Sub DraftApproversAreCounted()
         Site.SignInHere(2)
         Dim ErrMsg As String = ""
-        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)
+        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.GetNuggetTemplateInfoID("QuickAdd"), ErrMsg)
         Assert.True(KBAPI.AddTempNuggetApprovalBy(TempID, 3, 1, ErrMsg), ErrMsg)
         Assert.Equal(1S, KBAPI.TempApprovalCount(TempID))
     End Sub
@@ -135,7 +135,7 @@ Public Class KBAPITests
     Public Sub DraftRefusesADuplicateFileNameAndCanBeDiscarded()
         Site.SignInHere(2)
         Dim ErrMsg As String = ""
-        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg)
+        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.GetNuggetTemplateInfoID("QuickAdd"), ErrMsg)
         Dim One As String = Path.GetTempFileName(), Two As String = Path.GetTempFileName()
         Assert.True(KBAPI.AddTempNuggetFile(TempID, "same.htm", One, , , , , ErrMsg) > 0, ErrMsg)
         Assert.Equal(0, KBAPI.AddTempNuggetFile(TempID, "same.htm", Two, , , , , ErrMsg))
@@ -150,7 +150,7 @@ Public Class KBAPITests
         Site.SignInHere(CInt(Site.Db("INSERT INTO tblSecLogins (LoginName, DispName, Email) VALUES ('kbapitest', 'KBAPI Test', 'kbapitest@example.com') RETURNING LoginID")))
         Assert.Equal("no", KBAPI.GenDraftsStats())
         Dim ErrMsg As String = ""
-        Assert.True(KBAPI.CreateNuggetFromTemplate(KBAPI.DefaultInfoID, ErrMsg) > 0, ErrMsg)
+        Assert.True(KBAPI.CreateNuggetFromTemplate(KBAPI.GetNuggetTemplateInfoID("QuickAdd"), ErrMsg) > 0, ErrMsg)
         Assert.Equal("1", KBAPI.GenDraftsStats())
     End Sub
 

@@ -44,6 +44,7 @@ Public Class WorkListTests
             Dim tid As String = Regex.Match(web.PostBack(New Dictionary(Of String, String) From {{"ddlTemplates", "1"}, {"btnCreate", "Create"}}),
                                             "window.open\('NuggetEdit.aspx\?tid=(\d+)'").Groups(1).Value
             Assert.Equal(login, CInt(Site.Db("SELECT CheckedOutBy FROM tblKBTempNuggets WHERE TempID = @p0", CInt(tid))))
+            Assert.Equal(0L, Site.Db("SELECT COUNT(*) FROM tblKBTempNuggetFiles WHERE TempID = @p0", CInt(tid)))   ' no file until one is uploaded
         Next
     End Sub
 

@@ -132,9 +132,9 @@ Public Class FileAccess
             RequestedFileContext += FileContext.Linking_ExplicitFileID
 
             If Not InfoID = Nothing Then
-                RequestedFileContext += FileContext.Nugget
+                RequestedFileContext = RequestedFileContext Or FileContext.Nugget
             ElseIf Not TempID = Nothing Then
-                RequestedFileContext += FileContext.TempNugget
+                RequestedFileContext = RequestedFileContext Or FileContext.TempNugget
             End If
         ElseIf Len(FileName) > 0 Then
             If InfoID > 0 Then
@@ -143,10 +143,10 @@ Public Class FileAccess
                 Else
                     RequestedFileContext += FileContext.Linking_RelativeToNugget
                 End If
-                RequestedFileContext += FileContext.Nugget
+                RequestedFileContext = RequestedFileContext Or FileContext.Nugget
             ElseIf TempID > 0 Then
                 RequestedFileContext += FileContext.Linking_ExplicitNugget
-                RequestedFileContext += FileContext.TempNugget
+                RequestedFileContext = RequestedFileContext Or FileContext.TempNugget
             ElseIf (RequestedFileContext And FileContext.Nesting_Yes) > 0 Then
                 'Extract true origins from referrer and try resolve
                 RequestedFileContext += FileContext.Linking_RelativeToLocal
@@ -226,7 +226,12 @@ Public Class FileAccess
                 InfoID = NZInt(Regex.Replace(Request.UrlReferrer.Query, ".*[?&]iid=(\d+).*", "$1", RegexOptions.IgnoreCase), 0) 'in case nuggetview.aspx is ever split up, it should carry this query to the URL
                 If InfoID > 0 Then
                     'UrlReferrer is a nugget
-                    Version = Regex.Replace(Request.UrlReferrer.Query, ".*[?&]vn=([^&]+).*", "$1", RegexOptions.IgnoreCase)
+                    If InStr(Request.UrlReferrer.Query, "vn=") <> 0 Then
+                        Version = Regex.Replace(Request.UrlReferrer.Query, ".*[?&]vn=([^&]+).*", "$1", RegexOptions.IgnoreCase)
+                    End If
+                    If Len(Version) < 1 Then
+                        Version = GetRelevantVer(InfoID, True)
+                    End If
                     GetKBFileRecord(InfoID, Version, FileName, attDT)
                     'Elevate to nugget expected
                     RequestedFileContext += FileContext.Nugget

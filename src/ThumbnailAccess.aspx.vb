@@ -92,9 +92,9 @@ Partial Public Class ThumbnailAccess
         If FileID > 0 Then
             FileCtx += FileContext.Linking_ExplicitFileID
             If InfoID Then
-                FileCtx += FileContext.Nugget
+                FileCtx = FileCtx Or FileContext.Nugget
             ElseIf TempID Then
-                FileCtx += FileContext.TempNugget
+                FileCtx = FileCtx Or FileContext.TempNugget
             End If
         ElseIf Len(FileName) > 0 Then
             '//Try to figure out through infoid and filename only
@@ -104,10 +104,10 @@ Partial Public Class ThumbnailAccess
                 Else
                     FileCtx += FileContext.Linking_RelativeToNugget
                 End If
-                FileCtx += FileContext.Nugget
+                FileCtx = FileCtx Or FileContext.Nugget
             ElseIf TempID > 0 Then
                 FileCtx += FileContext.Linking_ExplicitNugget
-                FileCtx += FileContext.TempNugget
+                FileCtx = FileCtx Or FileContext.TempNugget
             ElseIf FileCtx And FileContext.Nesting_Yes Then
                 FileCtx += FileContext.Linking_RelativeToLocal
             Else
@@ -162,7 +162,10 @@ Partial Public Class ThumbnailAccess
                 Else
                     InfoID = NZInt(System.Text.RegularExpressions.Regex.Replace(Request.UrlReferrer.Query, ".*[?&]iid=(\d+).*", "$1", Text.RegularExpressions.RegexOptions.IgnoreCase), 0)
                     If InfoID > 0 Then
-                        Version = System.Text.RegularExpressions.Regex.Replace(Request.UrlReferrer.Query, ".*[?&]vn=([^&]+).*", "$1", Text.RegularExpressions.RegexOptions.IgnoreCase)
+                        If InStr(Request.UrlReferrer.Query, "vn=") Then
+                            Version = System.Text.RegularExpressions.Regex.Replace(Request.UrlReferrer.Query, ".*[?&]vn=([^&]+).*", "$1", Text.RegularExpressions.RegexOptions.IgnoreCase)
+                        End If
+                        If Len(Version) < 1 Then Version = GetRelevantVer(InfoID, True)
                         Call GetKBFileRecord(InfoID, Version, FileName, tblFile)
                         RequestedFileContext += FileContext.Nugget
                     Else

@@ -99,7 +99,7 @@ Partial Public Class ThumbnailAccessViaIID
         If FileID > 0 Then
             FileCtx += FileContext.Linking_ExplicitFileID
             If InfoID Then
-                FileCtx += FileContext.Nugget
+                FileCtx = FileCtx Or FileContext.Nugget
             ElseIf TempID Then
                 FileCtx += FileContext.TempNugget
             End If

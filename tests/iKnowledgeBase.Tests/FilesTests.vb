@@ -25,6 +25,9 @@ Public Class FilesTests
         Assert.Contains("h8list.txt", web.Get(ExtFunc & "FileList.aspx?iid=" & iid))
         Assert.Equal(bytes, web.GetBytes(ExtFunc & "FileAccess.aspx?fileid=" & fid))
         Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBUsageLogs WHERE FileID=@p0 AND LoginID=2", fid))
+        ' a link by name alone in a folio shown without its version
+        web.Referrer("iKB/InfoNugget/NuggetView.aspx?iid=" & iid)
+        Assert.Equal(bytes, web.GetBytes(ExtFunc & "FileAccess.aspx?fn=h8list.txt"))
     End Sub
 
     <Fact>
@@ -38,6 +41,15 @@ Public Class FilesTests
         ' by folio and name prefix, and the default image when the folio has no such image
         Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccessViaIID.aspx?iid=" & iid & "&fn=h8thu"))
         Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccessViaIID.aspx?iid=" & iid & "&fn=none&diid=" & iid & "&dfn=h8thu"))
+        ' from the rich text attach page, from a nested thumbnail without a version, and a draft's from the page layout
+        web.Referrer(ExtFunc & "RichTextAttach.aspx?iid=" & iid)
+        Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccess.aspx?iid=" & iid & "&vn=v1.00.00&fn=h8thumb.png"))
+        web.Referrer(ExtFunc & "ThumbnailAccess.aspx?iid=" & iid)
+        Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccess.aspx?fn=h8thumb.png"))
+        Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (InfoID, Version, Title, CreatedBy, CheckedOutBy) VALUES (@p0, 'v1.00.00', 'h4 temp', 2, 2) RETURNING TempID", iid))
+        Site.Db("INSERT INTO tblKBTempNuggetFiles (TempID, FileID) VALUES (@p0, @p1); INSERT INTO tblKBTempNuggetSecurity (TempID, Permission, Target) VALUES (@p0, 2, 'c{alice}'); UPDATE tblKBNuggetSecurity SET Target='c{bob}' WHERE InfoID=@p2", tid, fid, iid)
+        web.Referrer("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)
+        Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccess.aspx?fileid=" & fid & "&tid=" & tid))
     End Sub
 
     <Fact>
@@ -63,6 +75,8 @@ Public Class FilesTests
         Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (InfoID, Version, Title, CreatedBy, CheckedOutBy) VALUES (@p0, 'v1.00.00', 'h8 temp', 2, 2) RETURNING TempID", iid))
         Site.Db("INSERT INTO tblKBTempNuggetFiles (TempID, FileID) VALUES (@p0, @p1); INSERT INTO tblKBTempNuggetSecurity (TempID, Permission, Target) VALUES (@p0, 2, 'c{alice}')", tid, fid)
         Assert.Equal("temp copy", web.Get(ExtFunc & "FileAccess.aspx?fileid=" & fid & "&tid=" & tid))
+        web.Referrer("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)
+        Assert.Equal("temp copy", web.Get(ExtFunc & "FileAccess.aspx?fn=h8temp.txt&tid=" & tid))
         ' bob may view the folio but not the draft
         Assert.Contains("you do not have access to the file", New Site(3).Get(ExtFunc & "FileAccess.aspx?fileid=" & fid & "&tid=" & tid))
     End Sub

@@ -86,6 +86,11 @@ Partial Public Class Site
         Return LastHtml
     End Function
 
+    ''' <summary>Sends the page at Path as the Referer of the requests that follow.</summary>
+    Public Sub Referrer(ByVal Path As String)
+        mClient.DefaultRequestHeaders.Referrer = New Uri(New Uri(BaseUrl), Path)
+    End Sub
+
     Public Function GetBytes(ByVal Path As String) As Byte()
         Return mClient.GetByteArrayAsync(New Uri(New Uri(BaseUrl), Path)).Result
     End Function

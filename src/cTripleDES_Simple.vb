@@ -104,6 +104,7 @@ L0:
     End Function
 
     Friend Function SimpleDecrypt_URLSafe(ByVal Data As String, ByVal Passphrase As String) As String
+        On Error GoTo L0
         '   Simple, Dec string function
         '   Check for salt
         Dim i As Integer = InStr(Data, "|")
@@ -131,6 +132,7 @@ L0:
         Else
             Return s
         End If
+L0:
         Return ""
     End Function
 

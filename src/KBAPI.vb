@@ -1208,10 +1208,10 @@ ErrHndlr:
 
     ''' <summary>
     ''' Values used when an argument is omitted: Nothing for the text fields, -1 for the approval
-    ''' count, and #12:00:00 PM# for both dates. That date literal is noon on 1 January 0001. It
-    ''' equals neither NullDate (1 January 1900) nor Date.MinValue (midnight of that same day).
+    ''' count, and #12:00:00 AM# (Date.MinValue) for both dates. Each of these leaves its field
+    ''' unchanged.
     ''' </summary>
-    Function UpdTempNuggetMainInfo(ByVal TempID As Integer, Optional ByVal Title As String = Nothing, Optional ByVal Keywords As String = Nothing, Optional ByVal Summary As String = Nothing, Optional ByVal ReqdApprovalCnt As Integer = -1, Optional ByVal Status As String = Nothing, Optional ByVal EffectDateFrom As Date = #12:00:00 PM#, Optional ByVal EffectDateTo As Date = #12:00:00 PM#, Optional ByRef ErrMsg As String = "") As Boolean
+    Function UpdTempNuggetMainInfo(ByVal TempID As Integer, Optional ByVal Title As String = Nothing, Optional ByVal Keywords As String = Nothing, Optional ByVal Summary As String = Nothing, Optional ByVal ReqdApprovalCnt As Integer = -1, Optional ByVal Status As String = Nothing, Optional ByVal EffectDateFrom As Date = #12:00:00 AM#, Optional ByVal EffectDateTo As Date = #12:00:00 AM#, Optional ByRef ErrMsg As String = "") As Boolean
         Return modKBCore.UpdTempNuggetMainInfo(TempID, Title, Keywords, Summary, ReqdApprovalCnt, Status, EffectDateFrom, EffectDateTo, ErrMsg)
     End Function
 #End Region

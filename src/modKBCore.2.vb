@@ -32,10 +32,11 @@ Partial Module modKBCore
 		If Not CanAccessTemp(TempID, KBAPI.SecPermission.Edit) Then
 			ErrMsg &= "<LI>I'm sorry, you do not have the necessary permissions to edit this folio. Please check with your administrator for support."
 		Else
-			' Other pages of this draft holding PageOrder 1 are moved to 2.
-			' GetTempNuggetDefaultPage takes the TOP 1 row with PageOrder 1, so a leftover row
-			' would compete with the chosen page.
+			' Other pages of this draft holding PageOrder 1 are moved to 2, and the chosen page
+			' takes 1. GetTempNuggetDefaultPage takes the TOP 1 row with PageOrder 1, so a leftover
+			' row would compete with the chosen page.
 			ExecSQLNonQuery("UPDATE tblKBTempNuggetFiles SET PageOrder = 2 WHERE TempID = " & TempID & " AND PageOrder = 1 AND FileID <> " & FileID)
+			UpdTempNuggetFile(TempID, FileID, , 1)
 			' The result reflects only the keyword parse flag call, not whether any page was
 			' moved.
 			ret = SetHTMLKeywordParseFlag(FileID, True)

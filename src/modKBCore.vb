@@ -92,7 +92,7 @@ Partial Module modKBCore
 	''' <summary>
 	''' Nothing and -1 mean "leave unchanged", so an approval count of -1 can never be stored.
 	''' </summary>
-	Friend Function UpdTempNuggetMainInfo(ByVal TempID As Integer, Optional ByVal Title As String = Nothing, Optional ByVal Keywords As String = Nothing, Optional ByVal Summary As String = Nothing, Optional ByVal ReqdApprovalCnt As Integer = -1, Optional ByVal Status As String = Nothing, Optional ByVal EffectDateFrom As Date = #12:00:00 PM#, Optional ByVal EffectDateTo As Date = #12:00:00 PM#, Optional ByRef ErrMsg As String = "") As Boolean
+	Friend Function UpdTempNuggetMainInfo(ByVal TempID As Integer, Optional ByVal Title As String = Nothing, Optional ByVal Keywords As String = Nothing, Optional ByVal Summary As String = Nothing, Optional ByVal ReqdApprovalCnt As Integer = -1, Optional ByVal Status As String = Nothing, Optional ByVal EffectDateFrom As Date = #12:00:00 AM#, Optional ByVal EffectDateTo As Date = #12:00:00 AM#, Optional ByRef ErrMsg As String = "") As Boolean
 		Dim sUpdate, sUpdateField As String
 
 		UpdTempNuggetMainInfo = False

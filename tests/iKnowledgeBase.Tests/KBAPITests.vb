@@ -49,6 +49,7 @@ Public Class KBAPITests
         Dim Status As String = "", By As Integer, On1, On2, From, Upto As Date
         Assert.True(KBAPI.GetNuggetVersion(InfoID, Version, Status, By, On1, By, On2, From, Upto))
         Assert.Equal("Review", Status)
+        Assert.Equal({Date.MinValue, Date.MinValue}, {From, Upto})   ' UpdTempNuggetMainInfo left the dates unset
         Dim ErrMsg As String = "", T As String = "", K As String = "", S As String = "", L As String = "", C As Short
         Assert.False(KBAPI.CreateInfoNuggetVersion(InfoID, Version, ErrMsg))   ' the version exists
         Assert.Contains("Could not create version " & Version, ErrMsg)
@@ -129,6 +130,18 @@ Public Class KBAPITests
         Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.GetNuggetTemplateInfoID("QuickAdd"), ErrMsg)
         Assert.True(KBAPI.AddTempNuggetApprovalBy(TempID, 3, 1, ErrMsg), ErrMsg)
         Assert.Equal(1S, KBAPI.TempApprovalCount(TempID))
+    End Sub
+
+    <Fact>
+    Public Sub ChosenPageBecomesTheDraftsDefaultPage()
+        Site.SignInHere(2)
+        Dim ErrMsg As String = "", dt As DataTable = Nothing
+        Dim TempID As Integer = KBAPI.CreateNuggetFromTemplate(KBAPI.GetNuggetTemplateInfoID("QuickAdd"), ErrMsg)
+        KBAPI.AddTempNuggetFile(TempID, "first.htm", Path.GetTempFileName(), , 1, , 0, ErrMsg)
+        Dim Second As Integer = KBAPI.AddTempNuggetFile(TempID, "second.htm", Path.GetTempFileName(), , 2, , 0, ErrMsg)
+        Assert.True(KBAPI.SetTempNuggetDefaultPage(TempID, Second, ErrMsg), ErrMsg)
+        Assert.True(KBAPI.GetTempNuggetDefaultPage(TempID, dt))
+        Assert.Equal(Second, CInt(dt.Rows(0)("FileID")))
     End Sub
 
     <Fact>

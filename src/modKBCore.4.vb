@@ -329,7 +329,7 @@ Partial Module modKBCore
             ResetNuggetApprovals(InfoID, Version, ErrMsg)
             Success = True
             'log the change
-            IGWebAppSecure.Main.LogChanges("tblKBNuggetData", InfoID & "|" & Version & "|" & FieldName, "Insert", "")
+            IGWebAppSecure.Main.LogChanges("tblKBNuggetData", InfoID & "|" & Version & "|" & FieldName, "Update", "")
         End If
 
         Return Success

@@ -33,6 +33,7 @@ Partial Module modKBCore
         For i = 0 To aryValueList.Length - 1
             ddl.Items.Add(aryValueList(i))
         Next
+        GetFieldValueList = True
     End Function
 
     Friend Function GetFieldValueList(Fieldname As String) As String

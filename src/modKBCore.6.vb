@@ -424,7 +424,7 @@ Partial Module modKBCore
         End If
 
         ' The file is stored before it is linked. If AssignFileToTemplate fails, -1 is returned
-        ' and the stored file is not removed here.
+        ' with a message and the stored file is removed.
         Dim FileID As Integer = modFileMgmt.AddKBFile(TempPath, Filename, ErrMsg)
         ' FileID values below 1 mean the upload failed; AddKBFile reports its own errors in
         ' ErrMsg.
@@ -433,6 +433,9 @@ Partial Module modKBCore
                 AddTemplateFile = FileID
                 ' The log key joins TemplateID, FileID and the acting login ID with "|".
                 LogChanges("tblKBTemplateFiles", TemplateID & "|" & FileID & "|" & GetCurrentLoginID, "Insert")
+            Else
+                ErrMsg &= "<LI>I'm sorry, the file could not be attached to the template. Please check with your administrator for support."
+                modFileMgmt.DelKBFile(FileID)
             End If
         End If
     End Function

@@ -87,7 +87,7 @@ Partial Module modKBCore
 
         SQL = "SELECT TOP 1 " & SQLQuotes(TemplateID, DBType.DBStringN) & " AS TemplateID, tkbuf.FileID, tkbuf.FileName, tkbuf.FilePath, tkbuf.FileStatus, tkbtf.Details," & _
             " tkbtf.PageOrder, tkbtf.PageName, tkbuf.FileInfo, tkbtf.FileType, tkbuf.UploadedBy, tkbuf.ULDate, ISNULL(vkbsl.DispName,'') AS DispName" & _
-            " FROM tblKBNuggetFiles tkbtf INNER JOIN tblKBUploadFiles tkbuf ON tkbtf.FileID = tkbuf.FileID LEFT OUTER JOIN vwKBSecLogins vkbsl ON vkbsl.LoginID = tkbuf.UploadedBy" & _
+            " FROM tblKBTemplateFiles tkbtf INNER JOIN tblKBUploadFiles tkbuf ON tkbtf.FileID = tkbuf.FileID LEFT OUTER JOIN vwKBSecLogins vkbsl ON vkbsl.LoginID = tkbuf.UploadedBy" & _
             " WHERE tkbtf.TemplateID = " & SQLQuotes(TemplateID, DBType.DBStringN) & _
             " AND tkbuf.FileID = " & FilterForSingleFileID
 
@@ -393,11 +393,11 @@ Partial Module modKBCore
                 ErrMsg &= "<LI>Could not move Category as specified Parent Category does not exist. Please check with your administrator for support."
                 Exit Function
             End If
-            ' Moving to the top level gives depth 1. Otherwise the depth is one more than the new
+            ' Moving to the top level gives depth 0. Otherwise the depth is one more than the new
             ' parent's. Example: a new parent at depth 2 puts the category at 3, its children at 4
             ' and grandchildren at 5.
             If NewParentCategoryID = 0 Then
-                NewCategoryDepth = 1
+                NewCategoryDepth = 0
             Else
                 NewCategoryDepth += 1
             End If

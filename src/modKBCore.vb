@@ -187,6 +187,8 @@ Partial Module modKBCore
 			If Not PageOrder = -1 Then AddUpdField(sUpdateField, PageOrder, "PageOrder", DBType.DBNumeric, False)
 			AddUpdField(sUpdateField, PageName, "PageName", DBType.DBStringN, False)
 			If Not FileType = -1 Then AddUpdField(sUpdateField, FileType, "FileType", DBType.DBNumeric, False)
+			' With nothing to change, this reports success without touching the database.
+			If Len(sUpdateField) = 0 Then Return True
 			sUpdate = "UPDATE tblKBTempNuggetFiles SET " & sUpdateField & " WHERE TempID=" & TempID & " AND FileID=" & FileID
 			If ExecSQLNonQuery(sUpdate, 240, False, "") > 0 Then
 				UpdTempNuggetFile = True

@@ -344,8 +344,11 @@ Partial Module modKBCore
     Dim result As Integer = 0
     If Not CanEditNuggetVer(InfoID, Version, ErrMsg) Then
     Else
-      FileID = 0
-      If AssignFileToNugget(InfoID, Version, FileID, Details, PageOrder, PageName, FileType, Nothing) Then
+      ' The stored file is copied first, since AddKBFile moves its source into the store.
+      Dim TempPath As String = TempFileDir & "\" & Filename
+      File.Copy(FilePath, TempPath, True)
+      FileID = AddKBFile(TempPath, Filename, ErrMsg)
+      If FileID >= 1 AndAlso AssignFileToNugget(InfoID, Version, FileID, Details, PageOrder, PageName, FileType, Nothing) Then
 
         ' 2016.07.26: Approvals Workflow
         ResetNuggetApprovals(InfoID, Version, ErrMsg)
@@ -369,19 +372,19 @@ Partial Module modKBCore
                                            Optional ByVal FilterByExtensions As String = "", _
                                            Optional ByRef ErrMsg As String = "") As Integer
     Dim i, intResult As Integer
-    Dim dt As DataTable = Nothing
+    Dim dt As New DataTable
     intResult = 0
     GetNuggetFilesDT(FromInfoID, FromVersion, dt, True, FilterByExtensions, ErrMsg)
     For i = 0 To dt.Rows.Count - 1
       ' A null PageOrder or FileType reads as 0, so it matches a filter of 0.
       If (NZInt(dt.Rows(i)("PageOrder"), 0) = PageOrder Or PageOrder = -1) And _
         (NZInt(dt.Rows(i)("FileType"), 0) = FileType Or FileType = -1) Then
-        XferFileToNugget(ToInfoID, ToVersion, _
+        If XferFileToNugget(ToInfoID, ToVersion, _
                        NZStr(dt.Rows(i)("FileName"), ""), NZStr(dt.Rows(i)("FilePath"), ""), _
                        NZStr(dt.Rows(i)("Details"), ""), NZInt(dt.Rows(i)("PageOrder"), 0), _
                        NZStr(dt.Rows(i)("PageName"), ""), NZInt(dt.Rows(i)("FileType"), 0), _
                        NZStr(dt.Rows(i)("FileInfo"), ""), _
-                       ErrMsg)
+                       ErrMsg) > 0 Then intResult += 1
       End If
     Next
     Return intResult
@@ -418,7 +421,7 @@ Partial Module modKBCore
   ''' <summary>
   ''' A PageOrder or FileType of -1 leaves that column unchanged. Approvals are reset and the change
   ''' logged only when the UPDATE matches a row, so a FileID not linked to this version returns
-  ''' False.
+  ''' False when there is a field to set.
   ''' </summary>
   Friend Function UpdNuggetFileDetails(ByVal InfoID As Integer, ByVal Version As String, _
                                        ByVal FileID As Integer,
@@ -439,6 +442,8 @@ Partial Module modKBCore
       If PageOrder <> -1 Then AddUpdField(strFields, PageOrder, "PageOrder", DBType.DBNumeric, False)
       AddUpdField(strFields, PageName, "PageName", DBType.DBStringN, False)
       If FileType <> -1 Then AddUpdField(strFields, FileType, "FileType", DBType.DBNumeric, False)
+      ' With nothing to change, this reports success without touching the database.
+      If Len(strFields) = 0 Then Return True
       strSQL = "UPDATE tblKBNuggetFiles SET " & strFields & _
         " WHERE InfoID=" & InfoID & " AND Version=" & SQLQuotes(Version, DBType.DBStringN) & _
           " AND FileID=" & FileID

@@ -341,6 +341,7 @@ Partial Module modKBCore
         ' A live version cannot be checked out for change.
         If IsLive(DesignatedInfoID, DesignatedVersion) Then
             ErrMsg = ErrMsg & "<LI>Unable to update folio as it is already 'Live'."
+            ClearTempSlot(TempID)
             Return RetVal
         End If
         '============================================================================

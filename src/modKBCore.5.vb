@@ -105,7 +105,7 @@ Partial Module modKBCore
         Dim sSQL As String = "UPDATE tblKBNuggetVersions SET Status = CASE WHEN EffectDateFrom <= GetDate() OR EffectDateFrom IS NULL THEN " & SQLQuotes(LiveStatus, DBType.DBStringN) & " ELSE " & SQLQuotes(PreLiveStatus, DBType.DBStringN) & " END, PostedBy = " & GetCurrentLoginID() _
                 & ", PostedOn = GetDate() WHERE InfoID=" & InfoID & " AND Version=" & SQLQuotes(Version, DBType.DBStringN)
         If ExecSQLNonQuery(sSQL) > 0 Then
-            LogChanges("tblKBNuggetVersions", InfoID & "|" & Version, LiveStatus, "")
+            LogChanges("tblKBNuggetVersions", InfoID & "|" & Version, IIf(IsLive(InfoID, Version), LiveStatus, PreLiveStatus), "")
             CanGoLive = True
 
             ' The latest-version pointer is refreshed only after the status update actually

@@ -72,9 +72,9 @@ Module modData
                 If lHasMultipleBytes Then
                     lPrefix = "N"
                 End If
-                SQLQuotes = lPrefix & "'" + sTrim(Left(Replace(psString, "'", "''"), 400)) + "'"
+                SQLQuotes = lPrefix & "'" + sTrim(Replace(Left(psString, 400), "'", "''")) + "'"
             Case Else
-                SQLQuotes = "'" + sTrim(Left(Replace(psString, "'", "''"), 200)) + "'"
+                SQLQuotes = "'" + sTrim(Replace(Left(psString, 200), "'", "''")) + "'"
         End Select
     End Function
     ''' <summary>The first column of the first row, or Nothing when there is no row or value.</summary>

@@ -17,7 +17,7 @@ Module GSSearch
         Dim sExact As String = "»"
         m = Regex.Match(sTemp, "«([^»]+)»")
         While m.Success
-            If Not Regex.IsMatch(sExact, "»" + m.Groups(1).Value + "»", RegexOptions.IgnoreCase) Then
+            If Not Regex.IsMatch(sExact, "»" + Regex.Escape(m.Groups(1).Value) + "»", RegexOptions.IgnoreCase) Then
                 sExact = sExact + m.Groups(1).Value + "»"
             End If
             sTemp = Replace(sTemp, "«" + m.Groups(1).Value + "»", "", 1, 1)
@@ -25,27 +25,27 @@ Module GSSearch
         End While
         ' A required word already listed, plain or required, is rewritten in its + form rather
         ' than added twice.
-        m = Regex.Match(sTemp, "(\+([^+\- ]+))")
+        m = Regex.Match(sTemp, "(\+([^+ ]+))")
         While m.Success
-            If Not Regex.IsMatch(sExact, "»\+?" + m.Groups(2).Value + "»", RegexOptions.IgnoreCase) Then
+            If Not Regex.IsMatch(sExact, "»\+?" + Regex.Escape(m.Groups(2).Value) + "»", RegexOptions.IgnoreCase) Then
                 sExact = sExact + m.Groups(1).Value + "»"
             Else
-                sExact = Regex.Replace(sExact, "»\+?" + m.Groups(2).Value + "»", "»" + m.Groups(1).Value + "»", RegexOptions.IgnoreCase)
+                sExact = Regex.Replace(sExact, "»\+?" + Regex.Escape(m.Groups(2).Value) + "»", "»" + m.Groups(1).Value + "»", RegexOptions.IgnoreCase)
             End If
             sTemp = Replace(sTemp, m.Groups(1).Value, "", 1, 1)
             m = m.NextMatch()
         End While
-        m = Regex.Match(sTemp, "(-([^\- ]+))")
+        m = Regex.Match(sTemp, "(?<!\S)(-([^ ]+))")
         While m.Success
-            If Not Regex.IsMatch(sExact, "»[+\-]?" + m.Groups(2).Value + "»", RegexOptions.IgnoreCase) Then
+            If Not Regex.IsMatch(sExact, "»[+\-]?" + Regex.Escape(m.Groups(2).Value) + "»", RegexOptions.IgnoreCase) Then
                 sExact = sExact + m.Groups(1).Value + "»"
             Else
                 ' Requiring and excluding the same word cancels out, and the entry is removed
                 ' entirely.
-                If Regex.IsMatch(sExact, "»\+" + m.Groups(2).Value + "»", RegexOptions.IgnoreCase) Then
-                    sExact = Regex.Replace(sExact, "»\+" + m.Groups(2).Value + "»", "»", RegexOptions.IgnoreCase)
+                If Regex.IsMatch(sExact, "»\+" + Regex.Escape(m.Groups(2).Value) + "»", RegexOptions.IgnoreCase) Then
+                    sExact = Regex.Replace(sExact, "»\+" + Regex.Escape(m.Groups(2).Value) + "»", "»", RegexOptions.IgnoreCase)
                 Else
-                    sExact = Regex.Replace(sExact, "»-?" + m.Groups(2).Value + "»", "»" + m.Groups(1).Value + "»", RegexOptions.IgnoreCase)
+                    sExact = Regex.Replace(sExact, "»-?" + Regex.Escape(m.Groups(2).Value) + "»", "»" + m.Groups(1).Value + "»", RegexOptions.IgnoreCase)
                 End If
             End If
             sTemp = Replace(sTemp, m.Groups(1).Value, "", 1, 1)
@@ -58,13 +58,13 @@ Module GSSearch
         If Len(sRegular) > 0 Then
             Dim sField As String
             For Each sField In Regex.Split(sRegular, "\s+")
-                If Not Regex.IsMatch(sExact, "»[+\-]?" + sField + "»", RegexOptions.IgnoreCase) Then
+                If Not Regex.IsMatch(sExact, "»[+\-]?" + Regex.Escape(sField) + "»", RegexOptions.IgnoreCase) Then
                     sExact = sExact + sField + "»"
                 End If
             Next
             If Len(sExact) = 1 Then
                 For Each sField In Regex.Split(Trim(sTemp), "\s+")
-                    If Not Regex.IsMatch(sExact, "»" + sField + "»", RegexOptions.IgnoreCase) Then
+                    If Not Regex.IsMatch(sExact, "»" + Regex.Escape(sField) + "»", RegexOptions.IgnoreCase) Then
                         sExact = sExact + sField + "»"
                     End If
                 Next
@@ -73,8 +73,9 @@ Module GSSearch
         Dim sSQL, sLookup As String
         Dim sFieldRiff, sTable, sPoints, sLookField, sCond, sBonusRiffs, sORFields As String
 
-        ' Nothing usable remains, for example only stop words, and no search row is written.
-        If Len(sExact) = 1 Then
+        ' Nothing usable remains, for example only stop words or only excluded words, and no search
+        ' row is written.
+        If Not Regex.IsMatch(sExact, "»[^\-»]") Then
             strError = "Invalid search string. Please refine your search string."
             Exit Function
         End If

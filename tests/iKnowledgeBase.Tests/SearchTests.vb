@@ -57,6 +57,9 @@ Public Class SearchTests
         web.Get("iKB/Search/QuickSearch.aspx?bp=QuickResult.aspx")
         Dim cs As String = Csid(web.PostBack(New Dictionary(Of String, String) From {{"txtSearch", """" & tok & " red""  +" & tok & "x -old a tyres the"}, {"btnSearch", "Search"}}))
         Assert.Equal("»" & tok & " red»+" & tok & "x»-old»tyres»", Site.Db("SELECT SearchString FROM tblKBUserSearch WHERE SearchID = @p0", CInt(cs)))
+        ' Brackets and pluses are plain text, and a hyphenated word is one word.
+        cs = Csid(web.PostBack(New Dictionary(Of String, String) From {{"txtSearch", """" & tok & " (draft"" c++ e-mail +" & tok & "-x"}, {"btnSearch", "Search"}}))
+        Assert.Equal("»" & tok & " (draft»+" & tok & "-x»c++»e-mail»", Site.Db("SELECT SearchString FROM tblKBUserSearch WHERE SearchID = @p0", CInt(cs)))
         ' An apostrophe at the stored text's 400th character is kept.
         Dim words As String = String.Join(" ", Enumerable.Range(100, 49).Select(Function(i) "item" & i)) & " writer's notes"
         cs = Csid(web.PostBack(New Dictionary(Of String, String) From {{"txtSearch", words}, {"btnSearch", "Search"}}))
@@ -65,6 +68,7 @@ Public Class SearchTests
         Dim html As String = web.PostBack(New Dictionary(Of String, String) From {{"txtSearch", "the"}, {"btnSearch", "Search"}})
         Assert.Contains("alert('Invalid search string. Please refine your search string.')", html)
         Assert.Equal("", Csid(html))
+        Assert.Contains("alert('Invalid search string. Please refine your search string.')", web.PostBack(New Dictionary(Of String, String) From {{"txtSearch", "-old"}, {"btnSearch", "Search"}}))
     End Sub
 
     <Fact>

@@ -412,6 +412,10 @@ Partial Module modKBCore
                                    Optional ByRef ErrMsg As String = "") As Boolean
     Dim fld As String
     Dim bRet As Boolean = False
+    If Not CanAccess(InfoID, SecPermission.Edit) Then
+      ErrMsg &= "<LI>I'm sorry, you do not have the necessary permissions to edit this folio. Please check with your administrator for support."
+      Return bRet
+    End If
 
     fld = String.Empty
     AddUpdField(fld, FromDate, "EffectDateFrom", DBType.DBShortDateTime, False)

@@ -86,6 +86,7 @@ Public Class KBAPITests
         Assert.False(KBAPI.IsNuggetAdmin())
         Site.SignInHere(3)
         Assert.False(KBAPI.CanAccess(InfoID, KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll))
+        Assert.False(KBAPI.UpdNuggetVersion(InfoID, Version, #1/1/2030#, #1/1/1900#))
         Assert.Equal(0, KBAPI.CheckOutNugget(InfoID, Version, KBAPI.NuggetProtocol.Edit, , , ErrMsg))
         Assert.Contains("do not have the necessary permissions", ErrMsg)
         Site.SignInHere(1)

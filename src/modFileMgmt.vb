@@ -563,10 +563,11 @@ Module modFileMgmt
                                ByVal DestinationPath As String, _
                                Optional ByVal ResizeWidth As Int32 = 0, Optional ByVal ResizeHeight As Int32 = 0) As Boolean
     Dim safeResult As Boolean = False
-    Dim Image As System.Drawing.Image = System.Drawing.Image.FromFile(Replace(SourcePath, "\", IO.Path.DirectorySeparatorChar))
+    Dim Image As System.Drawing.Image = Nothing
     Dim new_thumbnail As System.Drawing.Image = Nothing
 
     Try
+      Image = System.Drawing.Image.FromFile(Replace(SourcePath, "\", IO.Path.DirectorySeparatorChar))
       'FYI: If aspect ratio changes are necessary for other image manips (ie: technical posters coming soon!),
       '     right here at this beginning step we feed the user entered dimensions into a temporary proportional
       '     image width and height values that will then be passed to the GetThumbnailImage method.
@@ -613,7 +614,7 @@ Module modFileMgmt
       Call modKBCore.ModuleLog("Err generating thumbnails: " & ex.Message, modLogging.SeverityLvl.ErrorNotify)
     Finally
       'dispose of GDI resources as necessary
-      Image.Dispose()
+      If Not Image Is Nothing Then Image.Dispose()
       Image = Nothing
       If Not new_thumbnail Is Nothing Then
         new_thumbnail.Dispose()

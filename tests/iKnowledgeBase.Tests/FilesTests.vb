@@ -41,6 +41,10 @@ Public Class FilesTests
         ' by folio and name prefix, and the default image when the folio has no such image
         Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccessViaIID.aspx?iid=" & iid & "&fn=h8thu"))
         Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccessViaIID.aspx?iid=" & iid & "&fn=none&diid=" & iid & "&dfn=h8thu"))
+        ' A picture that no image reader opens gets no thumbnail, and is still stored.
+        Dim scanID As Integer, notPng As Byte() = Text.Encoding.UTF8.GetBytes("not a picture")
+        QuickAttach(web, "scan.png", notPng, scanID)
+        Assert.Equal(notPng, web.GetBytes(ExtFunc & "FileAccess.aspx?fileid=" & scanID))
         ' from the rich text attach page, from a nested thumbnail without a version, and a draft's from the page layout
         web.Referrer(ExtFunc & "RichTextAttach.aspx?iid=" & iid)
         Assert.Equal(thumb, web.GetBytes(ExtFunc & "ThumbnailAccess.aspx?iid=" & iid & "&vn=v1.00.00&fn=h8thumb.png"))

@@ -467,8 +467,9 @@ Module modFileMgmt
       ' Any leftover file at this path is removed first, so appended chunks start from zero bytes.
       If System.IO.File.Exists(sTargetPath) Then _
         System.IO.File.Delete(sTargetPath)
-      ' File.Create does not create folders, so the nested directory must already exist here,
-      ' unlike in MoveFile.
+      ' File.Create does not create folders, so the nested directory is made first, as in MoveFile.
+      If Not System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(sTargetPath)) Then _
+              System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(sTargetPath))
       Dim strm As System.IO.FileStream = System.IO.File.Create(sTargetPath)
       strm.Close()
       UpdKBFileRecordPath(intResult, sTargetPath)

@@ -192,7 +192,11 @@ L0:
     Friend Sub AssignDDLItemText(ByVal Text As Object, ByRef DDL As ListControl, Optional ByVal AddIfNotPresent As Boolean = True, Optional ByVal Value As String = "", Optional ByVal Index As Integer = 0)
 
         On Error GoTo L0
-        DDL.Items.FindByText(Text).Selected = True
+        Dim Item As ListItem = DDL.Items.FindByText(Text)
+        ' A text not in the list is error 5, as a missing value is in AssignDDLValue.
+        If Item Is Nothing Then Err.Raise(5)
+        DDL.ClearSelection()
+        Item.Selected = True
         Exit Sub
 
 L0:

@@ -340,7 +340,7 @@ Module modFileMgmt
             ' "2500000" has 7 digits and shows as "2.50 MB", while "999" shows as "999 B".
             Select Case Len(strResult)
               Case Is >= 10 '1,000,000,000+ bytes = 1+ gigabytes
-                strResult = Format(CInt(strResult) / 1000000000, "0.00 GB")
+                strResult = Format(CDbl(strResult) / 1000000000, "0.00 GB")
               Case Is >= 7 '1,000,000+ bytes = 1+ megabytes
                 strResult = Format(CInt(strResult) / 1000000, "0.00 MB")
               Case Is >= 4 '1,000+ bytes = 1+ kilobytes

@@ -394,7 +394,9 @@ Do_Exit:
                     End If
                 Next
             Catch ex As Exception
-                ' The first failed save ends the loop and the remaining files are skipped.
+                ' The first failed save ends the loop, the remaining files are skipped and "" is
+                ' returned.
+                UploadFile = ""
                 ModuleLog("modKBCore » UploadFile » ex.Message » " & ex.Message, modLogging.SeverityLvl.ErrorNotify, False, False)
             End Try
         Else

@@ -537,6 +537,8 @@ Partial Module modKBCore
 
             System.Web.HttpContext.Current.Response.End()
 
+        Catch ex As System.Threading.ThreadAbortException
+            ' Catch the Abort exception raised by the Response.End method.
         Catch ex As Exception
             ErrMsg &= "<LI>Unable to download file. Please try again and contact your system administrator if this problem persists."
             ModuleLog("Exception in BitTransmit DL file: " & ex.Message, SeverityLvl.ErrorNotify, False, False)

@@ -25,15 +25,15 @@ Public Class Search
 
         'Put user code to initialize the page here
         If Not IsPostBack Then
-            If Request.QueryString("tp") <> "" Then frmTop.Attributes("src") = Request.QueryString("tp")
-            If Request.QueryString("bp") <> "" Then frmBottom.Attributes("src") = Request.QueryString("bp")
+            If Request.QueryString("tp") <> "" AndAlso SearchLR.IsFrameUrl(Request.QueryString("tp")) Then frmTop.Attributes("src") = Request.QueryString("tp")
+            If Request.QueryString("bp") <> "" AndAlso SearchLR.IsFrameUrl(Request.QueryString("bp")) Then frmBottom.Attributes("src") = Request.QueryString("bp")
 
             'TopPage checks
             sTopPage = frmTop.Attributes("src")
             sBottomPage = frmBottom.Attributes("src")
 
-            frmTop.Attributes("src") &= "&bp=" & sBottomPage
-            frmBottom.Attributes("src") &= "&tp=" & sTopPage
+            frmTop.Attributes("src") &= "&bp=" & System.Web.HttpUtility.UrlEncode(sBottomPage)
+            frmBottom.Attributes("src") &= "&tp=" & System.Web.HttpUtility.UrlEncode(sTopPage)
 
             For Each sKey In Request.QueryString.Keys
 
@@ -41,14 +41,14 @@ Public Class Search
                     Case "bp"
                     Case "tp"
                     Case Else
-                        frmTop.Attributes("src") &= "&" & sKey & "=" & Request.QueryString(sKey)
-                        frmBottom.Attributes("src") &= "&" & sKey & "=" & Request.QueryString(sKey)
+                        frmTop.Attributes("src") &= "&" & System.Web.HttpUtility.UrlEncode(sKey) & "=" & System.Web.HttpUtility.UrlEncode(Request.QueryString(sKey))
+                        frmBottom.Attributes("src") &= "&" & System.Web.HttpUtility.UrlEncode(sKey) & "=" & System.Web.HttpUtility.UrlEncode(Request.QueryString(sKey))
                 End Select
 
             Next
 
-            frmTop.Attributes("src") = Replace(frmTop.Attributes("src"), "&", "?", , 1)
-            frmBottom.Attributes("src") = Replace(frmBottom.Attributes("src"), "&", "?", , 1)
+            If InStr(frmTop.Attributes("src"), "?") = 0 Then frmTop.Attributes("src") = Replace(frmTop.Attributes("src"), "&", "?", , 1)
+            If InStr(frmBottom.Attributes("src"), "?") = 0 Then frmBottom.Attributes("src") = Replace(frmBottom.Attributes("src"), "&", "?", , 1)
 
 
         End If

@@ -36,12 +36,12 @@ Public Class SearchBasic
             ViewState("Admin") = (Request.QueryString("Admin") = "1")
             ViewState("BP") = Request.QueryString("bp")
             btnViewTog.Attributes.Add("onClick", "ChangeDisplay(this);return false;")
-            btnClearSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & ViewState("BP") & "','PleaseWait.aspx')")
-            btnViewSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & ViewState("BP") & "','PleaseWait.aspx')")
-            btnSaveSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & ViewState("BP") & "','PleaseWait.aspx')")
-            btnRemoveSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & ViewState("BP") & "','PleaseWait.aspx')")
-            btnIntersectSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & ViewState("BP") & "','PleaseWait.aspx')")
-            btnSearch.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & ViewState("BP") & "','PleaseWait.aspx')")
+            btnClearSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & HttpUtility.JavaScriptStringEncode(ViewState("BP")) & "','PleaseWait.aspx')")
+            btnViewSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & HttpUtility.JavaScriptStringEncode(ViewState("BP")) & "','PleaseWait.aspx')")
+            btnSaveSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & HttpUtility.JavaScriptStringEncode(ViewState("BP")) & "','PleaseWait.aspx')")
+            btnRemoveSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & HttpUtility.JavaScriptStringEncode(ViewState("BP")) & "','PleaseWait.aspx')")
+            btnIntersectSL.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & HttpUtility.JavaScriptStringEncode(ViewState("BP")) & "','PleaseWait.aspx')")
+            btnSearch.Attributes.Add("onClick", "window.parent.frames['SearchResult'].document.location.href = window.parent.frames['SearchResult'].document.location.href.replace('" & HttpUtility.JavaScriptStringEncode(ViewState("BP")) & "','PleaseWait.aspx')")
 
             ddlSearch1.ConnectionString = ConnStr
             ddlSearch2.ConnectionString = ConnStr
@@ -72,9 +72,9 @@ Public Class SearchBasic
         UpdateDisplay(cbxAHide.Checked)
 
         If (CSID <> -1) Then
-            RegisterStartupScript("ShowResult", "<script>var newpage = window.parent.frames['SearchResult'].document.location.href.replace(/^(.+)\?.+$/,'$1').replace('PleaseWait.aspx','" & ViewState("BP") & "') + window.parent.frames['SearchBar'].document.location.search" & IIf(CSID > 0, " + '&csid=" & CSID & "'", "") & ";window.parent.frames['SearchResult'].document.location.replace((newpage.indexOf('?')==-1)?newpage.replace(/\&/,'?'):newpage);</script>")
+            RegisterStartupScript("ShowResult", "<script>var newpage = window.parent.frames['SearchResult'].document.location.href.replace(/^(.+)\?.+$/,'$1').replace('PleaseWait.aspx','" & HttpUtility.JavaScriptStringEncode(ViewState("BP")) & "') + window.parent.frames['SearchBar'].document.location.search" & IIf(CSID > 0, " + '&csid=" & CSID & "'", "") & ";window.parent.frames['SearchResult'].document.location.replace((newpage.indexOf('?')==-1)?newpage.replace(/\&/,'?'):newpage);</script>")
         Else
-            RegisterStartupScript("ShowResult", "<script>var newpage = window.parent.frames['SearchResult'].document.location.href.replace(/^(.+)\?.+$/,'$1').replace('PleaseWait.aspx','" & ViewState("BP") & "') + window.parent.frames['SearchBar'].document.location.search + '&csid=0';window.parent.frames['SearchResult'].document.location.replace((newpage.indexOf('?')==-1)?newpage.replace(/\&/,'?'):newpage);</script>")
+            RegisterStartupScript("ShowResult", "<script>var newpage = window.parent.frames['SearchResult'].document.location.href.replace(/^(.+)\?.+$/,'$1').replace('PleaseWait.aspx','" & HttpUtility.JavaScriptStringEncode(ViewState("BP")) & "') + window.parent.frames['SearchBar'].document.location.search + '&csid=0';window.parent.frames['SearchResult'].document.location.replace((newpage.indexOf('?')==-1)?newpage.replace(/\&/,'?'):newpage);</script>")
         End If
     End Sub
     Private Sub UpdateDisplay(Optional ByVal hide As Boolean = False)

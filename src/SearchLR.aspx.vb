@@ -52,13 +52,14 @@ Public Class SearchLR
             End If
             If Request.QueryString("bp") <> "" AndAlso IsFrameUrl(Request.QueryString("bp")) Then
                 Me.frmBottom.Attributes("src") = Request.QueryString("bp")
+                Me.hSearchResult.Value = Request.QueryString("bp")
             End If
             tp = Me.frmTop.Attributes("src")
             bp = Me.hSearchResult.Value
             ia = Me.frmTop.Attributes
-            ia("src") &= "&bp=" & bp
+            ia("src") &= "&bp=" & System.Web.HttpUtility.UrlEncode(bp)
             ia = Me.frmBottom.Attributes
-            ia("src") &= "&tp=" & tp
+            ia("src") &= "&tp=" & System.Web.HttpUtility.UrlEncode(tp)
             For Each pr In Request.QueryString.Keys
                 Select Case pr
                     Case "bp", "tp"
@@ -69,25 +70,26 @@ Public Class SearchLR
                         ia("src") &= "&" & System.Web.HttpUtility.UrlEncode(pr) & "=" & System.Web.HttpUtility.UrlEncode(Request.QueryString(pr))
                 End Select
             Next
-            Me.frmTop.Attributes("src") = Replace(Me.frmTop.Attributes("src"), "&", "?", , 1)
-            If Len(v) <= 0 Then
+            If InStr(Me.frmTop.Attributes("src"), "?") = 0 Then Me.frmTop.Attributes("src") = Replace(Me.frmTop.Attributes("src"), "&", "?", , 1)
+            If InStr(Me.frmBottom.Attributes("src"), "?") = 0 Then
                 Me.frmBottom.Attributes("src") = Replace(Me.frmBottom.Attributes("src"), "&", "?", , 1)
             End If
         End If
 
     End Sub
 
-    Private Shared Function IsFrameUrl(ByVal s As String) As Boolean
+    Friend Shared Function IsFrameUrl(ByVal s As String) As Boolean
         Dim sb As New System.Text.StringBuilder()
         For Each c As Char In s
-            If c > " "c Then sb.Append(c)
+            If c > " "c Then sb.Append(If(c = "\"c, "/"c, c))
         Next
         Dim t As String = sb.ToString()
         Dim i As Integer = t.IndexOfAny(New Char() {":"c, "/"c, "\"c, "?"c, "#"c})
-        If i < 0 OrElse t.Chars(i) <> ":"c Then Return True
-        Dim scheme As String = t.Substring(0, i)
-        Return String.Equals(scheme, "http", StringComparison.OrdinalIgnoreCase) OrElse _
-               String.Equals(scheme, "https", StringComparison.OrdinalIgnoreCase)
+        If i < 0 OrElse t.Chars(i) <> ":"c Then Return Not t.StartsWith("//")
+        Dim scheme As String = t.Substring(0, i), u As Uri = Nothing
+        Return (String.Equals(scheme, "http", StringComparison.OrdinalIgnoreCase) OrElse _
+               String.Equals(scheme, "https", StringComparison.OrdinalIgnoreCase)) AndAlso _
+               Uri.TryCreate(t, UriKind.Absolute, u) AndAlso u.Host = System.Web.HttpContext.Current.Request.Url.Host
     End Function
 
 End Class

@@ -106,6 +106,21 @@ Public Class SearchTests
     End Sub
 
     <Fact>
+    Public Sub FramePagesArePassedOnAsGiven()
+        Dim web As New Site(NewLogin())
+        ' SearchBasic writes the result page's name into its scripts as a string.
+        Assert.Contains("replace(&#39;O\u0027Brien\u0027s results.aspx&#39;,", web.Get("iKB/Search/SearchBasic.aspx?bp=" & Uri.EscapeDataString("O'Brien's results.aspx")))
+        Assert.Contains(".replace('PleaseWait.aspx','O\u0027Brien\u0027s results.aspx')", web.PostBack(Site.Fields("ddlSearch1", "tlk|Title", "txtSearch1", "x", "btnSearch", "Search")))
+        ' The frames take pages of the site, not an outside address.
+        Dim html As String = web.Get("iKB/Search/Search.aspx?tp=https://example.com/&bp=QuickResult.aspx")
+        Assert.Contains("src=""SearchBasic.aspx?bp=QuickResult.aspx""", html)
+        Assert.Contains("src=""QuickResult.aspx?tp=SearchBasic.aspx""", html)
+        html = web.Get("iKB/Search/SearchLR.aspx?bp=SearchResult.aspx")
+        Assert.Contains("src=""QuickSearch.aspx?bp=SearchResult.aspx""", html)
+        Assert.Contains("src=""SearchResult.aspx?tp=QuickSearch.aspx""", html)
+    End Sub
+
+    <Fact>
     Public Sub ShortlistSavesIntersectsAndTakesTickedRows()
         Dim tok As String = Token(), login As Integer = NewLogin()
         Dim one As Integer = NewFolio(tok & " alpha one"), two As Integer = NewFolio(tok & " alpha two"), beta As Integer = NewFolio(tok & " beta")

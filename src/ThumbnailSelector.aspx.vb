@@ -304,7 +304,7 @@ Public Class ThumbnailSelector
             sTempID = ""
             If ViewState("CurMode") = KBAPI.ThumbnailCtrlView.LinkFiles Then
                 sLinkInfoID = NZInt(e.Item.DataItem("InfoID"), 0)
-                sURL = modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?iid=" & sLinkInfoID & "&fn=" & modFileMgmt.GetFileName(sFilename, True)
+                sURL = modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?iid=" & sLinkInfoID & "&fn=" & Replace(modFileMgmt.GetFileName(sFilename, True), "'", "%27")
             Else
                 If Len(Request.QueryString("tm")) > 0 Then
                     sURL = modKBCore.GetAbsPath(True, False) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fn=" & Replace(modFileMgmt.GetFileName(sFilename, True), "'", "%27")
@@ -315,10 +315,10 @@ Public Class ThumbnailSelector
             End If
             If iImgWidth > 0 And iImgHeight > 0 Then
                 Dim dRatio As Double = Math.Min(Math.Min(MaxW / iImgWidth, MaxH / iImgHeight), 1)
-                e.Item.Cells(iColFName).Text = "<img class='clickimg' title='" & sFilename & " (" & iImgWidth & " x " & iImgHeight & ")' src='" & modKBCore.GetAbsPath(True, False) & "/iKB/InfoNugget/ExtFunc/" & IIf(modKBCore.GenerateImageThumbnailsOnUpload, "ThumbnailAccess", "FileAccess") & ".aspx?fileid=" & iFileID & sTempID & "' unselectable='on' onclick='InsertImg(""" & sURL & """);self.close();'/>"
+                e.Item.Cells(iColFName).Text = "<img class='clickimg' title='" & HttpUtility.HtmlEncode(sFilename) & " (" & iImgWidth & " x " & iImgHeight & ")' src='" & modKBCore.GetAbsPath(True, False) & "/iKB/InfoNugget/ExtFunc/" & IIf(modKBCore.GenerateImageThumbnailsOnUpload, "ThumbnailAccess", "FileAccess") & ".aspx?fileid=" & iFileID & sTempID & "' unselectable='on' onclick='InsertImg(""" & sURL & """);self.close();'/>"
                 e.Item.Cells(iColFDims).Text = " (" & iImgWidth & " x " & iImgHeight & ")"
             Else
-                e.Item.Cells(iColFName).Text = IGWebAppSecure.Main.JSPopupWindowHTML(modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & iFileID, "w" & iFileID, sFilename, 100, 100, True, True, True, True, "")
+                e.Item.Cells(iColFName).Text = IGWebAppSecure.Main.JSPopupWindowHTML(modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & iFileID, "w" & iFileID, HttpUtility.HtmlEncode(sFilename), 100, 100, True, True, True, True, "")
             End If
             CType(e.Item.FindControl("lbtnDelFile"), iControls.ConfirmationLinkButton).ConfirmationMessage = "Do you want to remove the file " & e.Item.DataItem("FileName") & " from the list?"
         End If
@@ -333,10 +333,10 @@ Public Class ThumbnailSelector
                 iFileID = NZInt(dgFiles.DataKeys.Item(e.Item.ItemIndex), 0)
                 sVersion = GetVerNo(iInfoID)
                 If Len(Request.QueryString("tm")) > 0 Then
-                    modKBCore.DelTempNuggetFile(NZInt(Request.QueryString("tm"), 0), iFileID, "")
+                    bReturnResult = modKBCore.DelTempNuggetFile(NZInt(Request.QueryString("tm"), 0), iFileID, sOutput)
                     LoadTempNuggetFiles(NZInt(Request.QueryString("tm"), 0), lblErrMsgs.Text)
                 Else
-                    modKBCore.DelNuggetFile(iInfoID, sVersion, iFileID, sOutput)
+                    bReturnResult = modKBCore.DelNuggetFile(iInfoID, sVersion, iFileID, sOutput)
                     LoadNuggetFiles(GetInfoID(), sVersion, lblErrMsgs.Text)
                 End If
                 If Not bReturnResult Then lblErrMsgs.Text &= sOutput

@@ -54,10 +54,10 @@ Public Class ThumbnailViewer
             'determine if the file is an image
             If ImgWidth > 0 And ImgHeight > 0 Then
                 Dim Scale As Double = Min(Min(MaxW / ImgWidth, MaxH / ImgHeight), 1)
-                e.Item.Cells(iColFName).Text = "<img class='clickimg' title='" & NZStr(oRow("Filename"), "") & " (" & ImgWidth & " x " & ImgHeight & ")' src='" & GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & ID & "' style='width:" & ImgWidth * Scale & "px;height:" & ImgHeight * Scale & "px' unselectable='on' onclick='InsertImg(" & Chr(34) & "<img src=\" & Chr(34) & GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileID=" & ID & "\" & Chr(34) & "/>" & Chr(34) & ")'/>"
+                e.Item.Cells(iColFName).Text = "<img class='clickimg' title='" & System.Web.HttpUtility.HtmlEncode(NZStr(oRow("Filename"), "")) & " (" & ImgWidth & " x " & ImgHeight & ")' src='" & GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & ID & "' style='width:" & ImgWidth * Scale & "px;height:" & ImgHeight * Scale & "px' unselectable='on' onclick='InsertImg(" & Chr(34) & "<img src=\" & Chr(34) & GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileID=" & ID & "\" & Chr(34) & "/>" & Chr(34) & ")'/>"
                 e.Item.Cells(iColFDims).Text = " (" & ImgWidth & " x " & ImgHeight & ")"
             Else
-                e.Item.Cells(iColFName).Text = JSPopupWindowHTML(GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & ID, "FileID", NZStr(oRow("Filename"), ""), 100, 100, True, True, True, True, "")
+                e.Item.Cells(iColFName).Text = JSPopupWindowHTML(GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & ID, "FileID", System.Web.HttpUtility.HtmlEncode(NZStr(oRow("Filename"), "")), 100, 100, True, True, True, True, "")
             End If
             Dim lbtn As iControls.ConfirmationLinkButton = e.Item.FindControl("lbtnDelFile")
             lbtn.ConfirmationMessage = "Do you want to remove the file " & oRow("FileName") & " from the list?"
@@ -70,7 +70,7 @@ Public Class ThumbnailViewer
             Dim ErrMsgs As String = ""
             Dim DoneOK As Boolean = True
 
-            Dim InfoID As Integer = NZInt(Request.QueryString("iid"), 0)
+            Dim InfoID As Integer = NZInt(ViewState("iid"), NZInt(Request.QueryString("iid"), 0))
             Dim FileID As Integer = NZInt(dgFiles.DataKeys(e.Item.ItemIndex), 0)
             Dim Version As String = GetVerNo(InfoID)
 
@@ -103,7 +103,7 @@ Public Class ThumbnailViewer
     Private Sub lbtnAddFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lbtnAddFile.Click
         Page.Validate()
         If Not Page.IsValid Then Exit Sub
-        Dim InfoID As Integer = NZInt(Request.QueryString("iid"), 0)
+        Dim InfoID As Integer = NZInt(ViewState("iid"), NZInt(Request.QueryString("iid"), 0))
 
         'upload the file
         Dim FileID As Integer = UploadNuggetFile(RadUploadKB, InfoID, GetVerNo(InfoID), txtFileDetails.Text, NZInt(txtFilePageOrder.Text, 255), txtFilePageName.Text, IIf(chkFileSupporting.Checked, 1, 0), lblErrMsgs.Text)
@@ -209,6 +209,8 @@ Public Class ThumbnailViewer
                 'display the current list of files
                 If LoadNuggetFiles(ID, GetLatestVersion(ID), lblErrMsgs.Text) Then
                     lbtnPickInfoNugget.Text = DirectCast(e.CommandSource, LinkButton).Text
+                    ViewState("iid") = ID
+                    ViewState("VerNo") = GetLatestVersion(ID)
                     ToggleBetweenInfoNuggetANDFileView(True, False)
                 End If
             End If

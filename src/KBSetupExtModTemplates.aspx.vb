@@ -91,10 +91,10 @@ Public Class KBSetupExtModTemplates
                 '   Display Files
                 With e.Item.Cells(iColFiles)
                     .Text = .Text &
-                        "<LI>" & NZStr(dsFilesList.Rows(iRow)("Filename"), "") & " -> " &
-                        NZStr(dsFilesList.Rows(iRow)("FilePath"), "") & " -> " &
+                        "<LI>" & System.Web.HttpUtility.HtmlEncode(NZStr(dsFilesList.Rows(iRow)("Filename"), "")) & " -> " &
+                        System.Web.HttpUtility.HtmlEncode(NZStr(dsFilesList.Rows(iRow)("FilePath"), "")) & " -> " &
                         NZStr(dsFilesList.Rows(iRow)("FileStatus"), "") & " -> " &
-                        NZStr(dsFilesList.Rows(iRow)("FileInfo"), "")
+                        System.Web.HttpUtility.HtmlEncode(NZStr(dsFilesList.Rows(iRow)("FileInfo"), ""))
                 End With
             Next
         End If

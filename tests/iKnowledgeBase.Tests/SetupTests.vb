@@ -73,7 +73,7 @@ Public Class SetupTests
     Public Sub TemplateIsAddedUpdatedAndReadByQuickAttach()
         Dim name As String = Unique("h10tpl")
         Dim infoID As Integer = CInt(Site.Db("INSERT INTO tblKBNuggets (Title) VALUES (@p0) RETURNING InfoID", name))
-        Dim fileID As Integer = CInt(Site.Db("INSERT INTO tblKBUploadFiles (FileName, FilePath, FileStatus, FileInfo) VALUES ('a.txt', @p0, 1, '3 B') RETURNING FileID", "/x/" & name & "/a.txt"))
+        Dim fileID As Integer = CInt(Site.Db("INSERT INTO tblKBUploadFiles (FileName, FilePath, FileStatus, FileInfo) VALUES ('Tom & Jerry <draft>.txt', @p0, 1, '3 B') RETURNING FileID", "/x/" & name & "/a.txt"))
         Site.Db("INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID) VALUES (@p0, 'v1.00.00', @p1)", infoID, fileID)
         Dim web As New Site(1)
         web.Get("iKB/KBSetupExtModTemplates.aspx")
@@ -82,7 +82,7 @@ Public Class SetupTests
         web.PostBack(Site.Fields(RowBox(web.LastHtml, name), "1", "btnUpdate", "Update"))
         Assert.Contains("<td>" & name & "</td><td>1</td>", web.LastHtml)
         web.PostBack(Site.Fields("ddlShowAmt", "200"), "ddlShowAmt")
-        Assert.Contains("<td>" & infoID & "</td><td>" & name & "</td><td>&nbsp;<LI>a.txt -> /x/" & name & "/a.txt -> 1 -> 3 B</td>", web.LastHtml)
+        Assert.Contains("<td>" & infoID & "</td><td>" & name & "</td><td>&nbsp;<LI>Tom &amp; Jerry &lt;draft&gt;.txt -> /x/" & name & "/a.txt -> 1 -> 3 B</td>", web.LastHtml)
         ' QuickAttach makes its new folio from the template the name now points at.
         Dim made As Integer = QuickAttach(web, name, "h10", fileID)
         Assert.Equal("Standard Folio", Site.Db("SELECT Title FROM tblKBNuggets WHERE InfoID = @p0", made))

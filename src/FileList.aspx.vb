@@ -75,7 +75,7 @@ Public Class FileList
             Dim FileID As Integer = NZInt(dgFiles.DataKeys(e.Item.ItemIndex), 0)
             Dim InLine As Boolean = False
             Dim ErrMsg As String = ""
-            Call DownloadFile(FileID, InLine, ErrMsg)
+            If Not DownloadFile(FileID, InLine, ErrMsg) Then lblErrMsgs.Text &= ErrMsg
         End If
     End Sub
 

@@ -37,7 +37,6 @@ Module KBPanelU
         XMLGroup.SetAttribute("GroupHeaderSelectCssClass", "GrpHeaderSelect")
         XMLGroup.SetAttribute("DefaultDisabledItemCssClass", "DisabledItem")
         XMLGroup.SetAttribute("DefaultItemCssClass", "Item")
-        XMLGroup.SetAttribute("GroupHeaderWidth", "100%")
         XMLGroup.SetAttribute("DefaultItemOverCssClass", "ItemOver")
         XMLGroup.SetAttribute("DefaultItemSelectCssClass", "ItemSelect")
         XMLGroup.SetAttribute("DefaultItemApplyCaptionOnly", "True")

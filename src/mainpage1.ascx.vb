@@ -135,6 +135,7 @@ Partial Class KBHomeList
     End Sub
 
     Private Sub dgList_SortCommand(source As Object, e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles dgList.SortCommand
+        Dim PrevSortBy As String = GetSortBy(NZInt(ViewState("OrderBy"), 0))
         'Determine which column to sort by
         For idx As Int16 = 0 To dgList.Columns.Count - 1
             If dgList.Columns(idx).SortExpression = e.SortExpression Then
@@ -145,7 +146,7 @@ Partial Class KBHomeList
         Next
 
         'Reverse the sort order
-        If GetSortBy(NZInt(ViewState("OrderBy"), 0)) = e.SortExpression Then
+        If PrevSortBy = e.SortExpression Then
             ViewState("OrderDir") = IIf(ViewState("OrderDir") = " ASC", " DESC", " ASC")
         Else
             ViewState("OrderDir") = " ASC"

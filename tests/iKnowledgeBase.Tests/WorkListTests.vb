@@ -61,6 +61,8 @@ Public Class WorkListTests
         html = web.PostBack(Nothing, "NextPage")
         Assert.Equal(2, Regex.Matches(html, name & " d\d\d").Count)
         html = web.PostBack(Nothing, "dgList$ctl00$ctl00")
+        Assert.Matches("(?s)" & name & " d10.*" & name & " d11", html)   ' a newly picked column sorts ascending first
+        html = web.PostBack(Nothing, "dgList$ctl00$ctl00")
         Assert.Matches("(?s)" & name & " d21.*" & name & " d20", html)
         Assert.Equal(10, Regex.Matches(html, name & " d\d\d").Count)
     End Sub

@@ -413,19 +413,19 @@ FileErr:
                 ElseIf NZInt(strInfoIDWithinImgTagCurr, 0) <> InfoID Then
                     'Just take the 1st match
                     If InStr(imgTagEnd + 1, strEmbeddedImgTagDesired, "iid=") Then
-                        strEmbeddedImgTagDesired = Replace(strEmbeddedImgTagDesired, "iid=" & strInfoIDWithinImgTagCurr, "iid=" & InfoID, imgTagEnd + 1)
+                        strEmbeddedImgTagDesired = Left(strEmbeddedImgTagDesired, imgTagEnd) & Replace(strEmbeddedImgTagDesired, "iid=" & strInfoIDWithinImgTagCurr, "iid=" & InfoID, imgTagEnd + 1)
                     Else
                         strEmbeddedImgTagDesired = Left(strEmbeddedImgTagDesired, Len(strEmbeddedImgTagDesired) - 1) & "&iid=" & InfoID & Right(strEmbeddedImgTagDesired, 1)
                     End If
                 End If
 
                 'Take the Version if found (if not given a version number then nuggeteditor_View.ascx will determine version internally)
-                strVersionWithinImgTagCurr = Regex.Replace(strImgTagCurr, ".*[?&](vn=[^&]*)", "$1")
+                strVersionWithinImgTagCurr = Regex.Replace(strImgTagCurr, ".*[?&](vn=[^&'""]*).*", "$1")
                 ' With no vn parameter the regex matches nothing and returns the src text
                 ' unchanged. That text starts with src, so the else branch appends a vn parameter.
                 If Left(strVersionWithinImgTagCurr, 3) = "vn=" Then
                     If Len(strVersionWithinImgTagCurr) = 3 Or LCase(strVersionWithinImgTagCurr) <> "vn=" & LCase(Version) Then
-                        strEmbeddedImgTagDesired = Replace(strEmbeddedImgTagDesired, strVersionWithinImgTagCurr, "vn=" & Version, imgTagEnd + 1)
+                        strEmbeddedImgTagDesired = Left(strEmbeddedImgTagDesired, imgTagEnd) & Replace(strEmbeddedImgTagDesired, strVersionWithinImgTagCurr, "vn=" & Version, imgTagEnd + 1)
                     End If
                 Else
                     strEmbeddedImgTagDesired = Left(strEmbeddedImgTagDesired, Len(strEmbeddedImgTagDesired) - 1) & "&vn=" & Version & Right(strEmbeddedImgTagDesired, 1)

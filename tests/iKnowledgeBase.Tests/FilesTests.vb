@@ -57,6 +57,15 @@ Public Class FilesTests
     End Sub
 
     <Fact>
+    Public Sub PageServedForExternalAccessPointsItsImagesAtThisFolio()
+        Dim web As New Site(2)
+        Dim fid As Integer
+        Dim iid As Integer = QuickAttach(web, "h3page.htm", Text.Encoding.UTF8.GetBytes("<img src=""/kb/" & ExtFunc & "FileAccess.aspx?iid=1&fn=pic.png&vn=v0"">"), fid)
+        Dim vn As String = CStr(Site.Db("SELECT Version FROM tblKBNuggetFiles WHERE FileID=@p0", fid))
+        Assert.Contains("<img src=""" & Site.BaseUrl & ExtFunc & "FileAccess.aspx?iid=" & iid & "&fn=pic.png&vn=" & vn & """>", web.Get(ExtFunc & "FileAccess.aspx?fileid=" & fid & "&extAcc=1"))
+    End Sub
+
+    <Fact>
     Public Sub LoginWithoutRightsIsRefused()
         Dim fid As Integer
         Dim iid As Integer = QuickAttach(New Site(2), "h8secret.txt", Text.Encoding.UTF8.GetBytes("secret"), fid)

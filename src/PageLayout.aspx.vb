@@ -106,8 +106,7 @@ Public Class PageLayout
 
         Dim iTempID As Integer = NZInt(Request.QueryString("tid"))
         Dim iFileID As Integer = NZInt(ViewState("ViewTemplateFileID"))
-        Dim sTemp As String = HttpUtility.HtmlDecode(edtRT.Html)
-        Dim sHTML As String = HttpUtility.UrlDecode(sTemp)
+        Dim sHTML As String = edtRT.Html
 
         iFileID = edtFunction.SaveTempNuggetEditorHTML(sHTML, iTempID, iFileID, Nothing, Nothing, 1, , 0, lblErrMsgs.Text)
 

@@ -117,7 +117,7 @@ Public Class RichTextAttach
 
     Private Sub lbtnSaveNClose_Click(sender As Object, e As EventArgs) Handles lbtnSaveNClose.Click
         SaveFile()
-        ClientScript.RegisterStartupScript(GetType(String), "closeMe", "<script>self.close();</script>")
+        If Len(lblErrMsgs.Text) = 0 Then ClientScript.RegisterStartupScript(GetType(String), "closeMe", "<script>self.close();</script>")
     End Sub
 
     Private Function LoadInfoID(Optional ByVal CreateIfEmpty As Boolean = True) As Boolean 'returns true if loaded or created
@@ -206,8 +206,7 @@ Public Class RichTextAttach
         Dim InfoID As Integer = GetInfoID()
         Dim FileID As Integer = GetFileID()
         Dim Version As String = modKBCore.GetLatestVersion(InfoID)
-        Dim rtTmp As String = HttpUtility.HtmlDecode(edtRT.Content)
-        Dim rtTmpEncode As String = HttpUtility.UrlDecode(rtTmp)
+        Dim rtTmpEncode As String = edtRT.Content
 
         'Save the file
         If FileID > 0 Then

@@ -19,11 +19,12 @@ Public Class EditorTests
     Public Sub SavedLayoutBecomesTheDraftsDefaultPage()
         Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (Title, CreatedBy, CheckedOutBy) VALUES ('h6 layout draft', 1, 1) RETURNING TempID"))
         Dim web As New Site(1)
+        Dim page As String = "<h1>Layout " & tid & "</h1><p>Search /kb?q=C++%20tips &amp; mark it &lt;b&gt;</p>"   ' stored as typed, not decoded
         web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)
-        Assert.Contains("SaveOK()", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "<h1>Layout " & tid & "</h1>"}}, "edtRT", "save"))
+        Assert.Contains("SaveOK()", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", page}}, "edtRT", "save"))
         Assert.NotNull(Site.Db("SELECT FileID FROM tblKBTempNuggetFiles WHERE TempID = @p0 AND FileType = 0 AND PageOrder = 1", tid))
         ' Opening the layout again loads the default page into the editor.
-        Assert.Equal("<h1>Layout " & tid & "</h1>", Editor(web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)))
+        Assert.Equal(page, Editor(web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)))
     End Sub
 
     <Fact>
@@ -110,8 +111,13 @@ Public Class EditorTests
         ' Saving over the file (fid given) replaces its text; Revert reloads what is saved.
         web.Get("iKB/InfoNugget/ExtFunc/RichTextAttach.aspx?iid=" & iid & "&fid=" & fid & "&cid=x&PB=0")
         Assert.Equal("<p>First " & iid & "</p>", Editor(web.LastHtml))
-        Assert.DoesNotContain("__doPostBack('x'", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "<p>Second " & iid & "</p>"}}, "lbtnSave"))
-        Assert.Equal("<p>Second " & iid & "</p>", Editor(web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "unsaved"}}, "lbtnRevert")))
+        Dim second As String = "<p>Second " & iid & ": 1+1 &lt; 3 at 100%25</p>"
+        Assert.DoesNotContain("__doPostBack('x'", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", second}}, "lbtnSave"))
+        Assert.Equal(second, Editor(web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "unsaved"}}, "lbtnRevert")))
+        ' A second new page takes the same default name: the save fails, and Save and close keeps the window open.
+        web.Get("iKB/InfoNugget/ExtFunc/RichTextAttach.aspx?iid=" & iid & "&cid=x&PB=0")
+        Assert.Contains("already being used", web.PostBack(Nothing, "lbtnSaveNClose"))
+        Assert.DoesNotContain("self.close()", web.LastHtml)
     End Sub
 
     <Fact>

@@ -116,7 +116,7 @@ FileErr:
         End If
         ' File.CreateText overwrites any file of the same name in TempFileDir.
         wr = System.IO.File.CreateText(strFilePath)
-        wr.Write(MakeHTMLSave(System.Web.HttpUtility.HtmlDecode(edt.Content)))
+        wr.Write(MakeHTMLSave(edt.Content))
         wr.Close()
         wr = Nothing
 
@@ -124,7 +124,7 @@ FileErr:
 
 FileErr:
         ErrMsgs = ErrMsgs & "<LI>Error saving " & FileName
-        Return strFilePath
+        Return ""
     End Function
 
     Friend Function SaveEditorHTML(ByVal HTML As String, ByVal DefaultFileName As String, Optional ByVal FileName As String = Nothing, Optional ByRef ErrMsgs As String = "") As String
@@ -162,7 +162,7 @@ FileErr:
 
 FileErr:
         ErrMsgs = ErrMsgs & "<LI>Error saving " & FileName
-        Return strFilePath
+        Return ""
     End Function
 
     Private Function IsInTempFileDir(ByVal strFilePath As String) As Boolean
@@ -298,8 +298,8 @@ FileErr:
         Dim cpArrRatio2 As ArrayList
 
         ' Only letters, digits and single spaces survive, with one padding space at each end. So
-        ' every word sits between two spaces and can go into the regex pattern below unescaped. At
-        ' least one word must remain, otherwise the Mid length below is negative.
+        ' every word sits between two spaces and can go into the regex pattern below unescaped.
+        ' Text with no word left gives an empty list and the warning below.
         strContent = " " & Trim(Regex.Replace(Regex.Replace(Replace(Replace(edt.Text, Chr(13), " "), Chr(10), " "), "[^a-zA-Z0-9 ]", " "), "\s+", " ")) & " "
 
         intCnt = 2
@@ -308,7 +308,7 @@ FileErr:
         cpArrWords = New ArrayList
         cpArrRatio = New ArrayList
 
-        Do 'match all of the words in the string
+        Do While Len(Trim(strContent)) > 0 'match all of the words in the string
             strCurrWord = Mid(strContent, intCnt, InStr(intCnt + 1, strContent, " ", vbTextCompare) - intCnt)
             objMatch = Regex.Matches(strContent, " " & strCurrWord & " ")
             If cpArrWords.Count < NumOfKeyWordsToReturn Then
@@ -340,7 +340,7 @@ FileErr:
             ' Removing the spaced word moves the next word to position 2. The loop ends when only
             ' the padding space is left.
             strContent = Replace(strContent, " " & strCurrWord & " ", " ")
-        Loop While strContent <> " "
+        Loop
 
         ' A shorter list is still returned, together with this warning.
         If NumOfKeyWordsToReturn > cpArrWords.Count Then

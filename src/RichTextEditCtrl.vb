@@ -60,6 +60,7 @@ Imports System.Web.UI.WebControls
     End Sub
 
     Protected Overrides Sub OnInit(ByVal e As System.EventArgs)
+        MyBase.OnInit(e)
         EnsureChildControls()
     End Sub
 
@@ -78,6 +79,7 @@ Imports System.Web.UI.WebControls
     End Sub
 
     Protected Overrides Sub OnPreRender(ByVal e As System.EventArgs)
+        MyBase.OnPreRender(e)
         ' Set in PreRender so it reflects LoadNugget or NewNugget calls made during page events.
         rte.Enabled = InfoID > 0
         tbc.InfoID = InfoID

@@ -207,6 +207,8 @@ Public Class RichTextAttach
         Dim FileID As Integer = GetFileID()
         Dim Version As String = modKBCore.GetLatestVersion(InfoID)
         Dim rtTmpEncode As String = edtRT.Content
+        lblErrMsgs.Text = ""   ' only this save's errors are checked below
+        lblStatus.Visible = False
 
         'Save the file
         If FileID > 0 Then

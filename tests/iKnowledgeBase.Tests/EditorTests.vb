@@ -114,6 +114,13 @@ Public Class EditorTests
         Dim second As String = "<p>Second " & iid & ": 1+1 &lt; 3 at 100%25</p>"
         Assert.DoesNotContain("__doPostBack('x'", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", second}}, "lbtnSave"))
         Assert.Equal(second, Editor(web.PostBack(New Dictionary(Of String, String) From {{"edtRT", "unsaved"}}, "lbtnRevert")))
+        ' A save refused while the version is live does not hold back the next one.
+        Site.Db("UPDATE tblKBNuggetVersions SET Status = 'Live' WHERE InfoID = @p0", iid)
+        Assert.Contains("cannot edit a LIVE folio", web.PostBack(Nothing, "lbtnSave"))
+        Assert.DoesNotContain(">Saved<", web.LastHtml)
+        Site.Db("UPDATE tblKBNuggetVersions SET Status = 'Draft' WHERE InfoID = @p0", iid)
+        Assert.DoesNotContain("LIVE", web.PostBack(Nothing, "lbtnSaveNClose"))
+        Assert.Contains("self.close()", web.LastHtml)
         ' A second new page takes the same default name: the save fails, and Save and close keeps the window open.
         web.Get("iKB/InfoNugget/ExtFunc/RichTextAttach.aspx?iid=" & iid & "&cid=x&PB=0")
         Assert.Contains("already being used", web.PostBack(Nothing, "lbtnSaveNClose"))

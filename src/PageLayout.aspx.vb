@@ -110,9 +110,11 @@ Public Class PageLayout
 
         iFileID = edtFunction.SaveTempNuggetEditorHTML(sHTML, iTempID, iFileID, Nothing, Nothing, 1, , 0, lblErrMsgs.Text)
 
-        SetTempNuggetDefaultPage(iTempID, iFileID)
+        If iFileID > 0 Then
+            SetTempNuggetDefaultPage(iTempID, iFileID)
 
-        RegisterStartupScript("saveOK", "<script>SaveOK()</script>")
+            RegisterStartupScript("saveOK", "<script>SaveOK()</script>")
+        End If
     End Sub
 
     Private Sub btnLoad_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoad.Click

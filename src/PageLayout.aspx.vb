@@ -111,6 +111,7 @@ Public Class PageLayout
         iFileID = edtFunction.SaveTempNuggetEditorHTML(sHTML, iTempID, iFileID, Nothing, Nothing, 1, , 0, lblErrMsgs.Text)
 
         If iFileID > 0 Then
+            ViewState("ViewTemplateFileID") = iFileID   ' the next save replaces this file
             SetTempNuggetDefaultPage(iTempID, iFileID)
 
             RegisterStartupScript("saveOK", "<script>SaveOK()</script>")

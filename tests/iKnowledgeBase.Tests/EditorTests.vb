@@ -21,8 +21,10 @@ Public Class EditorTests
         Dim web As New Site(1)
         Dim page As String = "<h1>Layout " & tid & "</h1><p>Search /kb?q=C++%20tips &amp; mark it &lt;b&gt;</p>"   ' stored as typed, not decoded
         web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)
+        web.PostBack(Site.Fields("edtRT", "<p>First try</p>"), "edtRT", "save")
         Assert.Contains("<script>SaveOK()</script>", web.PostBack(New Dictionary(Of String, String) From {{"edtRT", page}}, "edtRT", "save"))
         Assert.NotNull(Site.Db("SELECT FileID FROM tblKBTempNuggetFiles WHERE TempID = @p0 AND FileType = 0 AND PageOrder = 1", tid))
+        Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBTempNuggetFiles WHERE TempID = @p0 AND Flag & 2 = 0", tid))   ' the second save replaced the first
         ' Opening the layout again loads the default page into the editor.
         Assert.Equal(page, Editor(web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)))
         ' A login that may not edit the draft is told so, not that the layout is saved.

@@ -72,6 +72,7 @@ Public Class ViewApproveTests
         Assert.Contains("Folio is now &#39;Live&#39;", Decide(3, iid, 0).Replace("'", "&#39;"))
         Assert.Equal("Live", Status(iid))
         Assert.Contains(Mails(), Function(m) m.Contains("To: alice@example.com") AndAlso m.Contains("Notification of Live: " & title))
+        Assert.Contains("(1.0 &lt;draft&gt; &amp; co)", New Site(3).Get("iKB/InfoNugget/NuggetEditDialogs/ApproveDlg.aspx?iid=" & iid & "&vn=" & Uri.EscapeDataString("1.0 <draft> & co")))
     End Sub
 
     <Fact>

@@ -41,7 +41,7 @@ Public Class FileSelector
 
         jsInsFile = "<script type='text/javascript'>function insertFile(path, fn) {" &
                     "var editor = window.opener.getRadEditorObject(" & CtrlRef &
-                    ".getAttribute('EditorClientID')); editor.pasteHtml(""<a href='"" + path + ""'>"" + fn + ""</a>""); }</script>"
+                    ".getAttribute('EditorClientID')); editor.pasteHtml(""<a href='"" + path + ""'>"" + fn.replace(/&/g, '&amp;').replace(/</g, '&lt;') + ""</a>""); }</script>"
 
         FileLog2("FileSelector.InsertFileAnchorJS.js: " & jsInsFile, 8)
 
@@ -108,7 +108,7 @@ ErrHandler:
                     FileURL = GetAbsPath(True, False) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID
                 End If
             End If
-            e.Item.Cells(iColFName).Text = "<a href='#' onclick='javascript:insertFile(""" & FileURL & """, """ & sFilename & """);self.close();'>" & sFilename & "</a>"
+            e.Item.Cells(iColFName).Text = "<a href='#' onclick='javascript:insertFile(""" & FileURL & """, """ & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(sFilename)) & """);self.close();'>" & HttpUtility.HtmlEncode(sFilename) & "</a>"
 
             FileLog2("FileSelector.dgFiles_ItemDataBound: " & e.Item.Cells(iColFName).Text, 8)
 
@@ -235,7 +235,7 @@ ErrHandler:
                 'Auto insert an anchor on new file added
                 If chkInsOnUpl.Checked Then
                     ClientScript.RegisterClientScriptBlock(GetType(String), "instFile2", "<script type='text/javascript'>insertFile(""" & GetAbsPath(True, False) &
-                        "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fn=" & Replace(modFileMgmt.GetFileName(RadUploadKB.UploadedFiles(0).FileName, True), "'", "%27") & """, """ & FilenameToAdd & """);self.close();</script>")
+                        "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fn=" & Replace(modFileMgmt.GetFileName(RadUploadKB.UploadedFiles(0).FileName, True), "'", "%27") & """, """ & HttpUtility.JavaScriptStringEncode(FilenameToAdd) & """);self.close();</script>")
                 End If
             End If
         Else
@@ -249,7 +249,7 @@ ErrHandler:
                 'Auto insert an anchor on new file added
                 If chkInsOnUpl.Checked Then
                     ClientScript.RegisterClientScriptBlock(GetType(String), "instFile2", "<script type='text/javascript'>insertFile(""" & GetAbsPath(True, False) &
-                        "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileID=" & FileID & """, """ & ActualFilename & """);self.close();</script>")
+                        "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileID=" & FileID & """, """ & HttpUtility.JavaScriptStringEncode(ActualFilename) & """);self.close();</script>")
                 End If
             End If
         End If

@@ -97,12 +97,19 @@ Public Class EditorTests
         Dim iid As Integer = NewFolio("h6 selector folio")
         Dim web As New Site(1)
         web.Get("iKB/InfoNugget/ExtFunc/FileSelector.aspx?cid=tbc&iid=" & iid & "&cv=1&lid=-1&lcid=-1")
-        Dim html As String = web.PostFile(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lbtnAddFile"}}, "RadUploadKB", "h6notes.txt", Text.Encoding.UTF8.GetBytes("some notes"))
+        Dim upload As Dictionary(Of String, String) = Site.Fields("__EVENTTARGET", "lbtnAddFile", "chkInsOnUpl", "on")
+        Dim html As String = web.PostFile(upload, "RadUploadKB", "h6 O'Brien & <draft>.txt", Text.Encoding.UTF8.GetBytes("some notes"))
         Dim fid As Object = Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0 AND Version = 'v1'", iid)
-        Assert.Contains("insertFile(""/kb/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & CInt(fid) & """, ""h6notes.txt"")", html)
+        ' inserted at once on upload, and listed
+        Assert.Contains("FileAccess.aspx?fileID=" & CInt(fid) & """, ""h6 O\u0027Brien & \u003cdraft\u003e.txt"");self.close();</script>", html)
+        Assert.Contains("FileAccess.aspx?fileid=" & CInt(fid) & """, ""h6 O\u0027Brien &amp; \u003cdraft\u003e.txt"");self.close();'>h6 O&#39;Brien &amp; &lt;draft&gt;.txt</a>", html)
         Dim del As String = Regex.Match(html, "__doPostBack\(&#39;([^&]*lbtnDelFile)&#39;").Groups(1).Value
-        Assert.DoesNotContain("h6notes.txt", web.PostBack(Nothing, del))
+        Assert.DoesNotContain("Brien", web.PostBack(Nothing, del))
         Assert.Null(Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0", iid))
+        ' a draft's upload
+        web.Get("iKB/InfoNugget/ExtFunc/FileSelector.aspx?cid=tbc&iid=-1&cv=1&tm=" & NuggetEditTests.NewDraft(1, "h6 selector draft"))
+        html = web.PostFile(upload, "RadUploadKB", "h6 O'Brien & <draft>.txt", Text.Encoding.UTF8.GetBytes("draft notes"))
+        Assert.Contains("""h6 O\u0027Brien & \u003cdraft\u003e.txt"");self.close();</script>", html)
     End Sub
 
     <Fact>

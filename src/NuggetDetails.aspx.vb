@@ -172,7 +172,7 @@ Public Class NuggetDetails
 
     Private Sub ToggleUIForUserAccess(ByVal InfoID As Int32)
         If CanAccess(InfoID, KBAPI.SecPermission.Edit) Then
-            Me.ViewState("PhaseArray") &= ":" & Phase.Main & ":" & Phase.FilesSub
+            Me.ViewState("PhaseArray") &= ":" & Phase.Main & ":" & Phase.FilesSub & ":" & Phase.FilesViewTemplate
         Else
             lbtnMain.Visible = False
             lbtnFiles.Visible = False
@@ -414,9 +414,9 @@ Public Class NuggetDetails
 
                 If wSize > 0 And hSize > 0 Then
                     CorrRatio = Math.Min(Math.Min(MaxW / wSize, MaxH / hSize), 1)
-                    e.Item.Cells(iColFName).Text = "<img class='clickimg' title='" & modData.NZStr(e.Item.DataItem("Filename"), "") & " (" & wSize & " x " & hSize & ")' src='" & modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID & "' style='width:" & wSize * CorrRatio & "px;height:" & hSize * CorrRatio & "px' unselectable='on'/>"
+                    e.Item.Cells(iColFName).Text = "<img class='clickimg' title='" & HttpUtility.HtmlEncode(modData.NZStr(e.Item.DataItem("Filename"), "")) & " (" & wSize & " x " & hSize & ")' src='" & modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID & "' style='width:" & wSize * CorrRatio & "px;height:" & hSize * CorrRatio & "px' unselectable='on'/>"
                 Else
-                    e.Item.Cells(iColFName).Text = IGWebAppSecure.Main.JSPopupWindowHTML(modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID, "FileID", modData.NZStr(e.Item.DataItem("Filename"), ""), 100, 100, True, True, True, True, "")
+                    e.Item.Cells(iColFName).Text = IGWebAppSecure.Main.JSPopupWindowHTML(modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID, "FileID", HttpUtility.HtmlEncode(modData.NZStr(e.Item.DataItem("Filename"), "")), 100, 100, True, True, True, True, "")
                 End If
             End If
 
@@ -486,8 +486,8 @@ Public Class NuggetDetails
 #End Region
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
-        lbtnApprvlSttg.Visible = DMPlus
-        lbtnSubscription.Visible = DMPlus
+        lbtnApprvlSttg.Visible = DMPlus And lbtnApprvlSttg.Visible
+        lbtnSubscription.Visible = DMPlus And lbtnSubscription.Visible
         TRSecEditApproval.Visible = DMPlus
         TRSecEditSubscriptions.Visible = DMPlus
     End Sub

@@ -115,9 +115,16 @@ Public Class ViewApproveTests
         Dim title As String = "Details " & Guid.NewGuid().ToString("N")
         Dim iid As Integer = MakeFolio(title, "{alice}", 0)
         AddFile(iid, "notes.txt", "notes", 2, 1)
+        AddFile(iid, "O'Brien & ""Co"" <draft>.png", "png", 3, 1)
+        Site.Db("UPDATE tblKBUploadFiles SET FileInfo = '3;40;30' WHERE FileID IN (SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0)", iid)
         Dim web As New Site(2)
         Assert.Contains(title, web.Get("iKB/InfoNugget/NuggetDetails.aspx?iid=" & iid & "&vn=1.0"))
         Assert.Contains("notes.txt", web.PostBack(Nothing, "lbtnFiles"))
+        Assert.Contains("title='O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png (40 x 30)'", web.PostBack(Site.Fields("rdoFileFilter", "Images"), "rdoFileFilter$2"))
+        web.PostBack(Nothing, "lbtnFilesViewTemplate")
+        Assert.Contains("<h4>Files</h4>", web.PostBack(Site.Fields("btnBack", "Back")))   ' Back from Page Layout
+        ' bob has no right to the approval and subscription settings
+        Assert.DoesNotMatch("id=""(lbtnApprvlSttg|lbtnSubscription)""", New Site(3).Get("iKB/InfoNugget/NuggetDetails.aspx?iid=" & iid & "&vn=1.0"))
         Assert.Contains("<td>{alice}</td>", web.PostBack(Nothing, "lbtnSec"))
     End Sub
 

@@ -143,6 +143,7 @@ Partial Public Class NuggetEdit
 
         Else
             RecreateAddFldsCtrls()
+            LoadPhaseControlLimits()
         End If
 
         If divAddNewFld.Visible Then
@@ -787,9 +788,9 @@ Partial Public Class NuggetEdit
                 If w > 0 And h > 0 Then
                     Dim f As Double = Math.Min(Math.Min(MaxW / w, MaxH / h), 1)
 
-                    e.Item.Cells(iColFName).Text = "<img class='clickimg' title='" & NZStr(e.Item.DataItem("Filename"), "") & " (" & w & " x " & h & ")" & "' src='" & GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/" & IIf(GenerateImageThumbnailsOnUpload, "ThumbnailAccess", "FileAccess") & ".aspx?fileid=" & FileID & "&tid=" & NZInt(e.Item.DataItem("TempID"), 0) & "' unselectable='on'/>"
+                    e.Item.Cells(iColFName).Text = "<img class='clickimg' title='" & HttpUtility.HtmlEncode(NZStr(e.Item.DataItem("Filename"), "")) & " (" & w & " x " & h & ")" & "' src='" & GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/" & IIf(GenerateImageThumbnailsOnUpload, "ThumbnailAccess", "FileAccess") & ".aspx?fileid=" & FileID & "&tid=" & NZInt(e.Item.DataItem("TempID"), 0) & "' unselectable='on'/>"
                 Else
-                    e.Item.Cells(iColFName).Text = JSPopupWindowHTML(GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID & "&tid=" & NZInt(e.Item.DataItem("TempID"), 0), "FileID", NZStr(e.Item.DataItem("Filename"), ""), 100, 100, True, True, True, True, "")
+                    e.Item.Cells(iColFName).Text = JSPopupWindowHTML(GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID & "&tid=" & NZInt(e.Item.DataItem("TempID"), 0), "FileID", HttpUtility.HtmlEncode(NZStr(e.Item.DataItem("Filename"), "")), 100, 100, True, True, True, True, "")
                 End If
             End If
 
@@ -874,7 +875,7 @@ Partial Public Class NuggetEdit
                 Case Phase.Main
                     Dim fileExt As String = ""
                     fileExt = Path.GetExtension(fullpath)
-                    UpdKBFileName(FileID, "TemplatePreview" & fileExt)
+                    If Len(fullpath) > 0 Then UpdKBFileName(FileID, "TemplatePreview" & fileExt)
                     lbtnPreviewImg.Text = "Replace"
                 Case Phase.FilesSub
                     LoadNuggetFiles(TempID, lblErrMsgs.Text)
@@ -1394,8 +1395,8 @@ Partial Public Class NuggetEdit
 #End Region
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
-        lbtnApprvlSttg.Visible = DMPlus
-        lbtnSubscription.Visible = DMPlus
+        lbtnApprvlSttg.Visible = DMPlus And lbtnApprvlSttg.Visible
+        lbtnSubscription.Visible = DMPlus And lbtnSubscription.Visible
         TRSecEditApproval.Visible = DMPlus
         TRSecEditSubscriptions.Visible = DMPlus
     End Sub

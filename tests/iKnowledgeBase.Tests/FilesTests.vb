@@ -14,7 +14,7 @@ Public Class FilesTests
     End Function
 
     ''' <summary>A 40x30 red PNG.</summary>
-    Private Shared ReadOnly Png As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAACgAAAAeCAIAAADRv8uKAAAAK0lEQVR4nO3NMQ0AAAgDsN3zLwpZyICjSf9m2hMRi8VisVgsFovFYvHfeAGcOgd9/Wl9SQAAAABJRU5ErkJggg==")
+    Friend Shared ReadOnly Png As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAACgAAAAeCAIAAADRv8uKAAAAK0lEQVR4nO3NMQ0AAAgDsN3zLwpZyICjSf9m2hMRi8VisVgsFovFYvHfeAGcOgd9/Wl9SQAAAABJRU5ErkJggg==")
 
     <Fact>
     Public Sub QuickAttachedFileIsListedAndServedByteForByte()

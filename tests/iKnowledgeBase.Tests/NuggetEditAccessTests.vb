@@ -67,7 +67,9 @@ Public Class NuggetEditAccessTests
         s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
         s.PostBack(Nothing, "lbtnSec")
         s.PostBack(Site.Fields("tptxtEdit", "c{alice};{bob}", "tptxtView", "{Everyone}"), "lbtnSave")
-        Assert.Contains("id=""lbtnMain""", New Site(3).Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid))
+        Dim html As String = New Site(3).Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        Assert.Contains("id=""lbtnMain""", html)
+        Assert.DoesNotMatch("id=""(lbtnApprvlSttg|lbtnSubscription)""", html)   ' bob may edit, not set approvals or subscriptions
         s.PostBack(Nothing, "lbtnFinish")
         Dim iid As Integer = CInt(Site.Db("SELECT InfoID FROM tblKBNuggets WHERE Title = @p0", title))
         Assert.Equal("c{alice};{bob}", Site.Db("SELECT Target FROM tblKBNuggetSecurity WHERE InfoID = @p0 AND Permission = 2", iid))

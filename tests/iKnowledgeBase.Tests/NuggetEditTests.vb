@@ -66,8 +66,23 @@ Public Class NuggetEditTests
         ' the draft's author gets its file, by id and by name
         Assert.Equal("file body", New Site(2).Get("iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & fid & "&tid=" & tid))
         Assert.Equal("file body", New Site(2).Get("iKB/InfoNugget/ExtFunc/FileAccess.aspx?fn=" & name & "&tid=" & tid))
+        Site.Db("UPDATE tblKBUploadFiles SET FileName = 'ne O''Brien & ""Co"" <draft>.png', FileInfo = '9;40;30' WHERE FileID = @p0", fid)
+        Assert.Contains("title='ne O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png (40 x 30)'", s.PostBack(Site.Fields("rdoFileFilter", "2"), "rdoFileFilter$2"))
         s.PostBack(Nothing, "lbtnFinish")
         Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBNuggetFiles WHERE FileID = @p0 AND Details = 'the details'", fid))
+    End Sub
+
+    <Fact>
+    Public Sub TemplatePreviewImageKeepsItsExtensionWhenOnlyItsDetailsChange()
+        Dim tid As Integer = NewDraft(2, "NE preview")
+        Site.Db("WITH c AS (INSERT INTO tblKBCategories (Name, Target, ParentCategoryID, CategoryDepth, Flag) VALUES ('NE previews', '{Everyone}', 1, 1, 8) RETURNING CategoryID) INSERT INTO tblKBTempNuggetCategory (TempID, CategoryID) SELECT @p0, CategoryID FROM c", tid)
+        Dim s As New Site(2)
+        s.Get("iKB/InfoNugget/NuggetEdit.aspx?tid=" & tid)
+        s.PostBack(Nothing, "lbtnPreviewImg")
+        s.PostFile(Site.Fields("txtFileDetails", "first", "btnAddFile", "Upload"), "RadUploadKB", "shot.png", FilesTests.Png)
+        s.PostBack(Nothing, "lbtnPreviewImg")
+        s.PostBack(Site.Fields("txtFileDetails", "second", "btnAddFile", "Upload"))
+        Assert.Equal("TemplatePreview.png", Site.Db("SELECT FileName FROM tblKBUploadFiles f JOIN tblKBTempNuggetFiles t ON t.FileID = f.FileID WHERE t.TempID = @p0 AND t.Details = 'second'", tid))
     End Sub
 
     <Fact>

@@ -418,6 +418,8 @@ Public Class NuggetDetails
                 Else
                     e.Item.Cells(iColFName).Text = IGWebAppSecure.Main.JSPopupWindowHTML(modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID, "FileID", HttpUtility.HtmlEncode(modData.NZStr(e.Item.DataItem("Filename"), "")), 100, 100, True, True, True, True, "")
                 End If
+            Else
+                e.Item.Cells(iColFName).Text = HttpUtility.HtmlEncode(modData.NZStr(e.Item.DataItem("Filename"), ""))
             End If
 
         End If

@@ -792,6 +792,8 @@ Partial Public Class NuggetEdit
                 Else
                     e.Item.Cells(iColFName).Text = JSPopupWindowHTML(GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fileid=" & FileID & "&tid=" & NZInt(e.Item.DataItem("TempID"), 0), "FileID", HttpUtility.HtmlEncode(NZStr(e.Item.DataItem("Filename"), "")), 100, 100, True, True, True, True, "")
                 End If
+            Else
+                e.Item.Cells(iColFName).Text = HttpUtility.HtmlEncode(NZStr(e.Item.DataItem("Filename"), ""))
             End If
 
             Dim litView As Literal = e.Item.FindControl("litView")

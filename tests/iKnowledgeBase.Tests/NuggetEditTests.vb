@@ -68,6 +68,7 @@ Public Class NuggetEditTests
         Assert.Equal("file body", New Site(2).Get("iKB/InfoNugget/ExtFunc/FileAccess.aspx?fn=" & name & "&tid=" & tid))
         Site.Db("UPDATE tblKBUploadFiles SET FileName = 'ne O''Brien & ""Co"" <draft>.png', FileInfo = '9;40;30' WHERE FileID = @p0", fid)
         Assert.Contains("title='ne O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png (40 x 30)'", s.PostBack(Site.Fields("rdoFileFilter", "2"), "rdoFileFilter$2"))
+        Assert.Contains(">ne O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png<", s.PostBack(Site.Fields("rdoFileFilter", "1"), "rdoFileFilter$1"))
         s.PostBack(Nothing, "lbtnFinish")
         Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBNuggetFiles WHERE FileID = @p0 AND Details = 'the details'", fid))
     End Sub

@@ -119,7 +119,7 @@ Public Class ViewApproveTests
         Site.Db("UPDATE tblKBUploadFiles SET FileInfo = '3;40;30' WHERE FileID IN (SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0)", iid)
         Dim web As New Site(2)
         Assert.Contains(title, web.Get("iKB/InfoNugget/NuggetDetails.aspx?iid=" & iid & "&vn=1.0"))
-        Assert.Contains("notes.txt", web.PostBack(Nothing, "lbtnFiles"))
+        Assert.Contains("<td>O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png</td>", web.PostBack(Nothing, "lbtnFiles"))
         Assert.Contains("title='O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png (40 x 30)'", web.PostBack(Site.Fields("rdoFileFilter", "Images"), "rdoFileFilter$2"))
         web.PostBack(Nothing, "lbtnFilesViewTemplate")
         Assert.Contains("<h4>Files</h4>", web.PostBack(Site.Fields("btnBack", "Back")))   ' Back from Page Layout

@@ -28,7 +28,7 @@ Public Class ApproveDlg
         If Not IsPostBack Then
             Dim iInfoID As Int32 = NZInt(Request.QueryString("iid"))
             GetNugget(iInfoID, litNuggetDesc.Text, "", "", "", 0, "", lblErrMsgs.Text)
-            litNuggetDesc.Text &= " (" & HttpUtility.HtmlEncode(GetVerNo(iInfoID)) & ")"
+            litNuggetDesc.Text = HttpUtility.HtmlEncode(litNuggetDesc.Text) & " (" & HttpUtility.HtmlEncode(GetVerNo(iInfoID)) & ")"
             Me.LoadApprovals(iInfoID, GetVerNo(iInfoID), lblErrMsgs.Text)
         End If
     End Sub

@@ -56,7 +56,7 @@ ErrHandler:
         Dim sTitle As String = ""
         If e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.Item Then
             sTitle = NZStr(e.Item.DataItem("Title"), "")
-            CType(e.Item.FindControl("lbtnSelectInfoNugget"), LinkButton).Text = IIf(Len(sTitle) < 1, "[No Title]", sTitle)
+            CType(e.Item.FindControl("lbtnSelectInfoNugget"), LinkButton).Text = IIf(Len(sTitle) < 1, "[No Title]", HttpUtility.HtmlEncode(sTitle))
         End If
 
         Exit Sub
@@ -195,7 +195,7 @@ ErrHandler:
         Dim sTitle As String = ""
         Dim Success As Boolean = LoadNuggetFiles(LinkInfoID, Version, ErrMsg)
         GetNugget(LinkInfoID, sTitle, "", "", "", 0, "", ErrMsg)
-        lbtnPickInfoNugget.Text = IIf(Len(sTitle) < 1, "[No Title]", sTitle)
+        lbtnPickInfoNugget.Text = IIf(Len(sTitle) < 1, "[No Title]", HttpUtility.HtmlEncode(sTitle))
         Return Success
     End Function
 

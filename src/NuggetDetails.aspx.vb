@@ -240,6 +240,8 @@ Public Class NuggetDetails
         PostedOn As Date
         If GetNugget(InfoID, litTitle.Text, litKeywords.Text, txtSummary.Text, "", MandDocReqd, "", lblErrMsgs.Text) Then
             litReqdApprvlCnt.Text = MandDocReqd
+            litTitle.Text = HttpUtility.HtmlEncode(litTitle.Text)
+            litKeywords.Text = HttpUtility.HtmlEncode(litKeywords.Text)
             If GetNuggetVersion(InfoID, Version, "", LastCheckedBy, LastCheckedOn, PostedBy, PostedOn, EffFrom, _
                                   EffTo, lblErrMsgs.Text) Then
 

@@ -60,7 +60,7 @@ Public Class EditorTests
     <Fact>
     Public Sub FileSelectorListsAnotherFoliosFilesThroughItsCategory()
         Dim cat As Integer = CInt(Site.Db("INSERT INTO tblKBCategories (Name, Target, ParentCategoryID, CategoryDepth, Flag) VALUES ('selector cat', '{Everyone}', 1, 1, 0) RETURNING CategoryID"))
-        Dim iid As Integer = NewFolio("selector other " & cat)
+        Dim iid As Integer = NewFolio("selector other & <draft> " & cat)
         Site.Db("INSERT INTO tblKBNuggetCategory (InfoID, CategoryID) VALUES (@p0, @p1); INSERT INTO tblKBNuggetSecurity (InfoID, Permission, Target) VALUES (@p0, 5, '{Everyone}')", iid, cat)
         Site.Db("WITH f AS (INSERT INTO tblKBUploadFiles (FileName) VALUES ('linked.txt') RETURNING FileID) INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID) SELECT @p0, 'v1', FileID FROM f", iid)
         Dim web As New Site(2)
@@ -68,6 +68,7 @@ Public Class EditorTests
         web.PostBack(Site.Fields("cpNuggetCat", CStr(cat)), "cpNuggetCat")
         Dim pick As String = Regex.Match(web.LastHtml, "__doPostBack\(&#39;([^&]*lbtnSelectInfoNugget)&#39;,&#39;&#39;\)"">selector other").Groups(1).Value
         Assert.Contains("FileAccess.aspx?iid=" & iid & "&fn=linked.txt", web.PostBack(Nothing, pick))
+        Assert.Contains(">selector other &amp; &lt;draft&gt; " & cat & "</a>", web.LastHtml)
         Assert.Matches("lbtnSelectInfoNugget&#39;,&#39;&#39;\)"">selector other", web.PostBack(Nothing, "lbtnPickInfoNugget"))   ' the title lists the category's folios again
     End Sub
 

@@ -72,7 +72,6 @@ Public Class ViewApproveTests
         Assert.Contains("Folio is now &#39;Live&#39;", Decide(3, iid, 0).Replace("'", "&#39;"))
         Assert.Equal("Live", Status(iid))
         Assert.Contains(Mails(), Function(m) m.Contains("To: alice@example.com") AndAlso m.Contains("Notification of Live: " & title))
-        Assert.Contains("(1.0 &lt;draft&gt; &amp; co)", New Site(3).Get("iKB/InfoNugget/NuggetEditDialogs/ApproveDlg.aspx?iid=" & iid & "&vn=" & Uri.EscapeDataString("1.0 <draft> & co")))
     End Sub
 
     <Fact>
@@ -112,13 +111,14 @@ Public Class ViewApproveTests
 
     <Fact>
     Public Sub DetailsShowTheVersionsPhases()
-        Dim title As String = "Details " & Guid.NewGuid().ToString("N")
-        Dim iid As Integer = MakeFolio(title, "{alice}", 0)
+        Dim id As String = Guid.NewGuid().ToString("N")
+        Dim iid As Integer = MakeFolio("Details & <draft> " & id, "{alice}", 0)
         AddFile(iid, "notes.txt", "notes", 2, 1)
         AddFile(iid, "O'Brien & ""Co"" <draft>.png", "png", 3, 1)
         Site.Db("UPDATE tblKBUploadFiles SET FileInfo = '3;40;30' WHERE FileID IN (SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0)", iid)
         Dim web As New Site(2)
-        Assert.Contains(title, web.Get("iKB/InfoNugget/NuggetDetails.aspx?iid=" & iid & "&vn=1.0"))
+        Assert.Contains("Details &amp; &lt;draft&gt; " & id, web.Get("iKB/InfoNugget/NuggetDetails.aspx?iid=" & iid & "&vn=1.0"))
+        Assert.Contains("Details &amp; &lt;draft&gt; " & id & " (1.0 &lt;draft&gt; &amp; co)", New Site(2).Get("iKB/InfoNugget/NuggetEditDialogs/ApproveDlg.aspx?iid=" & iid & "&vn=" & Uri.EscapeDataString("1.0 <draft> & co")))
         Assert.Contains("<td>O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png</td>", web.PostBack(Nothing, "lbtnFiles"))
         Assert.Contains("title='O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png (40 x 30)'", web.PostBack(Site.Fields("rdoFileFilter", "Images"), "rdoFileFilter$2"))
         web.PostBack(Nothing, "lbtnFilesViewTemplate")

@@ -64,7 +64,7 @@ Public Class ApproveDlg
             ElseIf sDecision = "No" Then
                 e.Item.Cells(iColApprvlNfoApprvl).Text = "<img src='" & Request.ApplicationPath & "/styles/default/images/iKB/del.gif'/>"
             End If
-            e.Item.Cells(iColApprvlNfoRmks).Text = ParseTextToHTML(NZStr(e.Item.DataItem("Remarks")))
+            e.Item.Cells(iColApprvlNfoRmks).Text = ParseTextToHTML(HttpUtility.HtmlEncode(NZStr(e.Item.DataItem("Remarks"))))
 
             If (NZInt(e.Item.DataItem("ApprovalBy")) = IGWebAppSecure.Main.GetCurrentLoginID) And Not NZInt(e.Item.DataItem("ApprovalBy")) = 0 Then
                 'looks like the user needs to give his/her decision

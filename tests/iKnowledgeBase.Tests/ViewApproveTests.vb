@@ -25,7 +25,7 @@ Public Class ViewApproveTests
     Private Shared Function Decide(ByVal LoginID As Integer, ByVal iid As Integer, ByVal Choice As Integer) As String
         Dim web As New Site(LoginID)
         web.Get("iKB/InfoNugget/NuggetEditDialogs/ApproveDlg.aspx?iid=" & iid & "&vn=1.0")
-        Return web.PostBack(New Dictionary(Of String, String) From {{"rdoApprvlDecision", If(Choice = 0, "1", "0")}, {"txtApprvlDecisionRemarks", "remark " & LoginID}}, "lbtnSetApprvlDecision")
+        Return web.PostBack(New Dictionary(Of String, String) From {{"rdoApprvlDecision", If(Choice = 0, "1", "0")}, {"txtApprvlDecisionRemarks", "remark & <ok> " & LoginID}}, "lbtnSetApprvlDecision")
     End Function
 
     Private Shared Function Status(ByVal iid As Integer) As String
@@ -69,7 +69,9 @@ Public Class ViewApproveTests
     Public Sub ApprovalByTheNamedApproverMakesTheVersionLiveAndMailsItsCreator()
         Dim title As String = "Appr" & Guid.NewGuid().ToString("N").Substring(0, 10)
         Dim iid As Integer = MakeFolio(title, "{alice};{bob}", 1, 3)
-        Assert.Contains("Folio is now &#39;Live&#39;", Decide(3, iid, 0).Replace("'", "&#39;"))
+        Dim html As String = Decide(3, iid, 0)
+        Assert.Contains("Folio is now &#39;Live&#39;", html.Replace("'", "&#39;"))
+        Assert.Contains("<td>remark &amp; &lt;ok&gt; 3</td>", html)
         Assert.Equal("Live", Status(iid))
         Assert.Contains(Mails(), Function(m) m.Contains("To: alice@example.com") AndAlso m.Contains("Notification of Live: " & title))
     End Sub

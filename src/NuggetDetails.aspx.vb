@@ -533,7 +533,7 @@ Public Class NuggetDetails
             End If
 
             e.Item.Cells(iColApprvlLstRemarks).Text = _
-                modKBCore.ParseTextToHTML(modData.NZStr(e.Item.DataItem("Remarks"), ""))
+                modKBCore.ParseTextToHTML(HttpUtility.HtmlEncode(modData.NZStr(e.Item.DataItem("Remarks"), "")))
 
             If Len(e.Item.Cells(iColApprvlLstRemarks).Text) < 1 Then
                 e.Item.Cells(iColApprvlLstRemarks).Text = "-"

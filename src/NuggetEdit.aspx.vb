@@ -1005,7 +1005,7 @@ Partial Public Class NuggetEdit
                 e.Item.Cells(iColApprvlLstApprvl).Text = "<img src='" & Request.ApplicationPath & "/styles/default/images/iKB/del.gif'/>"
             End If
 
-            e.Item.Cells(iColApprvlLstRemarks).Text = ParseTextToHTML(NZStr(e.Item.DataItem("Remarks"), ""))
+            e.Item.Cells(iColApprvlLstRemarks).Text = ParseTextToHTML(HttpUtility.HtmlEncode(NZStr(e.Item.DataItem("Remarks"), "")))
             If Len(e.Item.Cells(iColApprvlLstRemarks).Text) < 1 Then
                 e.Item.Cells(iColApprvlLstRemarks).Text = "-"
             End If

@@ -14,6 +14,8 @@ Public Class NuggetEditAccessTests
         s.PostBack(Nothing, "lbtnAddNewApprover")
         s.PostBack(Site.Fields("pptxtApprvlPerson", "3", "chkMndtry", "on", "btnAddApprvl", "Add"))
         Assert.Contains(">Bob<", s.LastHtml)
+        Site.Db("UPDATE tblKBTempNuggetApproval SET Remarks = 'fine & <ok>' WHERE TempID = @p0", tid)
+        Assert.Contains("<td>fine &amp; &lt;ok&gt;</td>", s.PostBack(Nothing, "lbtnApprvlSttg"))
         s.PostBack(Nothing, "lbtnFinish")
         Dim iid As Integer = CInt(Site.Db("SELECT InfoID FROM tblKBNuggets WHERE Title = @p0", title))
         Assert.Equal(1, Site.Db("SELECT Mandatory FROM tblKBNuggetApproval WHERE InfoID = @p0 AND Version = 'v1.00.00' AND ApprovalBy = 3", iid))

@@ -114,7 +114,8 @@ Public Class ViewApproveTests
     <Fact>
     Public Sub DetailsShowTheVersionsPhases()
         Dim id As String = Guid.NewGuid().ToString("N")
-        Dim iid As Integer = MakeFolio("Details & <draft> " & id, "{alice}", 0)
+        Dim iid As Integer = MakeFolio("Details & <draft> " & id, "{alice}", 0, 3)
+        Site.Db("UPDATE tblKBNuggetApproval SET Remarks = 'fine & <ok>' WHERE InfoID = @p0", iid)
         AddFile(iid, "notes.txt", "notes", 2, 1)
         AddFile(iid, "O'Brien & ""Co"" <draft>.png", "png", 3, 1)
         Site.Db("UPDATE tblKBUploadFiles SET FileInfo = '3;40;30' WHERE FileID IN (SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0)", iid)
@@ -127,6 +128,7 @@ Public Class ViewApproveTests
         Assert.Contains("<h4>Files</h4>", web.PostBack(Site.Fields("btnBack", "Back")))   ' Back from Page Layout
         ' bob has no right to the approval and subscription settings
         Assert.DoesNotMatch("id=""(lbtnApprvlSttg|lbtnSubscription)""", New Site(3).Get("iKB/InfoNugget/NuggetDetails.aspx?iid=" & iid & "&vn=1.0"))
+        Assert.Contains("<td>fine &amp; &lt;ok&gt;</td>", web.PostBack(Nothing, "lbtnApprvlSttg"))
         Assert.Contains("<td>{alice}</td>", web.PostBack(Nothing, "lbtnSec"))
     End Sub
 

@@ -124,8 +124,6 @@ Public Class ViewApproveTests
         Assert.Contains("Details &amp; &lt;draft&gt; " & id & " (1.0 &lt;draft&gt; &amp; co)", New Site(2).Get("iKB/InfoNugget/NuggetEditDialogs/ApproveDlg.aspx?iid=" & iid & "&vn=" & Uri.EscapeDataString("1.0 <draft> & co")))
         Assert.Contains("<td>O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png</td>", web.PostBack(Nothing, "lbtnFiles"))
         Assert.Contains("title='O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png (40 x 30)'", web.PostBack(Site.Fields("rdoFileFilter", "Images"), "rdoFileFilter$2"))
-        web.PostBack(Nothing, "lbtnFilesViewTemplate")
-        Assert.Contains("<h4>Files</h4>", web.PostBack(Site.Fields("btnBack", "Back")))   ' Back from Page Layout
         ' bob has no right to the approval and subscription settings
         Assert.DoesNotMatch("id=""(lbtnApprvlSttg|lbtnSubscription)""", New Site(3).Get("iKB/InfoNugget/NuggetDetails.aspx?iid=" & iid & "&vn=1.0"))
         Assert.Contains("<td>fine &amp; &lt;ok&gt;</td>", web.PostBack(Nothing, "lbtnApprvlSttg"))

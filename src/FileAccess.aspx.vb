@@ -125,7 +125,7 @@ Public Class FileAccess
         InfoID = NZInt(Request.QueryString("iid"), 0)
         Version = Request.QueryString("vn")
         TempID = NZInt(Request.QueryString("tid"), 0)
-        FileName = Server.UrlDecode(Request.QueryString("fn"))
+        FileName = Request.QueryString("fn")
 
         If FileID > 0 Then
             'Easy Most definitive type

@@ -98,7 +98,7 @@ ErrHandler:
 
             If ViewState("CurMode") = ThumbnailCtrlView.LinkFiles Then
                 InfoID = NZInt(e.Item.DataItem("InfoID"), 0)
-                FileURL = GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?iid=" & InfoID & "&fn=" & modFileMgmt.GetFileName(sFilename, True)
+                FileURL = GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?iid=" & InfoID & "&fn=" & Replace(modFileMgmt.GetFileName(sFilename, True), "'", "%27")
             Else
                 If Len(Request.QueryString("tm")) > 0 Then 'from Create Temp Nugget
                     FileLog2("FileSelector.dgFiles_ItemDataBound.tm: " & Request.QueryString("tm"), 8)

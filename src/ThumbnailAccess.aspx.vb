@@ -86,7 +86,7 @@ Partial Public Class ThumbnailAccess
         InfoID = NZInt(Request.QueryString("iid"), 0)
         Version = Request.QueryString("vn")
         TempID = NZInt(Request.QueryString("tid"), 0)
-        FileName = Server.UrlDecode(Request.QueryString("fn"))
+        FileName = Request.QueryString("fn")
         Call modKBCore.ModuleLog("ThumbnailAccess.aspx Filename:" & FileName & ", Version:" & Version & ", FileID:" & FileID & ", InfoID:" & InfoID & ", TempID:" & TempID, SeverityLvl.DebugInfo, False, False)
 
         If FileID > 0 Then

@@ -83,14 +83,14 @@ Partial Public Class ThumbnailAccessViaIID
         End If
 
         InfoID = NZInt(Request.QueryString("iid"), 0)
-        FileName = Server.UrlDecode(Request.QueryString("fn"))
+        FileName = Request.QueryString("fn")
         FileID = KBAPI.SearchForFileInNugget(InfoID, FileName, "gif,jpg,jpeg,png,bmp", ",", "")
         FileName = ""
 
         If FileID <= 0 Then
             '// Try again for default image
             InfoID = NZInt(Request.QueryString("diid"), 0)
-            FileName = Server.UrlDecode(Request.QueryString("dfn"))
+            FileName = Request.QueryString("dfn")
             FileID = KBAPI.SearchForFileInNugget(InfoID, FileName, "gif,jpg,jpeg,png,bmp", ",", "")
             FileName = ""
         End If

@@ -222,7 +222,7 @@ Public Class ThumbnailSelector
         If e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.Item Then
             With CType(e.Item.FindControl("lbtnSelectInfoNugget"), LinkButton)
                 Dim sLinkTitle As String = NZStr(e.Item.DataItem("Title"), "")
-                .Text = CType(IIf(Len(sLinkTitle) < 1, "[No Title]", sLinkTitle), String)
+                .Text = CType(IIf(Len(sLinkTitle) < 1, "[No Title]", HttpUtility.HtmlEncode(sLinkTitle)), String)
             End With
         End If
     End Sub
@@ -289,7 +289,7 @@ Public Class ThumbnailSelector
     Private Function LoadLinkNuggetFiles(ByVal LinkInfoID As Integer, ByVal Version As String, ByRef ErrMsg As String) As Boolean
         Dim bReturnIt As Boolean = LoadNuggetFiles(LinkInfoID, Version, ErrMsg), sLinkTitle As String = ""
         modKBCore.GetNugget(LinkInfoID, sLinkTitle, "", "", "", 0, "", ErrMsg)
-        lbtnPickInfoNugget.Text = CType(IIf(Len(sLinkTitle) < 1, "[No Title]", sLinkTitle), String)
+        lbtnPickInfoNugget.Text = CType(IIf(Len(sLinkTitle) < 1, "[No Title]", HttpUtility.HtmlEncode(sLinkTitle)), String)
         Return bReturnIt
     End Function
 

@@ -197,7 +197,7 @@ Public Class ThumbnailViewer
             Dim oRow As Object = e.Item.DataItem
             Dim sLbl As String = NZStr(oRow("Title"), "")
             Dim ctrl As LinkButton = e.Item.FindControl("lbtnSelectInfoNugget")
-            ctrl.Text = IIf(Len(sLbl) < 1, "[No Title]", sLbl)
+            ctrl.Text = IIf(Len(sLbl) < 1, "[No Title]", System.Web.HttpUtility.HtmlEncode(sLbl))
         End If
     End Sub
 

@@ -75,7 +75,7 @@ Public Class EditorTests
     <Fact>
     Public Sub ImagePickersShowAStoredFileNameAsText()
         Dim cat As Integer = CInt(Site.Db("INSERT INTO tblKBCategories (Name, Target, ParentCategoryID, CategoryDepth, Flag) VALUES ('picker cat', '{Everyone}', 1, 1, 0) RETURNING CategoryID"))
-        Dim iid As Integer = NewFolio("picker folio " & cat)
+        Dim iid As Integer = NewFolio("picker & folio " & cat)
         Site.Db("INSERT INTO tblKBNuggetCategory (InfoID, CategoryID) VALUES (@p0, @p1); INSERT INTO tblKBNuggetSecurity (InfoID, Permission, Target) VALUES (@p0, 5, '{Everyone}')", iid, cat)
         Site.Db("WITH f AS (INSERT INTO tblKBUploadFiles (FileName, FileInfo) VALUES ('O''Brien & ""Co"" <draft>.png', '99;40;30') RETURNING FileID) INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID) SELECT @p0, 'v1', FileID FROM f", iid)
         Dim title As String = "title='O&#39;Brien &amp; &quot;Co&quot; &lt;draft&gt;.png (40 x 30)'"
@@ -83,7 +83,7 @@ Public Class EditorTests
         Dim web As New Site(2)
         web.Get("iKB/ControlsExample.aspx?iid=1")
         web.PostBack(Site.Fields("tv$cpNuggetCat", CStr(cat)), "tv$cpNuggetCat")
-        Assert.Contains(title, web.PostBack(Nothing, Regex.Match(web.LastHtml, "__doPostBack\(&#39;([^&]*lbtnSelectInfoNugget)&#39;,&#39;&#39;\)"">picker folio").Groups(1).Value))
+        Assert.Contains(title, web.PostBack(Nothing, Regex.Match(web.LastHtml, "__doPostBack\(&#39;([^&]*lbtnSelectInfoNugget)&#39;,&#39;&#39;\)"">picker &amp; folio").Groups(1).Value))
     End Sub
 
     <Fact>

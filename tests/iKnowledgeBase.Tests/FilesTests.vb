@@ -21,13 +21,13 @@ Public Class FilesTests
         Dim web As New Site(2)
         Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes("h8 attach " & Guid.NewGuid().ToString())
         Dim fid As Integer
-        Dim iid As Integer = QuickAttach(web, "h8list.txt", bytes, fid)
-        Assert.Contains("h8list.txt", web.Get(ExtFunc & "FileList.aspx?iid=" & iid))
+        Dim iid As Integer = QuickAttach(web, "h8 list+1.txt", bytes, fid)
+        Assert.Contains("h8 list+1.txt", web.Get(ExtFunc & "FileList.aspx?iid=" & iid))
         Assert.Equal(bytes, web.GetBytes(ExtFunc & "FileAccess.aspx?fileid=" & fid))
         Assert.Equal(1L, Site.Db("SELECT COUNT(*) FROM tblKBUsageLogs WHERE FileID=@p0 AND LoginID=2", fid))
         ' a link by name alone in a folio shown without its version
         web.Referrer("iKB/InfoNugget/NuggetView.aspx?iid=" & iid)
-        Assert.Equal(bytes, web.GetBytes(ExtFunc & "FileAccess.aspx?fn=h8list.txt"))
+        Assert.Equal(bytes, web.GetBytes(ExtFunc & "FileAccess.aspx?fn=" & WebUtility.UrlEncode("h8 list+1.txt")))
     End Sub
 
     <Fact>

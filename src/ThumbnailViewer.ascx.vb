@@ -207,10 +207,11 @@ Public Class ThumbnailViewer
             Dim ID As Integer = NZInt(dgInfoNuggetList.DataKeys(e.Item.ItemIndex), 0)
             If ID > 0 Then
                 'display the current list of files
-                If LoadNuggetFiles(ID, GetLatestVersion(ID), lblErrMsgs.Text) Then
+                Dim Version As String = GetLatestVersion(ID)
+                If LoadNuggetFiles(ID, Version, lblErrMsgs.Text) Then
                     lbtnPickInfoNugget.Text = DirectCast(e.CommandSource, LinkButton).Text
                     ViewState("iid") = ID
-                    ViewState("VerNo") = GetLatestVersion(ID)
+                    ViewState("VerNo") = Version
                     ToggleBetweenInfoNuggetANDFileView(True, False)
                 End If
             End If

@@ -19,7 +19,7 @@ services_build() {
     [ "${SKIP_BUILD:-}" = 1 ] && return 0
     echo "== dotnet build"
     local target=.
-    ls "$ROOT"/*.sln "$ROOT"/*.slnx >/dev/null 2>&1 || target=src/iKnowledgeBase.vbproj   # until the solution exists
+    ls "$ROOT"/*.sln "$ROOT"/*.slnx >/dev/null 2>&1 || target=src/iKnowledgeBase.vbproj
     (cd "$ROOT" && dotnet build "$target" -nologo -v q) || { echo "build failed" >&2; return 1; }
 }
 

@@ -17,7 +17,7 @@ Public Class EditorTests
 
     <Fact>
     Public Sub SavedLayoutBecomesTheDraftsDefaultPage()
-        Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (Title, CreatedBy, CheckedOutBy) VALUES ('h6 layout draft', 1, 1) RETURNING TempID"))
+        Dim tid As Integer = CInt(Site.Db("INSERT INTO tblKBTempNuggets (Title, CreatedBy, CheckedOutBy) VALUES ('layout draft', 1, 1) RETURNING TempID"))
         Dim web As New Site(1)
         Dim page As String = "<h1>Layout " & tid & "</h1><p>Search /kb?q=C++%20tips &amp; mark it &lt;b&gt;</p>"   ' stored as typed, not decoded
         web.Get("iKB/InfoNugget/NuggetEditDialogs/PageLayout.aspx?tid=" & tid)
@@ -95,22 +95,22 @@ Public Class EditorTests
 
     <Fact>
     Public Sub FileUploadedInTheSelectorIsListedAndCanBeRemoved()
-        Dim iid As Integer = NewFolio("h6 selector folio")
+        Dim iid As Integer = NewFolio("selector folio")
         Dim web As New Site(1)
         web.Get("iKB/InfoNugget/ExtFunc/FileSelector.aspx?cid=tbc&iid=" & iid & "&cv=1&lid=-1&lcid=-1")
         Dim upload As Dictionary(Of String, String) = Site.Fields("__EVENTTARGET", "lbtnAddFile", "chkInsOnUpl", "on")
-        Dim html As String = web.PostFile(upload, "RadUploadKB", "h6 O'Brien & <draft>.txt", Text.Encoding.UTF8.GetBytes("some notes"))
+        Dim html As String = web.PostFile(upload, "RadUploadKB", "O'Brien & <draft>.txt", Text.Encoding.UTF8.GetBytes("some notes"))
         Dim fid As Object = Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0 AND Version = 'v1'", iid)
         ' inserted at once on upload, and listed
-        Assert.Contains("FileAccess.aspx?fileID=" & CInt(fid) & """, ""h6 O\u0027Brien & \u003cdraft\u003e.txt"");self.close();</script>", html)
-        Assert.Contains("FileAccess.aspx?fileid=" & CInt(fid) & """, ""h6 O\u0027Brien &amp; \u003cdraft\u003e.txt"");self.close();'>h6 O&#39;Brien &amp; &lt;draft&gt;.txt</a>", html)
+        Assert.Contains("FileAccess.aspx?fileID=" & CInt(fid) & """, ""O\u0027Brien & \u003cdraft\u003e.txt"");self.close();</script>", html)
+        Assert.Contains("FileAccess.aspx?fileid=" & CInt(fid) & """, ""O\u0027Brien &amp; \u003cdraft\u003e.txt"");self.close();'>O&#39;Brien &amp; &lt;draft&gt;.txt</a>", html)
         Dim del As String = Regex.Match(html, "__doPostBack\(&#39;([^&]*lbtnDelFile)&#39;").Groups(1).Value
         Assert.DoesNotContain("Brien", web.PostBack(Nothing, del))
         Assert.Null(Site.Db("SELECT FileID FROM tblKBNuggetFiles WHERE InfoID = @p0", iid))
         ' a draft's upload
-        web.Get("iKB/InfoNugget/ExtFunc/FileSelector.aspx?cid=tbc&iid=-1&cv=1&tm=" & NuggetEditTests.NewDraft(1, "h6 selector draft"))
-        html = web.PostFile(upload, "RadUploadKB", "h6 O'Brien & <draft>.txt", Text.Encoding.UTF8.GetBytes("draft notes"))
-        Assert.Contains("""h6 O\u0027Brien & \u003cdraft\u003e.txt"");self.close();</script>", html)
+        web.Get("iKB/InfoNugget/ExtFunc/FileSelector.aspx?cid=tbc&iid=-1&cv=1&tm=" & NuggetEditTests.NewDraft(1, "selector draft"))
+        html = web.PostFile(upload, "RadUploadKB", "O'Brien & <draft>.txt", Text.Encoding.UTF8.GetBytes("draft notes"))
+        Assert.Contains("""O\u0027Brien & \u003cdraft\u003e.txt"");self.close();</script>", html)
     End Sub
 
     <Fact>
@@ -144,7 +144,7 @@ Public Class EditorTests
 
     <Fact>
     Public Sub RichTextAttachRefusesALoginWithoutEditRights()
-        Dim iid As Integer = NewFolio("h6 locked folio")
+        Dim iid As Integer = NewFolio("locked folio")
         Dim html As String = New Site(3).Get("iKB/InfoNugget/ExtFunc/RichTextAttach.aspx?iid=" & iid & "&cid=x&PB=0")
         Assert.Contains("do not have permissions", html)
         Assert.DoesNotContain("<textarea", html)

@@ -46,8 +46,8 @@ Public Class KBAPITests
         Dim Version As String = ""
         Dim InfoID As Integer = MakeFolio("KBAPI versions " & Guid.NewGuid().ToString("N"), "v", Version)
         Assert.True(KBAPI.UpdNuggetVersionStatus(InfoID, Version, "Review"))
-        Dim Status As String = "", By As Integer, On1, On2, From, Upto As Date
-        Assert.True(KBAPI.GetNuggetVersion(InfoID, Version, Status, By, On1, By, On2, From, Upto))
+        Dim Status As String = "", By As Integer, CreatedOn, PostedOn, From, Upto As Date
+        Assert.True(KBAPI.GetNuggetVersion(InfoID, Version, Status, By, CreatedOn, By, PostedOn, From, Upto))
         Assert.Equal("Review", Status)
         Assert.Equal({Date.MinValue, Date.MinValue}, {From, Upto})   ' UpdTempNuggetMainInfo left the dates unset
         Dim ErrMsg As String = "", T As String = "", K As String = "", S As String = "", L As String = "", C As Short

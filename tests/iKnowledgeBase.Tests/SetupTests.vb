@@ -23,7 +23,7 @@ Public Class SetupTests
 
     <Fact>
     Public Sub CategorySettingIsAddedUpdatedAndItsCategoryListed()
-        Dim name As String = Unique("h10cat")
+        Dim name As String = Unique("category")
         Dim catA As Integer = NewCategory(name & "A"), catB As Integer = NewCategory(name & "B")
         Dim web As New Site(1)
         web.Get("iKB/KBSetupCategories.aspx")
@@ -64,14 +64,14 @@ Public Class SetupTests
     ''' <summary>Attaches a file through QuickAttach as a new folio made from template Tid; returns the folio's InfoID and the FileID.</summary>
     Private Shared Function QuickAttach(ByVal web As Site, ByVal Tid As String, ByVal Content As String, ByRef FileID As Integer) As Integer
         web.Get("iKB/InfoNugget/ExtFunc/QuickAttach.aspx?tid=" & Tid & "&iid=-1&fid=qa1&PB=0&FL=1&PUA=0")
-        Dim html As String = web.PostFile(Site.Fields("btnAttach", "Attach File", "txtFileDetails", "h10"), "RadUploadKB", "h10.txt", Text.Encoding.UTF8.GetBytes(Content))
+        Dim html As String = web.PostFile(Site.Fields("btnAttach", "Attach File", "txtFileDetails", "setup"), "RadUploadKB", "setup.txt", Text.Encoding.UTF8.GetBytes(Content))
         FileID = CInt(Regex.Match(html, "\['qa1_hfilefld'\]\.value='(\d+)'").Groups(1).Value)
         Return CInt(Regex.Match(html, "\['qa1_hfld'\]\.value='(\d+)'").Groups(1).Value)
     End Function
 
     <Fact>
     Public Sub TemplateIsAddedUpdatedAndReadByQuickAttach()
-        Dim name As String = Unique("h10tpl")
+        Dim name As String = Unique("template")
         Dim infoID As Integer = CInt(Site.Db("INSERT INTO tblKBNuggets (Title) VALUES (@p0) RETURNING InfoID", name))
         Dim fileID As Integer = CInt(Site.Db("INSERT INTO tblKBUploadFiles (FileName, FilePath, FileStatus, FileInfo) VALUES ('Tom & Jerry <draft>.txt', @p0, 1, '3 B') RETURNING FileID", "/x/" & name & "/a.txt"))
         Site.Db("INSERT INTO tblKBNuggetFiles (InfoID, Version, FileID) VALUES (@p0, 'v1.00.00', @p1)", infoID, fileID)
@@ -84,7 +84,7 @@ Public Class SetupTests
         web.PostBack(Site.Fields("ddlShowAmt", "200"), "ddlShowAmt")
         Assert.Contains("<td>" & infoID & "</td><td>" & name & "</td><td>&nbsp;<LI>Tom &amp; Jerry &lt;draft&gt;.txt -> /x/" & name & "/a.txt -> 1 -> 3 B</td>", web.LastHtml)
         ' QuickAttach makes its new folio from the template the name now points at.
-        Dim made As Integer = QuickAttach(web, name, "h10", fileID)
+        Dim made As Integer = QuickAttach(web, name, "setup", fileID)
         Assert.Equal("Standard Folio", Site.Db("SELECT Title FROM tblKBNuggets WHERE InfoID = @p0", made))
     End Sub
 
@@ -114,7 +114,7 @@ Public Class SetupTests
 
     <Fact>
     Public Sub PathSwapPointsStoredPathsAtTheMovedFilesWhichAreServed()
-        Dim name As String = Unique("h10swap")
+        Dim name As String = Unique("pathswap")
         Dim root As String = CStr(Setting("Directories", "KB_FileRootDir"))
         Dim web As New Site(1)
         Dim fileID As Integer

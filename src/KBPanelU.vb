@@ -67,7 +67,7 @@ Module KBPanelU
         Dim rstFolderItm, NewItem As XmlElement
         ' Admins see every category. For other users the session's RecipientString is added
         ' verbatim as an SQL condition, so it must be a complete boolean expression. Categories
-        ' whose Flag has the HideFromPanel bit set are skipped.
+        ' whose Flag has the CatFlag.Hidden bit set are skipped.
         fltr = IIf(IsAdmin, "", " AND ISNULL(Flag, 0) & " & CatFlag.Hidden & " <> " & CatFlag.Hidden & " AND " & HttpContext.Current.Session("RecipientString"))
         sql = "SELECT CategoryID, Name FROM tblKBCategories WHERE ParentCategoryID=" & ParentID & fltr & " ORDER BY OrderNo, Name"
         If modData.ExecSQLDR(sql, rs, 240, False, "") > 0 Then

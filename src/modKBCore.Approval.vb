@@ -277,7 +277,7 @@ Partial Module modKBCore
         NotifyOfApproval = False
         Dim sNuggetName As String = String.Empty
         Dim iRcp As Integer, dtApp As DataTable
-        Dim sContent As String, sAuthorizer As String, iCntChk As Int16 = 0
+        Dim sContent As String, sFolioLink As String, iCntChk As Int16 = 0
         Dim sEncodedBy As String
         Call GetNugget(InfoID, sNuggetName, "", "", "", 0, "", ErrMsg)
         ' iRcp is filled from the version record and receives the first notification. That
@@ -286,13 +286,13 @@ Partial Module modKBCore
 
         ' The version number is URL-encoded for the query string. The whole link is then
         ' HTML-encoded again when placed in the href attribute.
-        sAuthorizer = GetAbsPath(True, True) & "/iKB/InfoNugget/NuggetView.aspx?iid=" & InfoID & "&g=Review&pg=1&s=1&d=&vn=" & System.Web.HttpUtility.UrlEncode(VerNo)
+        sFolioLink = GetAbsPath(True, True) & "/iKB/InfoNugget/NuggetView.aspx?iid=" & InfoID & "&g=Review&pg=1&s=1&d=&vn=" & System.Web.HttpUtility.UrlEncode(VerNo)
 
         ' Names, title, version and comments are HTML-encoded because this text is sent as
         ' HTML mail.
         sContent = System.Web.HttpUtility.HtmlEncode(GetDisplayName(ApprovalBy)) & " has " & IIf(Approved, "approved", "disapproved") & " [" & System.Web.HttpUtility.HtmlEncode(sNuggetName) & "] Ver. " _
                    & System.Web.HttpUtility.HtmlEncode(VerNo) & ". Comments: " & IIf(Len(Comments) < 1, "None", System.Web.HttpUtility.HtmlEncode(Comments)) & ". You may access the folio <a href='" _
-                   & System.Web.HttpUtility.HtmlEncode(sAuthorizer) & "'>here</a>"
+                   & System.Web.HttpUtility.HtmlEncode(sFolioLink) & "'>here</a>"
         sEncodedBy = String.Empty
         Call iContact.iContact.SendMailInit2("", "", "", 0, sEncodedBy, "", False, "", 1)
         Call iContact.iContact.CreateReminderToLoginID(iRcp, iContact.iContactPickerTextBox.PickerType.Email,

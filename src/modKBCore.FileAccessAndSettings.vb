@@ -275,8 +275,8 @@ Partial Module modKBCore
         Dim sql As String = "SELECT TOP 1 [Description] FROM tblKBLookup WHERE LookupCat = 'Directories' AND LookupKey = 'KB_FileTempDir'"
         Dim fDir As String = ""
 
-        Dim d As String = String.Empty
-        d = "C:\Log"
+        Dim DefaultDir As String = String.Empty
+        DefaultDir = "C:\Log"
 
         fDir = NZStr(ExecSQLScalar(sql, 240, False, ""), "")
 
@@ -288,11 +288,11 @@ Partial Module modKBCore
             Else
                 'Default
                 Defaulted = True
-                Return d
+                Return DefaultDir
             End If
         Else
             Defaulted = True
-            Return d
+            Return DefaultDir
         End If
     End Function
     Friend Function GetFileRootDir(Optional ByRef Defaulted As Boolean = False) As String
@@ -338,12 +338,12 @@ Partial Module modKBCore
     ''' throws.
     ''' </summary>
     Friend Function GetStrWhere(ByVal strArr() As String, ByVal strMatch As String) As String
-        Dim OrderByVar As String = ""
+        Dim WhereStr As String = ""
         For i As Integer = 0 To strArr.Length - 1
-            OrderByVar += " OR " & strArr(i) & " LIKE " & SQLQuotes("%" & strMatch & "%", DBType.DBStringN)
+            WhereStr += " OR " & strArr(i) & " LIKE " & SQLQuotes("%" & strMatch & "%", DBType.DBStringN)
         Next
         ' Drops the leading " OR " (4 characters) so the terms join into one bracketed OR group.
-        Return "(" & Right(OrderByVar, Len(OrderByVar) - 4) & ")"
+        Return "(" & Right(WhereStr, Len(WhereStr) - 4) & ")"
     End Function
 
     Friend Function ParseTextToHTML(ByVal Str As String) As String

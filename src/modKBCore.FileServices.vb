@@ -452,9 +452,9 @@ Partial Module modKBCore
     ''' <param name="InfoID"></param>
     ''' <param name="Version"></param>
     ''' <param name="ParseHTML"></param>
-    ''' <param name="CompleteImgSrcDesecription"></param>
+    ''' <param name="CompleteImgSrcDescription"></param>
     ''' <remarks></remarks>
-    Private Sub DownloadParsedHTMLFile(ByVal FileID As Integer, ByVal InfoID As Integer, ByVal Version As String, ByVal ParseHTML As Boolean, ByVal CompleteImgSrcDesecription As Boolean, ByVal CompleteImgSrcMode As CompleteImgSrcDescriptorMode)
+    Private Sub DownloadParsedHTMLFile(ByVal FileID As Integer, ByVal InfoID As Integer, ByVal Version As String, ByVal ParseHTML As Boolean, ByVal CompleteImgSrcDescription As Boolean, ByVal CompleteImgSrcMode As CompleteImgSrcDescriptorMode)
         Dim HTML As String = ""
 
         GetFileHTML(FileID, HTML, Nothing)
@@ -467,7 +467,7 @@ Partial Module modKBCore
             HTML = InfoNuggetHTMLKeywordParse(HTML, InfoID, Version)
         End If
 
-        If CompleteImgSrcDesecription Then 'parse bad image tags
+        If CompleteImgSrcDescription Then 'parse bad image tags
             HTML = edtFunction.CompleteImgSrcDescriptor(HTML, InfoID, Version, CompleteImgSrcMode)
         End If
 

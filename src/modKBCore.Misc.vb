@@ -168,11 +168,11 @@ Partial Module modKBCore
 
         ' The list control throws when the value is not among its items; the handler below turns
         ' that into an insert.
-        On Error GoTo L0
+        On Error GoTo ErrHandler
         DDL.SelectedValue = NZStr(Value)
         Exit Sub
 
-L0:
+ErrHandler:
         If AddIfNotPresent Then
             ' Only error 5 leads to an insert. Any other error, and any error when AddIfNotPresent
             ' is False, is dropped and the selection left as it was.
@@ -191,7 +191,7 @@ L0:
 
     Friend Sub AssignDDLItemText(ByVal Text As Object, ByRef DDL As ListControl, Optional ByVal AddIfNotPresent As Boolean = True, Optional ByVal Value As String = "", Optional ByVal Index As Integer = 0)
 
-        On Error GoTo L0
+        On Error GoTo ErrHandler
         Dim Item As ListItem = DDL.Items.FindByText(Text)
         ' A text not in the list is error 5, as a missing value is in AssignDDLValue.
         If Item Is Nothing Then Err.Raise(5)
@@ -199,7 +199,7 @@ L0:
         Item.Selected = True
         Exit Sub
 
-L0:
+ErrHandler:
         If AddIfNotPresent Then
             Select Case Err.Number
                 Case 5

@@ -168,7 +168,7 @@ Partial Module modKBCore
         Dim SQLInsFlds As String = "InfoID, Version, FileID, Details"
         Dim SQLInsVals As String = InfoID & ", " & SQLQuotes(Version, DBType.DBStringN) & ", " & FileID & ", " & SQLQuotes(Details, DBType.DBStringN)
 
-        ' -1 leaves PageOrder out of the insert so the column default applies. FileType at 160
+        ' -1 leaves PageOrder out of the insert so the column default applies. FileType
         ' works the same way.
         If PageOrder <> -1 Then AddInsertField(SQLInsFlds, SQLInsVals, PageOrder, "PageOrder", DBType.DBNumeric)
         AddInsertField(SQLInsFlds, SQLInsVals, PageName, "PageName", DBType.DBStringN)

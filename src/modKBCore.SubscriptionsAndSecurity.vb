@@ -23,7 +23,7 @@ Partial Module modKBCore
 
 #Region "Application Workflow Functions - Nugget"
     ''' <summary>
-    ''' Reminders go to the version's approver (AppBy) and to every row in the approval list. Only
+    ''' Reminders go to the version's creator (CreatedBy) and to every row in the approval list. Only
     ''' the approval-list reminders decide the result: True needs at least one of them to be
     ''' created.
     ''' </summary>
@@ -34,11 +34,11 @@ Partial Module modKBCore
         Dim MailBody As String, Body As String
 
 
-        Dim NuggetName As String = String.Empty, Type As String = "", Template As String = "", CatID As String = "", bShowDesc As Short
-        Call GetNugget(InfoID, NuggetName, Type, Template, CatID, bShowDesc, "", ErrMsg)
+        Dim NuggetName As String = String.Empty, Type As String = "", Template As String = "", LatestVer As String = "", ReqdApprovalCnt As Short
+        Call GetNugget(InfoID, NuggetName, Type, Template, LatestVer, ReqdApprovalCnt, "", ErrMsg)
 
-        Dim AppBy As Integer, Status As String = "", MaskAuthor As Short, StartDate As Date = #12:00:00 AM#, ReviewBy As Integer = 0, EndDate As Date = #12:00:00 AM#, ValidToDate As Date = #12:00:00 AM#, ReviewDueDate As Date = #12:00:00 AM#
-        Call GetNuggetVersion(InfoID, VerNo, Status, AppBy, StartDate, ReviewBy, EndDate, ValidToDate, ReviewDueDate, ErrMsg)
+        Dim CreatedBy As Integer, Status As String = "", MaskAuthor As Short, CreatedOn As Date = #12:00:00 AM#, ReviewBy As Integer = 0, PostedOn As Date = #12:00:00 AM#, EffectDateFrom As Date = #12:00:00 AM#, EffectDateTo As Date = #12:00:00 AM#
+        Call GetNuggetVersion(InfoID, VerNo, Status, CreatedBy, CreatedOn, ReviewBy, PostedOn, EffectDateFrom, EffectDateTo, ErrMsg)
 
         FolioLink = GetAbsPath(True, True) & "/iKB/InfoNugget/NuggetView.aspx?iid=" & InfoID & "&g=Review&pg=1&s=1&d=&vn=" & VerNo
         Body = GetDisplayName(ApprovalBy) & " has approved [" & NuggetName & "] Ver. " & VerNo & " and it is now 'Live'. You may access the folio <a href='" & FolioLink & "'>here</a>"
@@ -46,21 +46,21 @@ Partial Module modKBCore
         ' cleared before SendMailInit2. The reminders then use MailBody as that call leaves it.
         MailBody = String.Empty : Type = "" : Template = "" : ReviewBy = 0 : Subject = ""
         SendMailInit2("", Type, Template, ReviewBy, MailBody, Subject, False, "", 1)
-        Call CreateReminderToLoginID(AppBy, PickerType.PersonSearch, "Notification of Live: " & NuggetName, Body,
+        Call CreateReminderToLoginID(CreatedBy, PickerType.PersonSearch, "Notification of Live: " & NuggetName, Body,
                                      "Email", Nothing, Format(Now, "dd MMM yyyy HH:mm"), MailBody, Nothing, Nothing, Nothing, Nothing, "Default", "")
 
         dt = Nothing : Dim dr As DataRow
         If GetNuggetApprovalDT(InfoID, VerNo, dt, "") > 0 Then
-            ' i and x are Short. More than 32,767 approval rows, or reminder results summing past
+            ' i and SentCnt are Short. More than 32,767 approval rows, or reminder results summing past
             ' that, overflow.
-            Dim i As Short, x As Short = 0
+            Dim i As Short, SentCnt As Short = 0
             For i = 0 To dt.Rows.Count - 1
-                x += CreateReminderToLoginID(NZStr(dt.Rows(i).Item("ApprovalBy")), PickerType.PersonSearch, "Notification of Live: " & NuggetName, Body,
+                SentCnt += CreateReminderToLoginID(NZStr(dt.Rows(i).Item("ApprovalBy")), PickerType.PersonSearch, "Notification of Live: " & NuggetName, Body,
                                             "Email", Nothing, Format(Now, "dd MMM yyyy HH:mm"), MailBody, Nothing, Nothing, Nothing, Nothing, "Default", "")
             Next
             ' Both failure branches add the same message, whether the list is empty or no reminder
             ' was created.
-            If x > 0 Then
+            If SentCnt > 0 Then
                 NotifyOfLive = True
             Else
                 ErrMsg = ErrMsg & "<LI>There is currently no one in the approving persons list"

@@ -320,21 +320,21 @@ Partial Module modKBCore
   ''' digits, including an empty one, returns DefaultNewVer.
   ''' </summary>
   Friend Function FuzzyGenNewVersionNo(ByVal CurVersion As String, Optional ByVal DefaultNewVer As String = "[Please enter a new Version No]") As String
-    Dim halt As Short = 0
+    Dim DigitCnt As Short = 0
     Dim NoLoc As Short = Len(CurVersion)
     While NoLoc >= 1
       If IsNumeric(Mid(CurVersion, NoLoc, 1)) Then
-        halt += 1
+        DigitCnt += 1
       Else
         ' Non-digits after the last digit run are skipped. The first non-digit found to the left
         ' of that run ends the scan.
-        If halt > 0 Then Exit While
+        If DigitCnt > 0 Then Exit While
       End If
       NoLoc -= 1
     End While
 
     ' NoLoc is now the position just before the digit run, so this is the run itself.
-    Dim OldStr As String = Mid(CurVersion, NoLoc + 1, halt)
+    Dim OldStr As String = Mid(CurVersion, NoLoc + 1, DigitCnt)
     If Len(OldStr) > 0 Then
       ' A digit run beyond the Integer range makes CInt throw. Padding never truncates, so "9"
       ' becomes "10".
@@ -420,7 +420,7 @@ Partial Module modKBCore
     fld = String.Empty
     AddUpdField(fld, FromDate, "EffectDateFrom", DBType.DBShortDateTime, False)
     ' 1/1/1900 is the value that clears EffectDateTo by writing NULL.
-    If ToDate = #1/1/1900# Then
+    If ToDate = NullDate Then
       AddUpdField(fld, Nothing, "EffectDateTo", DBType.DBShortDateTime, True)
     Else
       AddUpdField(fld, ToDate, "EffectDateTo", DBType.DBShortDateTime, False)

@@ -364,14 +364,12 @@ Partial Module modKBCore
             End If
 
             'Check to see if new parent category isn't a subcategory of the category being moved.
-            Dim DOS, NewPar, OldID As Integer
-            OldID = CategoryID
-            NewPar = NewParentCategoryID
+            Dim DOS As Integer
 
             ' Blocks moving a category under one of its own descendants, which would cut that
             ' branch off from the root. A parent ID of 0 has depth -1 and so never counts as a
             ' subcategory.
-            If IsSubCategory(OldID, NewPar, DOS) Then
+            If IsSubCategory(CategoryID, NewParentCategoryID, DOS) Then
                 ErrMsg &= "<LI>Could not move Category as the specified Parent Category is one of its subcategories."
                 Exit Function
             End If

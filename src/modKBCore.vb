@@ -10,7 +10,7 @@ Imports BCPeters.bcPeters
 Imports IGWebAppSecure
 Partial Module modKBCore
 
-	' [1] Temp Nuggets Basic (General) Functions
+	' Temp Nuggets Basic (General) Functions
 	Private Function FillTempSlotNuggetData(ByVal TempID As Integer, ByVal InfoID As Integer, ByVal Version As String) As Boolean
 		Return ExecSQLNonQuery("INSERT INTO tblKBTempNuggetData (TempID, FieldName, FieldData) SELECT " & TempID & ", FieldName, FieldData FROM tblKBNuggetData WHERE InfoID = " & InfoID & " AND Version = " & SQLQuotes(Version, DBType.DBStringN), 240, False, "") > 0
 	End Function
@@ -20,7 +20,7 @@ Partial Module modKBCore
 	Private Function FillTempSlotNuggetCategory(ByVal TempID As Integer, ByVal InfoID As Integer, Optional ByVal IgnoreNonTransferrable As Boolean = True) As Boolean
 		' Bit 1 of Flag marks a category as non-transferrable, and such rows are left out by
 		' default.
-		Return ExecSQLNonQuery("INSERT INTO tblKBTempNuggetCategory (TempID, CategoryID, Flag) SELECT " & TempID & ", CategoryID, Flag FROM tblKBNuggetCategory WHERE InfoID = " & InfoID & IIf(IgnoreNonTransferrable, " AND Flag & " & 1 & " = 0", ""), 240, False, "") > 0
+		Return ExecSQLNonQuery("INSERT INTO tblKBTempNuggetCategory (TempID, CategoryID, Flag) SELECT " & TempID & ", CategoryID, Flag FROM tblKBNuggetCategory WHERE InfoID = " & InfoID & IIf(IgnoreNonTransferrable, " AND Flag & " & NuggetCatFlag.NonTransferrable & " = 0", ""), 240, False, "") > 0
 	End Function
 	''' <summary>
 	''' Approvers and their Mandatory setting are always copied. Their decisions, dates and remarks
@@ -39,7 +39,7 @@ Partial Module modKBCore
 		Return ExecSQLNonQuery("INSERT INTO tblKBTempNuggetSecurity (TempID, Permission, Target) SELECT " & TempID & ", Permission, " & If(IsTempNuggetInCategory(TempID, TemplateNuggetCatID, ""), "Target", GenCreatorParserSQL("Target")) & " FROM tblKBNuggetSecurity WHERE InfoID = " & InfoID, 240, False, "") > 0
 	End Function
 
-	'[3] Temp Data Check-in Functions
+	' Temp Data Check-in Functions
 	Private Function CheckInNuggetMain(ByVal TempID As Integer) As Boolean
 		Dim bReturn As Boolean
 
@@ -55,7 +55,7 @@ Partial Module modKBCore
 
 		' The version's live file list is deleted and rebuilt from the copy in one batch. Rows
 		' with bit 2 of Flag set are soft-deleted rows and are not written back.
-		bReturn = ExecSQLNonQuery("DELETE tblKBNuggetFiles FROM tblKBNuggetFiles tnf INNER JOIN tblKBTempNuggets ttn ON tnf.InfoID = ttn.InfoID AND tnf.Version = ttn.Version WHERE ttn.TempID = " & TempID & ";INSERT INTO tblKBNuggetFiles (FileID, InfoID, Version, Details, Tag, PageOrder, PageName, FileType) SELECT ttnf.FileID, ttn.InfoID, ttn.Version, ttnf.Details, ttnf.Tag, ttnf.PageOrder, ttnf.PageName, ttnf.FileType FROM tblKBTempNuggetFiles ttnf INNER JOIN tblKBTempNuggets ttn ON ttn.TempID = ttnf.TempID WHERE ttnf.Flag & " & 2 & " = 0 AND ttn.TempID = " & TempID, 240, False, "") > 0
+		bReturn = ExecSQLNonQuery("DELETE tblKBNuggetFiles FROM tblKBNuggetFiles tnf INNER JOIN tblKBTempNuggets ttn ON tnf.InfoID = ttn.InfoID AND tnf.Version = ttn.Version WHERE ttn.TempID = " & TempID & ";INSERT INTO tblKBNuggetFiles (FileID, InfoID, Version, Details, Tag, PageOrder, PageName, FileType) SELECT ttnf.FileID, ttn.InfoID, ttn.Version, ttnf.Details, ttnf.Tag, ttnf.PageOrder, ttnf.PageName, ttnf.FileType FROM tblKBTempNuggetFiles ttnf INNER JOIN tblKBTempNuggets ttn ON ttn.TempID = ttnf.TempID WHERE ttnf.Flag & " & NuggetFileFlag.IsDeleted & " = 0 AND ttn.TempID = " & TempID, 240, False, "") > 0
 		Return bReturn
 	End Function
 	Private Function CheckInNuggetData(ByVal TempID As Integer) As Boolean
@@ -79,7 +79,7 @@ Partial Module modKBCore
 		Return ExecSQLNonQuery("DELETE tblKBNuggetSecurity FROM tblKBNuggetSecurity tns INNER JOIN tblKBTempNuggets ttn ON tns.InfoID = ttn.InfoID WHERE ttn.TempID = " & TempID & ";" & If(IsTempNuggetInCategory(TempID, TemplateNuggetCatID, ""), "INSERT INTO tblKBNuggetSecurity (Permission, InfoID, Target) SELECT ttns.Permission, ttn.InfoID, ttns.Target FROM tblKBTempNuggetSecurity ttns INNER JOIN tblKBTempNuggets ttn ON ttn.TempID = ttns.TempID WHERE ttn.TempID = " & TempID, "INSERT INTO tblKBNuggetSecurity (Permission, InfoID, Target) SELECT ttns.Permission, ttn.InfoID, " & GenCreatorParserSQL("ttns.Target") & " FROM tblKBTempNuggetSecurity ttns INNER JOIN tblKBTempNuggets ttn ON ttn.TempID = ttns.TempID WHERE ttn.TempID = " & TempID), 240, False, "") > 0
 	End Function
 
-	' [10] Temp Data Management Functions
+	' Temp Data Management Functions
 	Friend Function GetTempNuggetMainInfo(ByVal TempID As Integer, ByRef dt As DataTable, Optional ByRef ErrMsg As String = "") As Boolean
 		GetTempNuggetMainInfo = False
 		' Rejects zero and negative IDs before any query is run.
@@ -119,7 +119,7 @@ Partial Module modKBCore
 		End If
 	End Function
 
-	' [4] Nugget Temporary Slot Files Functions
+	' Nugget Temporary Slot Files Functions
 	Friend Function GetTempNuggetFilesInfo(ByVal TempID As Integer, ByRef dt As DataTable, Optional ByVal IncludeSupportingFiles As Boolean = False, Optional ByVal FilterByExtensions As String = "", Optional ByVal FilterByFlag As TempFileFlag = TempFileFlag.NewFile, Optional ByRef ErrMsg As String = "") As Integer
 		' -1 means the ID was invalid, which keeps it apart from a count of zero rows.
 		If TempID <= 0 Then Return -1
@@ -146,7 +146,7 @@ Partial Module modKBCore
 			FileID = AllocateFileID(TempID, TempPath, Filename, ErrMsg)
 			' Any existing row for this FileID is removed first, so re-adding replaces it,
 			' including a soft-deleted one. New rows start with Flag 1.
-			If FileID >= 1 AndAlso ExecSQLNonQuery("DELETE FROM tblKBTempNuggetFiles WHERE TempID = " & TempID & " AND FileID = " & FileID & ";INSERT INTO tblKBTempNuggetFiles (TempID, FileID, Details, PageOrder, PageName, FileType, Flag) VALUES (" & TempID & ", " & FileID & "," & SQLQuotes(Details, DBType.DBStringN) & "," & PageOrder & "," & SQLQuotes(PageName, DBType.DBStringN) & "," & FileType & "," & 1 & ")", 240, False, "") > 0 Then
+			If FileID >= 1 AndAlso ExecSQLNonQuery("DELETE FROM tblKBTempNuggetFiles WHERE TempID = " & TempID & " AND FileID = " & FileID & ";INSERT INTO tblKBTempNuggetFiles (TempID, FileID, Details, PageOrder, PageName, FileType, Flag) VALUES (" & TempID & ", " & FileID & "," & SQLQuotes(Details, DBType.DBStringN) & "," & PageOrder & "," & SQLQuotes(PageName, DBType.DBStringN) & "," & FileType & "," & TempFileFlag.NewFile & ")", 240, False, "") > 0 Then
 				AddTempNuggetFile = FileID
 				Main.LogChanges("tblKBTempNuggetFiles", CStr(TempID) & "|" & CStr(FileID) & "|" & CStr(Main.GetCurrentLoginID()), "Insert", "")
 			End If
@@ -159,7 +159,7 @@ Partial Module modKBCore
 		Else
 			' This is a soft delete: the row stays and gets bit 2, which check-in skips and which
 			' the file lists leave out unless the filter includes bit 2.
-			DelTempNuggetFile = ExecSQLNonQuery("UPDATE tblKBTempNuggetFiles SET Flag = Flag | " & 2 & " WHERE TempID = " & TempID & " AND FileID = " & FileID, 240, False, "") > 0
+			DelTempNuggetFile = ExecSQLNonQuery("UPDATE tblKBTempNuggetFiles SET Flag = Flag | " & NuggetFileFlag.IsDeleted & " WHERE TempID = " & TempID & " AND FileID = " & FileID, 240, False, "") > 0
 		End If
 	End Function
 	Friend Function ReplaceTempNuggetFile(ByVal TempID As Integer, ByVal FileID As Integer, ByVal Filename As String, ByVal TempPath As String, Optional ByVal Details As String = Nothing, Optional ByVal PageOrder As Short = -1, Optional ByVal PageName As String = Nothing, Optional ByVal FileType As Short = -1, Optional ByVal AddIfNotExist As Boolean = False, Optional ByRef ErrMsg As String = "") As Integer

@@ -70,7 +70,7 @@ Public Class FileAccess
             GetFileDescriptors(RequestedFileContext, ErrMsg)
             If (RequestedFileContext And FileContext.TempNugget) = 0 AndAlso Not CanAccess(InfoID, KBAPI.SecPermission.View, KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll) Then
                 If GetCurrentLoginID() > 0 Then
-                    RegisterClientScriptBlock("omg", "<script>alert('You do not have access to this file');" & JSPopupWindowCall(GetAbsPath(True, False) & "/iKB/InfoNugget/NoAccess.aspx?per=" & 5 & "&iid=" & InfoID & "&vn=" & Request.QueryString("vn"), "_self", 1024, 768, True, True, True, True) & "</script>")
+                    RegisterClientScriptBlock("omg", "<script>alert('You do not have access to this file');" & JSPopupWindowCall(GetAbsPath(True, False) & "/iKB/InfoNugget/NoAccess.aspx?per=" & KBAPI.SecPermission.View & "&iid=" & InfoID & "&vn=" & Request.QueryString("vn"), "_self", 1024, 768, True, True, True, True) & "</script>")
                 Else
                     RegisterClientScriptBlock("omg", "<script>alert('Please login to see this file');" & JSPopupWindowCall(GetAbsPath(True, False) & "/Security/login.aspx?Redirect=" & Server.UrlEncode(Request.RawUrl()), "_self", 1024, 768, True, True, True, True) & "</script>")
                 End If
@@ -98,7 +98,7 @@ Public Class FileAccess
     Private Function AnalyseFileContext() As FileContext
         Dim RequestedFileContext As FileContext = 0
         If Request.UrlReferrer Is Nothing Then
-            RequestedFileContext += 1
+            RequestedFileContext += FileContext.Nesting_None
         ElseIf Request.Path = Request.UrlReferrer.AbsolutePath Or Request.UrlReferrer.AbsolutePath = GetAbsPath(True, False) & "/iKB/InfoNugget/NuggetView.aspx" Then
             'A file in a local nugget, link to 'local' file, refers to files in local nugget, e.g. img src in local nugget
             '(it might just be one thst the nugget itself points to, but then we want to display it uniquely in the context of the nuggetview)
@@ -163,7 +163,7 @@ Public Class FileAccess
     End Function
 
     Private Function GetFileDescriptors(ByRef RequestedFileContext As FileContext, ByRef ErrMsg As String) As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrHandler
         GetFileDescriptors = False
 
         If (RequestedFileContext And FileContext.Linking_Error) > 0 Then
@@ -246,7 +246,7 @@ Public Class FileAccess
             FileID = SetFileID(attDT)
         End If
         Return (FileID > 0)
-L0:
+ErrHandler:
         ModuleLog("Error at FileAccess.aspx.vb:GetFileDescriptors - " & Err.Number & ":" & Err.Description, SeverityLvl.ErrorNotify, False, False)
         Return False
     End Function

@@ -23,7 +23,7 @@ Public Class FileSelector
 
         If Not Page.IsPostBack Then
             SetParameters()
-            SetMode(CInt(NZInt(Request.QueryString("cv"), 0)))
+            SetMode(NZInt(Request.QueryString("cv"), 0))
             If Len(Request.QueryString("lk")) > 0 Then
                 LockAttach(True)
             End If
@@ -163,7 +163,7 @@ ErrHandler:
             dgFiles.ShowFooter = dgFiles.Items.Count = 0
             lblFileInstruct.Visible = dgFiles.Items.Count > 0
             Success = True
-            dgFiles.Columns(iColFCmds).Visible = NZInt(Me.ViewState("CurMode"), 0) = 1
+            dgFiles.Columns(iColFCmds).Visible = NZInt(Me.ViewState("CurMode"), 0) = ThumbnailCtrlView.AttachedFiles
         End If
         Return Success
 ErrHandler:
@@ -183,7 +183,7 @@ ErrHandler:
             dgFiles.ShowFooter = dgFiles.Items.Count = 0
             lblFileInstruct.Visible = dgFiles.Items.Count > 0
             Success = True
-            dgFiles.Columns(iColFCmds).Visible = NZInt(Me.ViewState("CurMode"), 0) = 1
+            dgFiles.Columns(iColFCmds).Visible = NZInt(Me.ViewState("CurMode"), 0) = ThumbnailCtrlView.AttachedFiles
         End If
         Return Success
 ErrHandler:

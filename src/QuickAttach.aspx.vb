@@ -66,11 +66,11 @@ Public Class QuickAttach
                 Dim strTitle As String = ""
                 Dim strKeyWords As String = ""
                 Dim strSummary As String = ""
-                Dim xDate As String = ""
-                Dim iIsArchived As Short = 0
-                Dim sVersion As String = ""
+                Dim sLatestVer As String = ""
+                Dim iReqdApprovalCnt As Short = 0
+                Dim sTemplateID As String = ""
 
-                If GetNugget(iIID, strTitle, strKeyWords, strSummary, xDate, iIsArchived, sVersion, lblErrMsgs.Text) Then
+                If GetNugget(iIID, strTitle, strKeyWords, strSummary, sLatestVer, iReqdApprovalCnt, sTemplateID, lblErrMsgs.Text) Then
                     ' Set the current version
                     ViewState("Version") = GetLatestVersion(iIID)
 
@@ -104,20 +104,20 @@ Public Class QuickAttach
 
         If Not InShowFileListMode() And Not InReplaceMode() Then Return True
 
-        Dim fltr As DataTable = Nothing
+        Dim dtFiles As DataTable = Nothing
 
         ' Retrieve the data
         If InReplaceMode() Then
             If NewFileID = -1 Then NewFileID = NZInt(Request.QueryString("rplc"), 0)
 
-            fOK = GetNuggetFileDT(InfoID, Version, NewFileID, fltr, ErrMsg) > 0
+            fOK = GetNuggetFileDT(InfoID, Version, NewFileID, dtFiles, ErrMsg) > 0
         Else
-            fOK = GetNuggetFilesDT(InfoID, Version, fltr, , , ErrMsg) <> -1 ' iKB0003
+            fOK = GetNuggetFilesDT(InfoID, Version, dtFiles, , , ErrMsg) <> -1 ' iKB0003
         End If
 
         ' Check results
         If fOK Then
-            dgFiles.DataSource = fltr
+            dgFiles.DataSource = dtFiles
             dgFiles.DataKeyField = "FileID"
             dgFiles.DataBind()
 

@@ -183,16 +183,16 @@ Imports System.ComponentModel
         ' InfoID -1 it stays 0 and falls through to the attach popup.
         If (AttachmentAccess = AttAccess.EditElseView) And (InfoID > -1) Then
             If CanAccess(InfoID, KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll) Then
-                shtAccess = 1
+                shtAccess = AttAccess.EditOnly
             Else
-                shtAccess = 2
+                shtAccess = AttAccess.ViewOnly
             End If
         End If
         ' ViewOnly opens the fixed 500x400 file list. Disabled (3) leaves the URL empty.
-        If shtAccess = 2 Then
+        If shtAccess = AttAccess.ViewOnly Then
             'View
             strPop = "javascript:" & IGWebAppSecure.Main.JSPopupWindowCall(GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileList.aspx?iid=" & InfoID, "fileattach", 500, 400, True, True, True, True)
-        ElseIf shtAccess <> 3 Then
+        ElseIf shtAccess <> AttAccess.Disabled Then
             strPop = "javascript:" & IGWebAppSecure.Main.JSPopupWindowCall(GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/QuickAttach.aspx?" & GenQuickAddQS(TemplateID, InfoID, ParseCtrlID, AutoPostBack, ShowFileListInPopup, AttachmentReplacesFileID, ForceSaveAsFileName, PopupActionAfterUpload), "fileattach", 500, shtH, True, True, True, True)
         End If
         Return strPop

@@ -279,15 +279,15 @@ Imports IGWebAppSecure.Main
 
     Private Function ParseCtrlID() As String
 
-        Dim TheString, str1, str2 As String
+        Dim sPostBackRef, sAfterQuote, sCtrlID As String
 
         ' Takes the text between the first two single quotes of the reference, for example
         ' "ctl00$x" from "__doPostBack('ctl00$x','')". This requires a quoted target in the
         ' reference.
-        TheString = Page.GetPostBackEventReference(Me)
-        str1 = Mid(TheString, InStr(TheString, "'") + 1)
-        str2 = Left(str1, InStr(str1, "'") - 1)
-        Return str2
+        sPostBackRef = Page.GetPostBackEventReference(Me)
+        sAfterQuote = Mid(sPostBackRef, InStr(sPostBackRef, "'") + 1)
+        sCtrlID = Left(sAfterQuote, InStr(sAfterQuote, "'") - 1)
+        Return sCtrlID
 
     End Function
 

@@ -105,20 +105,20 @@ Imports System.Web.UI.WebControls
                              Optional ByRef ErrMsg As String = "", _
                              Optional ByVal ClearHTMLIfNotFound As Boolean = False) As Boolean
         Dim bSuccess As Boolean
-        Dim drFile As DataTable
+        Dim dtFile As DataTable
 
         bSuccess = False
-        drFile = Nothing
+        dtFile = Nothing
         ' Uses the version stored by LoadNugget or NewNugget. Without one, CStr(Nothing) passes
         ' "".
-        If GetKBFileRecord(InfoID, CStr(ViewState("Version")), Filename, drFile) Then
+        If GetKBFileRecord(InfoID, CStr(ViewState("Version")), Filename, dtFile) Then
 
             ' Filename and FileID change only on success. After a failure, SaveFileOverwrite still
             ' targets the previously loaded file.
-            If SetEditorHTML(NZInt(drFile.Rows(0).Item("FileID"), 0), rte, ErrMsg) Then
+            If SetEditorHTML(NZInt(dtFile.Rows(0).Item("FileID"), 0), rte, ErrMsg) Then
 
                 ViewState("Filename") = Filename
-                ViewState("FileID") = NZInt(drFile.Rows(0).Item("FileID"), 0)
+                ViewState("FileID") = NZInt(dtFile.Rows(0).Item("FileID"), 0)
                 bSuccess = True
             End If
         Else

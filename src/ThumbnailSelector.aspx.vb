@@ -251,7 +251,7 @@ Public Class ThumbnailSelector
             dgFiles.ShowFooter = (dgFiles.Items.Count = 0)
             lblFileInstruct.Visible = (dgFiles.Items.Count > 0)
             bReturnResult = True
-            dgFiles.Columns(iColFCmds).Visible = CType(NZInt(ViewState("CurMode"), 0) = KBAPI.ThumbnailCtrlView.AttachedFiles, Boolean)
+            dgFiles.Columns(iColFCmds).Visible = (NZInt(ViewState("CurMode"), 0) = KBAPI.ThumbnailCtrlView.AttachedFiles)
         End If
         Return bReturnResult
     End Function
@@ -266,7 +266,7 @@ Public Class ThumbnailSelector
             dgFiles.ShowFooter = (dgFiles.Items.Count = 0)
             lblFileInstruct.Visible = (dgFiles.Items.Count > 0)
             bReturnResult = True
-            dgFiles.Columns(iColFCmds).Visible = CType(NZInt(ViewState("CurMode"), 0) = KBAPI.ThumbnailCtrlView.AttachedFiles, Boolean)
+            dgFiles.Columns(iColFCmds).Visible = (NZInt(ViewState("CurMode"), 0) = KBAPI.ThumbnailCtrlView.AttachedFiles)
         End If
         Return bReturnResult
     End Function
@@ -281,7 +281,7 @@ Public Class ThumbnailSelector
             dgFiles.ShowFooter = (dgFiles.Items.Count = 0)
             lblFileInstruct.Visible = (dgFiles.Items.Count > 0)
             bReturnResult = True
-            dgFiles.Columns(iColFCmds).Visible = CType(NZInt(ViewState("CurMode"), 0) = KBAPI.ThumbnailCtrlView.AttachedFiles, Boolean)
+            dgFiles.Columns(iColFCmds).Visible = (NZInt(ViewState("CurMode"), 0) = KBAPI.ThumbnailCtrlView.AttachedFiles)
         End If
         Return bReturnResult
     End Function
@@ -298,13 +298,13 @@ Public Class ThumbnailSelector
             Dim iFileID As Integer = NZInt(e.Item.DataItem("FileID"), 0),
                 sFileNfo As String = NZStr(e.Item.DataItem("FileInfo"), ""),
                 sFilename As String = NZStr(e.Item.DataItem("Filename"), ""),
-                sURL As String, sTempID As String, sLinkInfoID As Integer, iImgWidth As Integer = NZInt(modFileMgmt.ParseFileInfo(sFileNfo, modFileMgmt.FileNfoType.ImgWidth, False), 0),
+                sURL As String, sTempID As String, iLinkInfoID As Integer, iImgWidth As Integer = NZInt(modFileMgmt.ParseFileInfo(sFileNfo, modFileMgmt.FileNfoType.ImgWidth, False), 0),
                 iImgHeight As Integer = NZInt(modFileMgmt.ParseFileInfo(sFileNfo, modFileMgmt.FileNfoType.ImgHeight, False), 0)
 
             sTempID = ""
             If ViewState("CurMode") = KBAPI.ThumbnailCtrlView.LinkFiles Then
-                sLinkInfoID = NZInt(e.Item.DataItem("InfoID"), 0)
-                sURL = modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?iid=" & sLinkInfoID & "&fn=" & Replace(modFileMgmt.GetFileName(sFilename, True), "'", "%27")
+                iLinkInfoID = NZInt(e.Item.DataItem("InfoID"), 0)
+                sURL = modKBCore.GetAbsPath(True, True) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?iid=" & iLinkInfoID & "&fn=" & Replace(modFileMgmt.GetFileName(sFilename, True), "'", "%27")
             Else
                 If Len(Request.QueryString("tm")) > 0 Then
                     sURL = modKBCore.GetAbsPath(True, False) & "/iKB/InfoNugget/ExtFunc/FileAccess.aspx?fn=" & Replace(modFileMgmt.GetFileName(sFilename, True), "'", "%27")

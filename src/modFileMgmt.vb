@@ -215,7 +215,7 @@ Module modFileMgmt
     Dim sSql As String = "SELECT tuf.FileID, tuf.FileName, tuf.FilePath, tuf.FileStatus, tuf.ULDate, tuf.UploadedBy, tuf.FileInfo " & _
       "FROM tblKBUploadFiles tuf " & _
       "INNER JOIN tblKBTempNuggetFiles tnf ON tnf.FileID = tuf.FileID " & _
-      "WHERE tnf.Flag & " & 2 & " = 0 AND tnf.TempID = " & TempID & _
+      "WHERE tnf.Flag & " & KBAPI.NuggetFileFlag.IsDeleted & " = 0 AND tnf.TempID = " & TempID & _
       " AND tuf.Filename=" & SQLQuotes(Filename, modData.DBType.DBStringN)
     Dim result As Boolean = (modData.ExecSQLDR(sSql, dt) > 0)
     Return result
@@ -480,7 +480,7 @@ Module modFileMgmt
                            TempNuggetID & "," & _
                            intResult & "," & _
                            1 & "," & _
-                           (1) & ")"
+                           KBAPI.TempFileFlag.NewFile & ")"
       modData.ExecSQLNonQuery(sSql2)
 
     End If
@@ -604,7 +604,7 @@ Module modFileMgmt
         'Generates thumbnail with thumb_width and thumb_height.
         Dim imgcallback As System.Drawing.Image.GetThumbnailImageAbort = _
           New System.Drawing.Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
-        new_thumbnail = Image.GetThumbnailImage(CInt(thumb_width), CInt(thumb_height), imgcallback, System.IntPtr.Zero)
+        new_thumbnail = Image.GetThumbnailImage(thumb_width, thumb_height, imgcallback, System.IntPtr.Zero)
         ' The thumbnail is saved in the source image's own format, so the "t"-suffixed path keeps
         ' the original extension.
         new_thumbnail.Save(Replace(DestinationPath, "\", IO.Path.DirectorySeparatorChar), Image.RawFormat)

@@ -51,8 +51,7 @@ Public Class CreateNew
 
     Private Sub LoadTemplates()
         Dim dt As DataTable = Nothing
-        Dim bln As Boolean = modKBCore.ListTemplateNuggets(dt, True, True)
-        If bln Then
+        If modKBCore.ListTemplateNuggets(dt, True, True) Then
             ddlTemplates.DataSource = dt
             ddlTemplates.DataTextField = "Title"
             ddlTemplates.DataValueField = "InfoID"

@@ -231,22 +231,22 @@ Public Class NuggetDetails
 
     Private Function LoadVersionRelatedInfo(ByVal InfoID As Int32, ByVal Version As String) As Boolean
         Dim rtnVal As Boolean = False
-        Dim MandDocReqd As Int16, _
-        LastCheckedBy As Int32, _
-        LastCheckedOn As Date, _
+        Dim ReqdApprovalCnt As Int16, _
+        CreatedBy As Int32, _
+        CreatedOn As Date, _
         PostedBy As Int32, _
         EffFrom As Date, _
         EffTo As Date, _
         PostedOn As Date
-        If GetNugget(InfoID, litTitle.Text, litKeywords.Text, txtSummary.Text, "", MandDocReqd, "", lblErrMsgs.Text) Then
-            litReqdApprvlCnt.Text = MandDocReqd
+        If GetNugget(InfoID, litTitle.Text, litKeywords.Text, txtSummary.Text, "", ReqdApprovalCnt, "", lblErrMsgs.Text) Then
+            litReqdApprvlCnt.Text = ReqdApprovalCnt
             litTitle.Text = HttpUtility.HtmlEncode(litTitle.Text)
             litKeywords.Text = HttpUtility.HtmlEncode(litKeywords.Text)
-            If GetNuggetVersion(InfoID, Version, "", LastCheckedBy, LastCheckedOn, PostedBy, PostedOn, EffFrom, _
+            If GetNuggetVersion(InfoID, Version, "", CreatedBy, CreatedOn, PostedBy, PostedOn, EffFrom, _
                                   EffTo, lblErrMsgs.Text) Then
 
-                litCreatedBy.Text = IGWebAppSecure.Main.GetDisplayName(LastCheckedBy)
-                litCreatedOn.Text = Format(LastCheckedOn, "dd MMM yyyy")
+                litCreatedBy.Text = IGWebAppSecure.Main.GetDisplayName(CreatedBy)
+                litCreatedOn.Text = Format(CreatedOn, "dd MMM yyyy")
 
                 litPostedBy.Text = IGWebAppSecure.Main.GetDisplayName(PostedBy)
                 litPostedOn.Text = IIf(PostedOn = Nothing, "-", Format(PostedOn, "dd MMM yyyy"))

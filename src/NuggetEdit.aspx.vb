@@ -362,7 +362,7 @@ Partial Public Class NuggetEdit
 
             trPreviewImg.Visible = False
             For Each dr As DataRow In dt.Rows
-                If (NZInt(dr("CatFlag"), 0) And 8) = 8 Then
+                If (NZInt(dr("CatFlag"), 0) And KBAPI.CatFlag.PreviewEnabled) = KBAPI.CatFlag.PreviewEnabled Then
                     trPreviewImg.Visible = True
                     lbtnPreviewImg.Text = IIf(ChkTempNuggetHasFilename(TempID, "TemplatePreview.", -1, True), "Replace", "Add")
                     Exit For
@@ -387,9 +387,9 @@ Partial Public Class NuggetEdit
 
     Private Sub cpNuggetCat_OnCategoryIDChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles cpNuggetCat.OnCategoryIDChange
         If cpNuggetCat.CategoryID > 0 Then
-            Dim RedID As Integer = NZInt(Request.QueryString("tid"), 0)
-            If AddTempNuggetToCategory(RedID, cpNuggetCat.CategoryID, lblErrMsgs.Text) Then
-                LoadNuggetCats(RedID, lblErrMsgs.Text)
+            Dim TempID As Integer = NZInt(Request.QueryString("tid"), 0)
+            If AddTempNuggetToCategory(TempID, cpNuggetCat.CategoryID, lblErrMsgs.Text) Then
+                LoadNuggetCats(TempID, lblErrMsgs.Text)
             End If
             cpNuggetCat.CategoryID = -1
         Else
@@ -410,7 +410,7 @@ Partial Public Class NuggetEdit
                 lbtnRemFromCat.Visible = False
                 chkNonTrans.Visible = False
             End If
-            chkNonTrans.Checked = (NZInt(e.Item.DataItem("Flag"), 0) And 1) > 0
+            chkNonTrans.Checked = (NZInt(e.Item.DataItem("Flag"), 0) And KBAPI.NuggetCatFlag.NonTransferrable) > 0
         End If
     End Sub
 
@@ -1149,7 +1149,7 @@ Partial Public Class NuggetEdit
             Dim lbtnToggleGroupSubscription As LinkButton
             lbtnToggleGroupSubscription = e.Item.FindControl("lbtnToggleGroupSubscription")
 
-            lbtnToggleGroupSubscription.Text = IIf(NZInt(e.Item.DataItem("Flag"), 0) = 1, "Exclude", "Subscribe")
+            lbtnToggleGroupSubscription.Text = IIf(NZInt(e.Item.DataItem("Flag"), 0) = KBAPI.SubscriptionFlag.Include, "Exclude", "Subscribe")
         End If
     End Sub
     Private Sub dgGroupSubscriptions_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles dgGroupSubscriptions.ItemCommand
@@ -1178,7 +1178,7 @@ Partial Public Class NuggetEdit
             Dim lbtnToggleIndivSubscription As LinkButton
             lbtnToggleIndivSubscription = e.Item.FindControl("lbtnToggleIndivSubscription")
 
-            lbtnToggleIndivSubscription.Text = IIf(NZInt(e.Item.DataItem("Flag"), 0) = 1, "Exclude", "Subscribe")
+            lbtnToggleIndivSubscription.Text = IIf(NZInt(e.Item.DataItem("Flag"), 0) = KBAPI.SubscriptionFlag.Include, "Exclude", "Subscribe")
         End If
     End Sub
     Private Sub dgIndivSubscriptions_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles dgIndivSubscriptions.ItemCommand

@@ -375,9 +375,7 @@ Public Class NuggetView
     Private Function SetVersion(Version As String) As Boolean
         ViewState("VerNo") = Version
 
-        Dim bRet As Boolean = True
-
-        Return bRet
+        Return True
     End Function
 
     Private Sub dgFiles_ItemDataBound(sender As Object, e As Web.UI.WebControls.DataGridItemEventArgs) Handles dgFiles.ItemDataBound

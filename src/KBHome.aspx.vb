@@ -8,11 +8,11 @@ Partial Public Class KBHome
     Private iColVer As Int16 = 1
     Private iColCmd As Int16 = 4
     ''' <summary>
-    ''' Holds both the edit-link values {2, 1} and the view-link value {5}.
+    ''' Holds both the edit-link permissions and the view-link permission.
     ''' </summary>
-    Private LookForNugSecPerms As Integer() = New Integer() {2, 1, 5}
-    Private ShowEditLinkForNugSecPerms As Integer() = New Integer() {2, 1}
-    Private ShowViewLinkForNugSecPerms As Integer() = New Integer() {5}
+    Private LookForNugSecPerms As Integer() = New Integer() {KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll, KBAPI.SecPermission.View}
+    Private ShowEditLinkForNugSecPerms As Integer() = New Integer() {KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll}
+    Private ShowViewLinkForNugSecPerms As Integer() = New Integer() {KBAPI.SecPermission.View}
     Private TemplateFlag As String = "<SPAN class='TmpltFlag'>(Template)</SPAN>"
 #Region " Web Form Designer Generated Code "
 

@@ -25,13 +25,13 @@ Public Class NoAccess2
             ' Codes other than 5, 2, 3 and 1 match no case and leave lblPermission with its markup
             ' text. A missing "per" converts to 0 and does the same.
             Select Case CInt(Request.QueryString("per"))
-                Case 5 '//View
+                Case SecPermission.View '//View
                     Me.lblPermission.Text = "View"
-                Case 2 '//Edit
+                Case SecPermission.Edit '//Edit
                     Me.lblPermission.Text = "Edit"
-                Case 3
+                Case SecPermission.EditApproval
                     lblPermission.Text = "Edit Approval"
-                Case 1 '//Security
+                Case SecPermission.SecurityAll '//Security
                     Me.lblPermission.Text = "Security"
             End Select
             ' Both values come straight from the address, so they are HTML-encoded before being

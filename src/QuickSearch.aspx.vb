@@ -65,7 +65,7 @@ Public Class QuickSearch
 
         If Request.QueryString("OO") = "0" Then
             Session.Item("KBUserSearchText") = txtSearch.Text
-            RegisterClientScriptBlock("RedirectToSearchResult", "<script>window.parent.document.location.replace('" & CType(Request.ApplicationPath, String) & "/iKB/Search/SearchLR.aspx?CSID=" & iUserSearchID & "');</script>")
+            RegisterClientScriptBlock("RedirectToSearchResult", "<script>window.parent.document.location.replace('" & Request.ApplicationPath & "/iKB/Search/SearchLR.aspx?CSID=" & iUserSearchID & "');</script>")
         Else
             SendData(iUserSearchID)
         End If
@@ -84,7 +84,7 @@ Public Class QuickSearch
 
         sQuery = "INSERT INTO tblKBUserSearch (SearchString) Values ('');SELECT SCOPE_IDENTITY();"
         iCSID = NZInt(ExecSQLScalar(sQuery, 240, False, ""), 0)
-        sQuery = "INSERT INTO tblKBUserSearchResult (SearchID, InfoID, Version, PercentMatch) SELECT " & iCSID & ", tkbn.InfoID, " & IIf(chkLiveOnly.Checked, "tkbn.LatestVer", "ISNULL(tkbn.LatestVer,ismv.MaxVersion) AS LatestVer") & ", 100 FROM tblKBNuggets tkbn INNER JOIN tblKBNuggetCategory ON tkbn.InfoID = tblKBNuggetCategory.InfoID INNER JOIN (SELECT InfoID, MAX(Version) AS MaxVersion FROM tblKBNuggetVersions GROUP BY InfoID) ismv ON ismv.InfoID = tkbn.InfoID " & IIf(IsNuggetAdmin(), "", "INNER JOIN tblKBNuggetSecurity tkbns ON tkbns.InfoID = tkbn.InfoID AND tkbns.Permission = " & 5 & " AND " & IGWebAppSecure.Main.GenerateRecipientQueryStringForLoginID(IGWebAppSecure.Main.GetCurrentLoginID(), "tkbns.Target")) & " WHERE tblKBNuggetCategory.CategoryID = " & NZInt(CType(e, Karamasoft.WebControls.PanelClickEventArgs).PostBackValue, 0) & IIf(chkLiveOnly.Checked, " AND LatestVer IS NOT NULL", "")
+        sQuery = "INSERT INTO tblKBUserSearchResult (SearchID, InfoID, Version, PercentMatch) SELECT " & iCSID & ", tkbn.InfoID, " & IIf(chkLiveOnly.Checked, "tkbn.LatestVer", "ISNULL(tkbn.LatestVer,ismv.MaxVersion) AS LatestVer") & ", 100 FROM tblKBNuggets tkbn INNER JOIN tblKBNuggetCategory ON tkbn.InfoID = tblKBNuggetCategory.InfoID INNER JOIN (SELECT InfoID, MAX(Version) AS MaxVersion FROM tblKBNuggetVersions GROUP BY InfoID) ismv ON ismv.InfoID = tkbn.InfoID " & IIf(IsNuggetAdmin(), "", "INNER JOIN tblKBNuggetSecurity tkbns ON tkbns.InfoID = tkbn.InfoID AND tkbns.Permission = " & KBAPI.SecPermission.View & " AND " & IGWebAppSecure.Main.GenerateRecipientQueryStringForLoginID(IGWebAppSecure.Main.GetCurrentLoginID(), "tkbns.Target")) & " WHERE tblKBNuggetCategory.CategoryID = " & NZInt(CType(e, Karamasoft.WebControls.PanelClickEventArgs).PostBackValue, 0) & IIf(chkLiveOnly.Checked, " AND LatestVer IS NOT NULL", "")
         If ExecSQLNonQuery(sQuery, 240, False, "") = 0 Then
         End If
 

@@ -130,7 +130,7 @@ Public Class SearchBasic
         UpdateDisplay()
     End Sub
     Private Sub btnSearch_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSearch.Click
-        If ddlSearch1.SelectedValue <> "-1" And Trim(txtSearch1.Text) <> "" Or ddlSearch2.SelectedValue <> "-1" And Trim(txtSearch2.Text) <> "" Or ddlSearch3.SelectedValue <> "-1" And Trim(txtSearch3.Text) <> "" Or ddlSearch4.SelectedValue <> "-1" And Trim(txtSearch4.Text) <> "" Or ddlStatus.SelectedValue <> "-1" Or CInt(Len(ddlTitleFilter.SelectedValue)) = 1 Then
+        If ddlSearch1.SelectedValue <> "-1" And Trim(txtSearch1.Text) <> "" Or ddlSearch2.SelectedValue <> "-1" And Trim(txtSearch2.Text) <> "" Or ddlSearch3.SelectedValue <> "-1" And Trim(txtSearch3.Text) <> "" Or ddlSearch4.SelectedValue <> "-1" And Trim(txtSearch4.Text) <> "" Or ddlStatus.SelectedValue <> "-1" Or Len(ddlTitleFilter.SelectedValue) = 1 Then
             Dim ddl As DropDownList
             Dim lloop As Integer
             Dim strTN() As String, strSQL As String
@@ -173,7 +173,7 @@ Public Class SearchBasic
             If strDT <> "" Then strFN = CStr(strFN & IIf(strFN <> "", " AND ", "") & "(CAST(vwKBNuggetsV.InfoID as NVARCHAR) + '|' + vwKBNuggetsV.Version IN (SELECT CAST(InfoID AS NVARCHAR) + '|' + Version FROM tblKBNuggetData WHERE " & strDT & "))")
 
             If ddlStatus.SelectedValue <> "-1" Then strFN = CStr(strFN & IIf(strFN <> "", " AND ", "") & "(Status LIKE " & SQLQuotes(ddlStatus.SelectedValue) & ")")
-            If CInt(Len(ddlTitleFilter.SelectedValue)) = 1 Then strFN = CStr(strFN & IIf(strFN <> "", " AND ", "") & "(Title Like '" & ddlTitleFilter.SelectedValue & "%')")
+            If Len(ddlTitleFilter.SelectedValue) = 1 Then strFN = CStr(strFN & IIf(strFN <> "", " AND ", "") & "(Title Like '" & ddlTitleFilter.SelectedValue & "%')")
             If rblSearchOptions.SelectedValue = 1 Then hCSID.Value = 0
 
             ResetSearch()

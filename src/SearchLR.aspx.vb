@@ -28,17 +28,16 @@ Public Class SearchLR
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim v As String
+        Dim sIndexPagePath As String
         Dim bp As String, tp As String, pr As String
-        Dim ia As System.Web.UI.AttributeCollection
 
-        v = GetIndexPagePath()
+        sIndexPagePath = GetIndexPagePath()
 
-        If Len(Trim(v)) > 0 Then
-            Me.frmBottom.Attributes("src") = GetAbsPath(True, True) & v
+        If Len(Trim(sIndexPagePath)) > 0 Then
+            Me.frmBottom.Attributes("src") = GetAbsPath(True, True) & sIndexPagePath
             Me.litIndexPagePath.Text = "<script type='text/javascript'>function writetosearch()" & _
                                        "{frames['SearchBar'].document.getElementById('hBPSearch').value = " & _
-                                       "frames['SearchResult'].document.location.href.replace('" & v & "', " & _
+                                       "frames['SearchResult'].document.location.href.replace('" & sIndexPagePath & "', " & _
                                        "'/iKB/Search/' + document.getElementById('hSearchResult').value).replace(/\&/, '?');}</script>"
         Else
             Me.frmBottom.Attributes("src") = Me.hSearchResult.Value
@@ -56,18 +55,14 @@ Public Class SearchLR
             End If
             tp = Me.frmTop.Attributes("src")
             bp = Me.hSearchResult.Value
-            ia = Me.frmTop.Attributes
-            ia("src") &= "&bp=" & System.Web.HttpUtility.UrlEncode(bp)
-            ia = Me.frmBottom.Attributes
-            ia("src") &= "&tp=" & System.Web.HttpUtility.UrlEncode(tp)
+            Me.frmTop.Attributes("src") &= "&bp=" & System.Web.HttpUtility.UrlEncode(bp)
+            Me.frmBottom.Attributes("src") &= "&tp=" & System.Web.HttpUtility.UrlEncode(tp)
             For Each pr In Request.QueryString.Keys
                 Select Case pr
                     Case "bp", "tp"
                     Case Else
-                        ia = Me.frmTop.Attributes
-                        ia("src") &= "&" & System.Web.HttpUtility.UrlEncode(pr) & "=" & System.Web.HttpUtility.UrlEncode(Request.QueryString(pr))
-                        ia = Me.frmBottom.Attributes
-                        ia("src") &= "&" & System.Web.HttpUtility.UrlEncode(pr) & "=" & System.Web.HttpUtility.UrlEncode(Request.QueryString(pr))
+                        Me.frmTop.Attributes("src") &= "&" & System.Web.HttpUtility.UrlEncode(pr) & "=" & System.Web.HttpUtility.UrlEncode(Request.QueryString(pr))
+                        Me.frmBottom.Attributes("src") &= "&" & System.Web.HttpUtility.UrlEncode(pr) & "=" & System.Web.HttpUtility.UrlEncode(Request.QueryString(pr))
                 End Select
             Next
             If InStr(Me.frmTop.Attributes("src"), "?") = 0 Then Me.frmTop.Attributes("src") = Replace(Me.frmTop.Attributes("src"), "&", "?", , 1)

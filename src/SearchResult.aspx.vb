@@ -166,11 +166,11 @@ Public Class SearchResult
     Private Sub slChanged(sender As Object, e As EventArgs)
         ' The checkbox sits in a cell whose parent is the DataGridItem. ItemIndex indexes DataKeys
         ' for the current page.
-        Dim IsOnSL As Boolean = CType(sender, CheckBox).Checked, v As Integer = CType(CType(sender, CheckBox).Parent.Parent, DataGridItem).ItemIndex
+        Dim IsOnSL As Boolean = CType(sender, CheckBox).Checked, ItemIndex As Integer = CType(CType(sender, CheckBox).Parent.Parent, DataGridItem).ItemIndex
         ' For "42|1.3", p is 3, so PID is 42 and Ver is "1.3".
-        Dim p As Integer = InStr(dgResult.DataKeys(v), "|", CompareMethod.Text)
-        Dim PID As Integer = Left(dgResult.DataKeys(v), (p - 1))
-        Dim Ver As String = Right(dgResult.DataKeys(v), (Len(dgResult.DataKeys(v)) - p))
+        Dim p As Integer = InStr(dgResult.DataKeys(ItemIndex), "|", CompareMethod.Text)
+        Dim PID As Integer = Left(dgResult.DataKeys(ItemIndex), (p - 1))
+        Dim Ver As String = Right(dgResult.DataKeys(ItemIndex), (Len(dgResult.DataKeys(ItemIndex)) - p))
 
         Dim strSQL As String
 

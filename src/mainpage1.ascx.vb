@@ -11,9 +11,9 @@ Partial Class KBHomeList
     Inherits System.Web.UI.Page
 
     Dim iColTitle As Int16 = 0, iColVer As Int16 = 1, iColLastUpdDte As Int16 = 4, iColCmd As Int16 = 5
-    Dim LookForNugSecPerms() As Int32 = {2, 1, 5}
-    Dim ShowEditLinkForNugSecPerms() As Int32 = {2, 1}
-    Dim ShowViewLinkForNugSecPerms() As Int32 = {5}
+    Dim LookForNugSecPerms() As Int32 = {KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll, KBAPI.SecPermission.View}
+    Dim ShowEditLinkForNugSecPerms() As Int32 = {KBAPI.SecPermission.Edit, KBAPI.SecPermission.SecurityAll}
+    Dim ShowViewLinkForNugSecPerms() As Int32 = {KBAPI.SecPermission.View}
     Dim TemplateFlag As String = "<SPAN class='TmpltFlag'>(Template)</SPAN>"
 #Region " Web Form Designer Generated Code "
 

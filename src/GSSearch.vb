@@ -54,7 +54,7 @@ Module GSSearch
         ' The padding spaces let edge words match. Single-character words and a few common verbs
         ' and articles are dropped.
         Dim sRegular As String = Trim(Regex.Replace(" " + sTemp + " ", "\s[^ ]\s|\s(is|are|was|were|the|of)\s", " "))
-        Dim sFields, sOR, sAND, sTables, sOrder, sExclude As String
+        Dim sFields, sOR, sAND, sWhere, sSource, sExclude As String
         If Len(sRegular) > 0 Then
             Dim sField As String
             For Each sField In Regex.Split(sRegular, "\s+")
@@ -71,7 +71,7 @@ Module GSSearch
             End If
         End If
         Dim sSQL, sLookup As String
-        Dim sFieldRiff, sTable, sPoints, sLookField, sCond, sBonusRiffs, sORFields As String
+        Dim sFieldRiff, sFieldName, sPoints, sBonus, sCond, sBonusRiffs, sORFields As String
 
         ' Nothing usable remains, for example only stop words or only excluded words, and no search
         ' row is written.
@@ -146,22 +146,22 @@ Module GSSearch
         Dim rsFields As New DataTable
         modData.ExecSQLDR(sSQL, rsFields, 240, False, "")
         sSQL = ""
-        sOrder = ""
+        sSource = ""
         sPoints = ""
-        sTables = ""
-        sLookField = ""
+        sWhere = ""
+        sBonus = ""
         sExclude = ""
         Dim Index As Integer
         For Each row As DataRow In rsFields.Rows
             sLookup = modData.NZStr(row("tblFields"), "")
             Index = InStr(sLookup, "|")
             sCond = Left(sLookup, Index - 1)
-            sTable = Mid(sLookup, Index + 1)
-            sFields = Replace(sFieldRiff, "«Fields»", sTable)
-            sORFields = Replace(sOR, "«Fields»", sTable)
+            sFieldName = Mid(sLookup, Index + 1)
+            sFields = Replace(sFieldRiff, "«Fields»", sFieldName)
+            sORFields = Replace(sOR, "«Fields»", sFieldName)
             ' Fields of the same source are merged into one SELECT, and a new source flushes the
             ' previous one as a UNION ALL branch.
-            If sCond = sOrder Then
+            If sCond = sSource Then
                 If ForceOR Then
                     sPoints = sPoints + "+" + modData.NZStr(row("Points"), "")
                 Else
@@ -169,33 +169,33 @@ Module GSSearch
                 End If
                 ' The ".0" forces decimal division in SQL, so 30 / -4.0 yields -7.5 rather than an
                 ' integer.
-                sLookField = sLookField + "+" + Replace(Replace(sBonusRiffs, "«Points»", modData.NZStr(row("Points"), "") & " / -" & PointsCount & ".0"), "«Fields»", sTable)
+                sBonus = sBonus + "+" + Replace(Replace(sBonusRiffs, "«Points»", modData.NZStr(row("Points"), "") & " / -" & PointsCount & ".0"), "«Fields»", sFieldName)
                 If sORFields <> "0" Then sExclude = sExclude & " OR " & sORFields
-                sTables = sTables & " OR " & sFields
+                sWhere = sWhere & " OR " & sFields
             Else
-                If Len(sOrder) > 0 Then
+                If Len(sSource) > 0 Then
                     If sExclude <> "0" Then sExclude = "CASE WHEN " & sExclude & " THEN 1 ELSE 0 END"
                     sSQL = sSQL & " UNION ALL SELECT " + SearchID.ToString + " AS SearchID, " & KeyField & ", " & sPoints _
-                        & " AS Points, " & sLookField & " AS Bonus, " & sExclude & " AS Exclude FROM " & sOrder _
-                        & " WHERE " & sTables
+                        & " AS Points, " & sBonus & " AS Bonus, " & sExclude & " AS Exclude FROM " & sSource _
+                        & " WHERE " & sWhere
                 End If
                 If ForceOR Then
                     sPoints = modData.NZStr(row("Points"), "")
                 Else
                     sPoints = "CASE WHEN " & sFields & " THEN " & modData.NZStr(row("Points"), "") & " ELSE 0 END"
                 End If
-                sLookField = Replace(Replace(sBonusRiffs, "«Points»", modData.NZStr(row("Points"), "") & " / -" & PointsCount & ".0"), "«Fields»", sTable)
+                sBonus = Replace(Replace(sBonusRiffs, "«Points»", modData.NZStr(row("Points"), "") & " / -" & PointsCount & ".0"), "«Fields»", sFieldName)
                 sExclude = sORFields
-                sTables = sFields
-                sOrder = sCond
+                sWhere = sFields
+                sSource = sCond
             End If
 
         Next
         ' The last source is flushed here because the loop only flushes when the source changes.
         If sExclude <> "0" Then sExclude = "CASE WHEN " & sExclude & " THEN 1 ELSE 0 END"
         sSQL = sSQL & " UNION ALL SELECT " + SearchID.ToString + " AS SearchID, " & KeyField & ", " & sPoints _
-            & " AS Points, " & sLookField & " AS Bonus, " & sExclude & " AS Exclude FROM " & sOrder _
-            & " WHERE " & sTables
+            & " AS Points, " & sBonus & " AS Bonus, " & sExclude & " AS Exclude FROM " & sSource _
+            & " WHERE " & sWhere
 
         ' Mid from 12 strips the leading " UNION ALL " (11 characters). Scores add up per key
         ' across sources, and any exclusion match removes the key.

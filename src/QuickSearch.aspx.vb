@@ -21,15 +21,15 @@ Public Class QuickSearch
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim bDidLeaveWarning As Boolean
+        Dim bPanelEmpty As Boolean
         If Not IsPostBack Then
 
             hQS.Value = Request.QueryString("bp")
 
             txtSearch.Attributes.Add("onkeydown", "if (event.keyCode == 13) {document.getElementById('btnSearch').click();return false;}")
 
-            UP.PanelSourceXml = KBPanelU.GenKBPanelU(True, "LoadWaitPage()", 164, bDidLeaveWarning, 0, "Knowledge Base")
-            UP.Visible = Not bDidLeaveWarning
+            UP.PanelSourceXml = KBPanelU.GenKBPanelU(True, "LoadWaitPage()", 164, bPanelEmpty, 0, "Knowledge Base")
+            UP.Visible = Not bPanelEmpty
 
             divBrowseTitle.Visible = UP.Visible
 

@@ -54,7 +54,7 @@ Partial Module modKBCore
         SQLStr = "UPDATE tblKBNuggets SET " & Fields & " WHERE InfoID=" & InfoID
         ' Returns False without a message when no row was updated, for example when the folio is
         ' missing.
-        If ExecSQLNonQuery(SQLStr) > 0I Then
+        If ExecSQLNonQuery(SQLStr) > 0 Then
             LogChanges("tblKBNuggets", InfoID, "Update")
             Return True
         End If
@@ -90,7 +90,7 @@ Partial Module modKBCore
 
         ApprovalCnt = NZInt(ApprovalCnt, 0)
         SQLStr = "UPDATE tblKBNuggets SET ReqdApprovalCnt=" & ApprovalCnt & " WHERE InfoID=" & InfoID
-        If ExecSQLNonQuery(SQLStr) > 0I Then
+        If ExecSQLNonQuery(SQLStr) > 0 Then
             LogChanges("tblKBNuggets", InfoID, "Update", "ReqdApprovalCnt")
             Return True
         End If
@@ -127,7 +127,7 @@ Partial Module modKBCore
             SQLLatestVer = SQLQuotes(LatestVer, DBType.DBStringN)
         End If
         SQLstr = "UPDATE tblKBNuggets SET LatestVer=" & SQLLatestVer & " WHERE InfoID=" & InfoID
-        If ExecSQLNonQuery(SQLstr) > 0I Then
+        If ExecSQLNonQuery(SQLstr) > 0 Then
             LogChanges("tblKBNuggets", InfoID, "Update", "LatestVer")
         End If
         Return LatestVer
@@ -144,7 +144,7 @@ Partial Module modKBCore
 
         'tblKBNuggetVersions
         SQLstr = "SELECT TOP 1 InfoID FROM tblKBNuggetVersions WHERE InfoID=" & InfoID
-        If NZInt(ExecSQLScalar(SQLstr)) > 0I Then
+        If NZInt(ExecSQLScalar(SQLstr)) > 0 Then
             ErrMsg &= "<LI>Please delete all versions first."
             Return False
         End If
@@ -155,7 +155,7 @@ Partial Module modKBCore
         SQLstr = "DELETE FROM tblKBNuggetSecurity WHERE InfoID=" & InfoID
         ExecSQLNonQuery(SQLstr)
         SQLstr = "DELETE FROM tblKBNuggets WHERE InfoID=" & InfoID
-        If ExecSQLNonQuery(SQLstr) > 0I Then
+        If ExecSQLNonQuery(SQLstr) > 0 Then
             Ret = True
         End If
         Return Ret
@@ -208,7 +208,7 @@ Partial Module modKBCore
         Dim SQLstr As String
         SQLstr = "SELECT InfoID FROM tblKBNuggets WHERE InfoID=" & InfoID
         ' Returns False for a missing folio, since NZInt turns no result into 0.
-        Return NZInt(ExecSQLScalar(SQLstr)) > 0I
+        Return NZInt(ExecSQLScalar(SQLstr)) > 0
     End Function
 
     Friend Function GetNuggetTemplateInfoID(ByVal TemplateName As String) As Integer
@@ -222,7 +222,7 @@ Partial Module modKBCore
     Friend Function CreateInfoNugget(ByRef ErrMsg As String) As Integer
         Dim SQLstr As String
         Dim NewInfoID As Integer
-        Dim RetVal As Integer = 0I
+        Dim RetVal As Integer = 0
 
         ' The folio row starts with an empty title. SCOPE_IDENTITY returns the identity created by
         ' this insert, not one made by a trigger.
@@ -261,7 +261,7 @@ Partial Module modKBCore
                                     Optional ByVal DesignatedInfoID As Integer = -1, _
                                     Optional ByVal DesignatedVersion As String = Nothing, _
                                     Optional ByRef ErrMsg As String = "") As Integer
-        Dim RetVal As Integer = 0I
+        Dim RetVal As Integer = 0
         Dim TempID As Integer
         Dim IsToBeNewNugget As Boolean
         Dim EditMode As Boolean
@@ -361,7 +361,7 @@ Partial Module modKBCore
     End Function
 
     Friend Function CheckInNugget(ByVal TempID As Integer, ByVal CheckInFor As NuggetProtocol, Optional ByRef DesignatedInfoID As Integer = -1, Optional ByRef DesignatedVersion As String = "", Optional ByRef ErrMsg As String = "") As Boolean
-        Dim InfoID As Integer = 0I
+        Dim InfoID As Integer = 0
         Dim Version As String = String.Empty
 
         '#1 NuggetMain
@@ -391,7 +391,7 @@ Partial Module modKBCore
         Select Case CheckInFor
             Case KBAPI.NuggetProtocol.NewInfoNugget
                 InfoID = CreateInfoNugget(ErrMsg)
-                If InfoID >= 1I Then
+                If InfoID >= 1 Then
                     ' The slot is designated to the new folio at DefaultVer before that version
                     ' row is inserted.
                     DesignateTempSlotTo(TempID, InfoID, DefaultVer)
@@ -449,7 +449,7 @@ Stage_Design:
         Dim SQLStr As String
         SQLStr = "SELECT TOP 1 CheckedOutBy FROM tblKBTempNuggets WHERE InfoID = " & InfoID & " AND Version = " & SQLQuotes(Version, DBType.DBStringN)
         CheckedOutBy = NZInt(ExecSQLScalar(SQLStr))
-        Return CheckedOutBy > 0I
+        Return CheckedOutBy > 0
     End Function
 
     Private Function GetTempSlot() As Integer

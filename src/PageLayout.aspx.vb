@@ -74,7 +74,7 @@ Public Class PageLayout
             btnLoad.Enabled = False
         Else
             ddlViewTemplates.Items.Insert(0, New ListItem("-- None --", 0))
-            ddlViewTemplates.Enabled = (1 And Len(btnLoad.Attributes("disabled")) < 1)
+            ddlViewTemplates.Enabled = (Len(btnLoad.Attributes("disabled")) < 1)
             btnLoad.Enabled = True
         End If
 

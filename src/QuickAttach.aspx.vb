@@ -278,7 +278,7 @@ Public Class QuickAttach
 
     Private Sub UploadMessage()
         'Check to see if Close Window CheckBox was checked true, then close window
-        If chkCloseWindow.Checked = CType("True", Boolean) Then
+        If chkCloseWindow.Checked Then
             Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "OnLoad", "<script> self.close(); </script>")
         End If
     End Sub

@@ -33,7 +33,7 @@ Public Class RichTextTemplateSelector
         If Not IsPostBack Then
             CatID = GetTemplateCatID(Request.QueryString("tid"))
             ' Without access to the category, nothing is bound and the list stays empty.
-            If CanAccessCategory((CatID)) Then
+            If CanAccessCategory(CatID) Then
 
                 LoadData()
             End If

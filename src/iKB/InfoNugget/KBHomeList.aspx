@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="mainpage1.ascx.vb" Inherits="iKnowledgeBase.KBHomeList" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="KBHomeList.aspx.vb" Inherits="iKnowledgeBase.KBHomeList" %>
 <!DOCTYPE html>
 <html>
 <head><title>Knowledge Base work list</title></head>

@@ -83,7 +83,7 @@ Partial Public Class KBSetupCategories
     Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
         ' DataKeys and Items come from the same bind, so the same index refers to the same row.
         For iRow As Short = 0 To dgDefCats.Items.Count - 1
-            'Step 3: Extract fields
+            ' Extract fields
             Dim txtInfoId As TextBox = dgDefCats.Items(iRow).FindControl("txtInfoID")
             ' Blank or non-numeric boxes leave Description unchanged. Description is joined to
             ' CategoryID when the grid is loaded.

@@ -403,7 +403,6 @@ Module modFileMgmt
         GetFileGroup(FileExt) = FileTypeGroups.WebSafeImages Then _
       GenThumbnail(sTargetPath, GenThumbnailPath(sTargetPath), modKBCore.GenerateImageThumbnailsWidth, modKBCore.GenerateImageThumbnailsHeight)
 
-    'step 3
     UpdKBFileRecordPath(newID, sTargetPath)
 
     intResult = newID
